@@ -30,7 +30,9 @@ Namespace Foxtable
         Default Public Property Item(col As String) As Object
             Get
                 Dim v As Object = If(Base.RowState = System.Data.DataRowState.Deleted, Base(col, System.Data.DataRowVersion.Original), Base(col))
-                Return If(IsDBNull(v), Nothing, v)
+                ' An empty text column reads as "", any other empty column as Nothing.
+                If IsDBNull(v) Then Return If(Base.Table.Columns(col).DataType Is GetType(String), "", Nothing)
+                Return v
             End Get
             Set(value As Object)
                 Base(col) = If(value Is Nothing, DBNull.Value, value)
@@ -207,7 +209,8 @@ Namespace Foxtable
         End Function
 
         Public Function Compute(expression As String, Optional filter As String = "") As Object
-            Return Base.Compute(expression, filter)
+            Dim v = Base.Compute(expression, filter)
+            Return If(IsDBNull(v), Nothing, v)
         End Function
 
         ' The distinct values of a column, joined with "|" as a ComboList wants them.
@@ -243,7 +246,7 @@ Namespace Foxtable
         End Sub
 
         Private Sub OnColumnChanged(sender As Object, e As System.Data.DataColumnChangeEventArgs)
-            If Loading OrElse e.Row.RowState = System.Data.DataRowState.Detached Then Return
+            If Loading Then Return
             Dim old As Object = Nothing
             OldValues.TryGetValue(e.Column, old)
             Host.Raise(Part, "DataColChanged", New DataColEventArgs(Me, e.Row, e.Column.ColumnName, old, e.ProposedValue))
@@ -445,7 +448,7 @@ Namespace Foxtable
         Public Function Compute(expression As String, Optional filter As String = "") As Object
             Dim f = View.RowFilter
             If filter <> "" Then f = If(f = "", filter, "(" & f & ") And (" & filter & ")")
-            Return DataTable.Base.Compute(expression, f)
+            Return DataTable.Compute(expression, f)
         End Function
 
         Public Property AllowDragColumn As Boolean = True

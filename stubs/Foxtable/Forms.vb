@@ -379,6 +379,7 @@ Namespace Foxtable.WinForm
         Inherits Control
         Public Sub New()
             Base = New SWF.TextBox With {.Width = 160}
+            AddHandler Base.TextChanged, Sub() If Not Showing Then Fire("ValueChanged")
         End Sub
         Protected Overrides Sub WriteBack()
             If CType(Base, SWF.TextBox).Modified Then Store(Value)
@@ -403,6 +404,7 @@ Namespace Foxtable.WinForm
         Inherits Control
         Public Sub New()
             Base = New SWF.ComboBox With {.Width = 160}
+            AddHandler Base.TextChanged, Sub() If Not Showing Then Fire("ValueChanged")
             AddHandler CType(Base, SWF.ComboBox).SelectedIndexChanged,
                 Sub()
                     If Showing Then Return
