@@ -249,6 +249,8 @@ Namespace Foxtable
             If Loading Then Return
             Dim old As Object = Nothing
             OldValues.TryGetValue(e.Column, old)
+            ' Setting a column to the value it has changes nothing.
+            If Object.Equals(old, e.ProposedValue) Then Return
             Host.Raise(Part, "DataColChanged", New DataColEventArgs(Me, e.Row, e.Column.ColumnName, old, e.ProposedValue))
             Host.RefreshBound(Me, e.Row, e.Column.ColumnName)
         End Sub
@@ -464,19 +466,23 @@ Namespace Foxtable
         End Sub
 
         Private Sub OnListChanged(sender As Object, e As System.ComponentModel.ListChangedEventArgs)
-            OnPositionChanged(Me, EventArgs.Empty)
+            OnPositionChanged(sender, EventArgs.Empty)
         End Sub
 
+        ' Bound controls follow the current row; the part hears of a new position or row.
         Private Sub OnPositionChanged(sender As Object, e As EventArgs)
             Dim c = Current
             Dim now As System.Data.DataRow = If(c Is Nothing, Nothing, c.DataRow.Base)
-            If now Is LastRow AndAlso sender IsNot Me Then Return
+            Dim pos = Position
+            If now Is LastRow AndAlso pos = LastPosition Then Return
             Dim changed = now IsNot LastRow
             LastRow = now
+            LastPosition = pos
             Host.RefreshBound(Me)
-            If sender Is Me OrElse changed Then Host.Raise(Part, "PositionChanged", New TableEventArgs(Me))
+            Host.Raise(Part, "PositionChanged", New TableEventArgs(Me))
             If changed Then Host.Raise(Part, "CurrentChanged", New TableEventArgs(Me))
         End Sub
+        Private LastPosition As Integer = -1
     End Class
 
     Public Class LoadEventArgs
