@@ -168,7 +168,7 @@ Namespace Foxtable.WinForm
                 If TypeOf c Is Label OrElse TypeOf c Is Button OrElse TypeOf c Is CheckBox OrElse TypeOf c Is RadioButton OrElse TypeOf c Is TableControl Then
                     flow.Controls.Add(c.Base)
                 Else
-                    Dim caption As New SWF.Label With {.Text = c.Name, .AutoSize = True, .Margin = New SWF.Padding(6, 6, 0, 0)}
+                    Dim caption As New SWF.Label With {.Text = If(c.BoundColumn, c.Name), .AutoSize = True, .Margin = New SWF.Padding(6, 6, 0, 0)}
                     flow.Controls.Add(caption)
                     flow.Controls.Add(c.Base)
                 End If
