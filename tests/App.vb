@@ -192,6 +192,14 @@ Public Module App
         GetType(SWF.Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {If(args, EventArgs.Empty)})
     End Sub
 
+    ' Double-clicks row i of a form's grid, as a user picks it from the list.
+    Public Sub DoubleClick(form As String, grid As String, i As Integer)
+        Tables(form & "_" & grid).Position = i
+        Dim g = CType(Ctl(form, grid).Base, SWF.DataGridView)
+        GetType(SWF.DataGridView).GetMethod("OnCellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {New SWF.DataGridViewCellEventArgs(0, i)})
+        Pump()
+    End Sub
+
     ' What a control shows.
     Public Function Shown(form As String, name As String) As String
         Return Ctl(form, name).Base.Text

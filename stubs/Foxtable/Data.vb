@@ -463,8 +463,9 @@ Namespace Foxtable
             If Grid IsNot Nothing Then Grid.AutoResizeColumnHeadersHeight()
         End Sub
 
+        ' An edit, a new row or a filter raises PositionChanged only when the current row moves.
         Private Sub OnListChanged(sender As Object, e As System.ComponentModel.ListChangedEventArgs)
-            OnPositionChanged(Me, EventArgs.Empty)
+            OnPositionChanged(View, EventArgs.Empty)
         End Sub
 
         Private Sub OnPositionChanged(sender As Object, e As EventArgs)
