@@ -220,7 +220,7 @@ Namespace Foxtable.WinForm
                 Case "DateTimePicker" : c = New DateTimePicker()
                 Case "Label" : c = New Label()
                 Case "Button" : c = New Button()
-                Case "Table" : c = New TableControl(GlobalProperties.Tables(form.Name & "_" & def.@Name))
+                Case "Table" : c = New TableControl(GlobalProperties.Tables(If(def.@Shows, form.Name & "_" & def.@Name)))
                 Case Else : Throw New NotSupportedException("控件类型 " & def.@Kind)
             End Select
             c.Init(form, def)
@@ -527,7 +527,8 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    ' A grid on a form: the Table named <form>_<control>.
+    ' A grid on a form: the Table named <form>_<control>, or with Shows="表" the Table 表 itself
+    ' (choosing a row in it moves that Table's Current).
     Public Class TableControl
         Inherits Control
         Public ReadOnly Property Table As Table

@@ -102,7 +102,7 @@ Namespace Foxtable
                 Dim def = XElement.Load(file)
                 Forms.Add(New WinForm.Form(def))
                 For Each c In def.Elements("Control")
-                    If c.@Kind = "Table" Then
+                    If c.@Kind = "Table" AndAlso c.@Shows Is Nothing Then
                         Dim part = If(c.@Part Is Nothing, Nothing, Parts(c.@Part))
                         Tables.Add(New Table(def.@Name & "_" & c.@Name, DataTables(c.@Table), part))
                     End If
