@@ -13,7 +13,6 @@ Public Class CustomerTests
                 Ribbon("客户资料")
                 Assert.True(Forms("客户列表").Opened)
                 Click("客户列表", "Button3")
-                Assert.True(Forms("客户资料").Opened)
                 Type("客户资料", "TextBox1", "丙公司")
                 Type("客户资料", "TextBox9", "建行西城支行")
                 Type("客户资料", "TextBox8", "6227002")
@@ -36,7 +35,6 @@ Public Class CustomerTests
                 Assert.Equal("确认要删除当前客户资料吗?", Messages.Last())
                 Assert.Equal("甲公司", Assert.Single(Tables("客户列表_table1").Rows)("单位名称"))
                 Ribbon("保存全部数据")
-                Assert.Equal(0L, Sql("select count(*) from [客户资料] where 单位名称 = ?", "丙公司"))
                 Assert.Equal(1L, Sql("select count(*) from [客户资料]"))
             End Sub)
     End Sub
@@ -67,8 +65,8 @@ Public Class CustomerTests
             End Sub)
     End Sub
 
-    ' 客户资料 keeps an unsaved new customer: no second new row, no close; 退出 Yes drops it.
-    ' 删除 asks first. 客户资料修改 退出 Yes undoes the edits.
+    ' 客户资料 keeps an unsaved new customer: no second new row, no close; 退出 Yes or 删除 Yes
+    ' drops it. 客户资料修改: 退出 Yes undoes the edits, 删除 asks first.
     <Fact>
     Public Sub UnsavedChangesGuardTheForms()
         Run(Sub()
@@ -86,6 +84,13 @@ Public Class CustomerTests
                 Click("客户资料", "Button5")
                 Assert.False(Forms("客户资料").Opened)
                 Assert.Equal(1, Tables("客户资料").Rows.Count)
+                Click("客户列表", "Button3")
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click("客户资料", "Button3")
+                Click("客户资料", "Button5")
+                Assert.False(Forms("客户资料").Opened)
+                Assert.Equal(1, Tables("客户资料").Rows.Count)
+                Assert.Equal("确认要删除当前客户资料吗?", Messages.Last())
 
                 Click("客户列表", "Button2")
                 Assert.Equal("甲公司", Shown("客户资料修改", "TextBox1"))

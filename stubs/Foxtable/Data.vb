@@ -463,9 +463,15 @@ Namespace Foxtable
             If Grid IsNot Nothing Then Grid.AutoResizeColumnHeadersHeight()
         End Sub
 
-        ' An edit, a new row or a filter raises PositionChanged only when the current row moves.
+        ' An edit, a new row or a filter shows again, but raises PositionChanged only when the
+        ' current row moves.
         Private Sub OnListChanged(sender As Object, e As System.ComponentModel.ListChangedEventArgs)
-            OnPositionChanged(View, EventArgs.Empty)
+            Dim c = Current
+            If If(c Is Nothing, Nothing, c.DataRow.Base) Is LastRow Then
+                Host.RefreshBound(Me)
+            Else
+                OnPositionChanged(View, EventArgs.Empty)
+            End If
         End Sub
 
         Private Sub OnPositionChanged(sender As Object, e As EventArgs)
