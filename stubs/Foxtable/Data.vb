@@ -465,17 +465,28 @@ Namespace Foxtable
             If Grid IsNot Nothing Then Grid.AutoResizeColumnHeadersHeight()
         End Sub
 
+        ' An edit, a new row or a filter shows again, but raises PositionChanged only when the
+        ' current row moves.
         Private Sub OnListChanged(sender As Object, e As System.ComponentModel.ListChangedEventArgs)
-            OnPositionChanged(sender, EventArgs.Empty)
+            Dim c = Current
+            If If(c Is Nothing, Nothing, c.DataRow.Base) Is LastRow Then
+                Host.RefreshBound(Me)
+            Else
+                OnPositionChanged(View, EventArgs.Empty)
+            End If
         End Sub
 
-        ' Bound controls follow the current row; the part hears of a new position or row.
+        ' Bound controls follow the current row; the part hears of another current row, or of
+        ' a position that its code set.
         Private Sub OnPositionChanged(sender As Object, e As EventArgs)
             Dim c = Current
             Dim now As System.Data.DataRow = If(c Is Nothing, Nothing, c.DataRow.Base)
             Dim pos = Position
-            If now Is LastRow AndAlso pos = LastPosition Then Return
             Dim changed = now IsNot LastRow
+            If Not changed AndAlso (sender IsNot Me OrElse pos = LastPosition) Then
+                LastPosition = pos
+                Return
+            End If
             LastRow = now
             LastPosition = pos
             Host.RefreshBound(Me)
