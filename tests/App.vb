@@ -120,7 +120,9 @@ Public Module App
             ElseIf kind = "DialogForm" Then
                 Dim dialog = Field(f, "owner")
                 If NextInput IsNot Nothing Then
-                    dialog.GetType().GetField("fileNames", BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.FlattenHierarchy).SetValue(dialog, New String() {NextInput})
+                    GetType(SWF.FileDialog).GetField("fileNames", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(dialog, New String() {NextInput})
+                    ' Closing the dialog's form would otherwise count as Cancel.
+                    GetType(SWF.FileDialog).GetField("disable_form_closed_event", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(dialog, True)
                 End If
                 f.DialogResult = If(NextInput Is Nothing, SWF.DialogResult.Cancel, SWF.DialogResult.OK)
             End If
@@ -142,7 +144,8 @@ Public Module App
     End Function
 
     Public Sub Click(form As String, name As String)
-        CType(Ctl(form, name).Base, Object).PerformClick()
+        Dim c = Ctl(form, name).Base
+        If TypeOf c Is SWF.Button OrElse TypeOf c Is SWF.RadioButton Then CType(c, Object).PerformClick() Else Raise(c, "OnClick")
         Pump()
     End Sub
 

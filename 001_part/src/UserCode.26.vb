@@ -190,6 +190,8 @@ Partial Public Module UserCode
             For Each srow1 In srows
                 srow1.Delete()
             Next
+            ' Mended: the deletions are saved first; the reload alone dropped them.
+            DataTables("支票_pconf").Save()
             DataTables("支票_pconf").Load(True)
 
 
@@ -197,6 +199,7 @@ Partial Public Module UserCode
             For Each srow2 In srows
                 srow2.Delete()
             Next
+            DataTables("电汇_pconf").Save()
             DataTables("电汇_pconf").Load(True)
 
 
@@ -204,6 +207,7 @@ Partial Public Module UserCode
             For Each srow3 In srows
                 srow3.Delete()
             Next
+            DataTables("进账_pconf").Save()
             DataTables("进账_pconf").Load(True)
 
             srows = DataTables("贷记_pconf").Select("[内码] <> '88' and [内码]<>'77'")
@@ -211,6 +215,7 @@ Partial Public Module UserCode
                 srow4.Delete()
             Next
 
+            DataTables("贷记_pconf").Save()
             DataTables("贷记_pconf").Load(True)
 
             sqlcmd = New SQLCommand

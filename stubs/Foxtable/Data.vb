@@ -90,10 +90,12 @@ Namespace Foxtable
                 Return Live()(index)
             End Get
         End Property
-        Public Sub Clear(Optional ignored As Boolean = False)
+        ' Deletes every row; True deletes them from the database at once as well.
+        Public Sub Clear(Optional permanent As Boolean = False)
             For Each r In Live()
                 r.Delete()
             Next
+            If permanent Then Owner.Save()
         End Sub
         Public Function GetEnumerator() As IEnumerator(Of DataRow) Implements IEnumerable(Of DataRow).GetEnumerator
             Return Live().GetEnumerator()

@@ -233,6 +233,7 @@ Namespace Foxtable.WinForm
             Id = def.@Id
             Base.Name = Name
             If def.@Text IsNot Nothing Then Base.Text = def.@Text
+            If def.@Visible = "False" Then Base.Visible = False
             If def.@ComboList IsNot Nothing Then CType(Me, Object).ComboList = def.@ComboList
             If def.@Bind IsNot Nothing Then
                 Dim parts = def.@Bind.Split("."c)
