@@ -90,6 +90,21 @@ Public Class RegistrationTests
     End Sub
 
     <Fact>
+    Public Sub FromTheThirtyFirstStartTheTrialPromptOpensTheRegistration()
+        Run(Sub()
+                Dim folder = Start()
+                Assert.Empty(Messages)
+                Assert.False(Forms("软件注册").Opened)
+                IO.File.WriteAllText(folder & "ProjectConfig.txt", "Count=31")
+                Host.Start(folder)
+                Pump()
+                Assert.Equal({"软件未注册前,每次登陆将出现提示注册窗口,软件功能无限制,但打印单据金额超过5000元时会有未注册水印,如需注册请联系作者"}, Messages)
+                Assert.True(Forms("软件注册").Opened)
+                Assert.Equal("提示:本软件尚未注册,已经使用32次!", Status(3))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AnEmptyCodeOrCompanyNameIsRefused()
         Run(Sub()
                 Start()
@@ -126,7 +141,9 @@ Public Class RegistrationTests
                 Assert.Equal({"请到系统设置处维护好单位全称再进行注册或者保存!"}, Messages)
                 Assert.Empty(Process.Started)
                 Messages.Clear()
-                Type("软件注册", "tb_dwmc", "甲公司")
+                Forms("软件注册").Close()
+                Sql("update [系统设置] set 列值 = ? where 列名 = ?", "甲公司", "单位名称")
+                Ribbon("软件注册")
                 Click("软件注册", "Button3")
                 Assert.Single(Messages)
                 Dim request = Process.Started.Single()
