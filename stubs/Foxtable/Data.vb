@@ -249,6 +249,8 @@ Namespace Foxtable
             If Loading Then Return
             Dim old As Object = Nothing
             OldValues.TryGetValue(e.Column, old)
+            ' A value written over itself is no change: nothing is raised.
+            If Object.Equals(old, e.ProposedValue) Then Return
             Host.Raise(Part, "DataColChanged", New DataColEventArgs(Me, e.Row, e.Column.ColumnName, old, e.ProposedValue))
             Host.RefreshBound(Me, e.Row, e.Column.ColumnName)
         End Sub

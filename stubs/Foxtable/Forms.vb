@@ -265,7 +265,8 @@ Namespace Foxtable.WinForm
             Dim r = BoundTable.Current
             Dim v As Object = If(r Is Nothing, Nothing, r(BoundColumn))
             Dim args As New BindingEventArgs(v)
-            Host.Fire(Id, "DataFormat", args)
+            ' With no current row there is no value to format: the control shows nothing.
+            If r IsNot Nothing Then Host.Fire(Id, "DataFormat", args)
             Showing = True
             Try
                 Show(args.Value)
