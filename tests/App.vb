@@ -142,7 +142,8 @@ Public Module App
     End Function
 
     Public Sub Click(form As String, name As String)
-        CType(Ctl(form, name).Base, Object).PerformClick()
+        Dim c = Ctl(form, name).Base
+        If TypeOf c Is SWF.ButtonBase Then CType(c, Object).PerformClick() Else Raise(c, "OnClick")
         Pump()
     End Sub
 
