@@ -18,8 +18,6 @@ Imports Foxtable.Print
 
 Partial Module UserCode
 	Public Sub Click_6616fec1(ByVal e As Foxtable.ControlEventArgs)
-		Dim r = Tables("电汇单").Current
-		Dim nm As String = r("内码")
 		If Tables("电汇单").Rows.Count > 0 Then
 			'这里再加一个判断
 			If Tables("电汇单").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then
@@ -33,6 +31,8 @@ Partial Module UserCode
 			MessageBox.Show("请增加单据后再打印!", "提示信息", MessageBoxButtons.OK)
 			Exit Sub
 		End If
+		Dim r = Tables("电汇单").Current
+		Dim nm As String = r("内码")
 
 		Dim t As C1.C1Preview.RenderText = Nothing
 		Dim rl As C1.C1Preview.RenderText = Nothing

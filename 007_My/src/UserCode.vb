@@ -65,7 +65,7 @@ Public Module UserCode
         End If
     End Sub
     Public Sub CurrentChanged(ByVal e As TableEventArgs)
-        If GlobalProperties.Forms("电汇单修改").Opened = True And GlobalProperties.Tables("电汇单").Rows.Count > 1 Then
+        If GlobalProperties.Forms("电汇单修改").Opened = True And GlobalProperties.Tables("电汇单").Rows.Count > 0 Then
             Dim sa As String
             sa = e.Table.Current.Item("汇款方式")
             ' Any value other than 普通 ticks CheckBox2, and the two boxes are always set opposite.
@@ -78,7 +78,7 @@ Public Module UserCode
             End If
         End If
 
-        If GlobalProperties.Forms("电汇录入").Opened = True And GlobalProperties.Tables("电汇单").Rows.Count > 1 Then
+        If GlobalProperties.Forms("电汇录入").Opened = True And GlobalProperties.Tables("电汇单").Rows.Count > 0 Then
             Dim sa As String
             sa = e.Table.Current.Item("汇款方式")
             If sa = "普通" Then
