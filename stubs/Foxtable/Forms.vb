@@ -110,11 +110,12 @@ Namespace Foxtable.WinForm
             End Get
         End Property
 
-        ' The table that the form works on: the one its controls show.
+        ' The table that the form works on: the one its controls (or its grid) show.
         Friend ReadOnly Property Table As Table
             Get
                 Build()
                 For Each c In Items.Values
+                    If TypeOf c Is TableControl Then Return CType(c, TableControl).Table
                     If c.BoundTable IsNot Nothing Then Return c.BoundTable
                 Next
                 Return Nothing
