@@ -465,8 +465,9 @@ Namespace Foxtable
             If Grid IsNot Nothing Then Grid.AutoResizeColumnHeadersHeight()
         End Sub
 
+        ' A change of the rows raises PositionChanged only when it moves the current row.
         Private Sub OnListChanged(sender As Object, e As System.ComponentModel.ListChangedEventArgs)
-            OnPositionChanged(Me, EventArgs.Empty)
+            OnPositionChanged(View, EventArgs.Empty)
         End Sub
 
         Private Sub OnPositionChanged(sender As Object, e As EventArgs)
