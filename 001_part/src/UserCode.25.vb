@@ -112,7 +112,7 @@ Partial Public Module UserCode
     Public Sub Click_d70ae523(ByVal e As Foxtable.ControlEventArgs)
 
         If DataTables("电汇_pconf").DataRows.Count > 0 Then
-            If Tables("电汇_pconf").Current.DataRow.RowState <> Foxtable.DataRowState.Deleted Then
+            If Tables("电汇_pconf").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then
                 If (MessageBox.Show("数据有变动,确认不保存退出吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)) = System.Windows.Forms.DialogResult.Yes Then
                     e.Form.Close()
                     DataTables("电汇_pconf").RejectChanges()
