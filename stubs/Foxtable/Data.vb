@@ -463,14 +463,16 @@ Namespace Foxtable
             If Grid IsNot Nothing Then Grid.AutoResizeColumnHeadersHeight()
         End Sub
 
+        ' The rows changed (an edit, a save, a filter): the bound controls show the current row
+        ' again; PositionChanged only when that made another row current.
         Private Sub OnListChanged(sender As Object, e As System.ComponentModel.ListChangedEventArgs)
-            OnPositionChanged(Me, EventArgs.Empty)
+            OnPositionChanged(View, EventArgs.Empty)
         End Sub
 
         Private Sub OnPositionChanged(sender As Object, e As EventArgs)
             Dim c = Current
             Dim now As System.Data.DataRow = If(c Is Nothing, Nothing, c.DataRow.Base)
-            If now Is LastRow AndAlso sender IsNot Me Then Return
+            If now Is LastRow AndAlso sender Is Binding Then Return
             Dim changed = now IsNot LastRow
             LastRow = now
             Host.RefreshBound(Me)

@@ -110,12 +110,13 @@ Namespace Foxtable.WinForm
             End Get
         End Property
 
-        ' The table that the form works on: the one its controls show.
+        ' The table that the form works on: the one its controls or its grid show.
         Friend ReadOnly Property Table As Table
             Get
                 Build()
                 For Each c In Items.Values
                     If c.BoundTable IsNot Nothing Then Return c.BoundTable
+                    If TypeOf c Is TableControl Then Return CType(c, TableControl).Table
                 Next
                 Return Nothing
             End Get
@@ -147,9 +148,18 @@ Namespace Foxtable.WinForm
             End If
         End Sub
 
+        ' Closed as the host closes a form: its controls are not validated on the way (Mono's
+        ' Close validates every one of them).
         Public Sub Close()
-            If Opened Then Built.Close()
+            If Not Opened Then Return
+            Closing = True
+            Try
+                Built.Close()
+            Finally
+                Closing = False
+            End Try
         End Sub
+        Friend Closing As Boolean
 
         Public Sub DisableXButton()
             BaseForm.ControlBox = False
@@ -248,6 +258,7 @@ Namespace Foxtable.WinForm
             AddHandler Base.KeyDown, Sub(s, e) Host.Fire(Id, "KeyDown", New ControlKeyEventArgs(form, Me, e))
             AddHandler Base.Validating,
                 Sub(s, e)
+                    If form.Closing Then Return
                     Dim args As New ControlEventArgs(form, Me)
                     Host.Fire(Id, "Validating", args)
                     e.Cancel = args.Cancel
@@ -265,7 +276,8 @@ Namespace Foxtable.WinForm
             Dim r = BoundTable.Current
             Dim v As Object = If(r Is Nothing, Nothing, r(BoundColumn))
             Dim args As New BindingEventArgs(v)
-            Host.Fire(Id, "DataFormat", args)
+            ' With no current row the control is empty: there is no value to format.
+            If r IsNot Nothing Then Host.Fire(Id, "DataFormat", args)
             Showing = True
             Try
                 Show(args.Value)
