@@ -115,8 +115,8 @@ Namespace Foxtable.WinForm
             Get
                 Build()
                 For Each c In Items.Values
-                    If TypeOf c Is TableControl Then Return CType(c, TableControl).Table
                     If c.BoundTable IsNot Nothing Then Return c.BoundTable
+                    If TypeOf c Is TableControl Then Return CType(c, TableControl).Table
                 Next
                 Return Nothing
             End Get
@@ -148,9 +148,18 @@ Namespace Foxtable.WinForm
             End If
         End Sub
 
+        ' Closed as the host closes a form: its controls are not validated on the way (Mono's
+        ' Close validates every one of them).
         Public Sub Close()
-            If Opened Then Built.Close()
+            If Not Opened Then Return
+            Closing = True
+            Try
+                Built.Close()
+            Finally
+                Closing = False
+            End Try
         End Sub
+        Friend Closing As Boolean
 
         Public Sub DisableXButton()
             BaseForm.ControlBox = False
@@ -250,6 +259,7 @@ Namespace Foxtable.WinForm
             AddHandler Base.KeyDown, Sub(s, e) Host.Fire(Id, "KeyDown", New ControlKeyEventArgs(form, Me, e))
             AddHandler Base.Validating,
                 Sub(s, e)
+                    If form.Closing Then Return
                     Dim args As New ControlEventArgs(form, Me)
                     Host.Fire(Id, "Validating", args)
                     e.Cancel = args.Cancel
