@@ -110,12 +110,15 @@ Namespace Foxtable.WinForm
             End Get
         End Property
 
-        ' The table that the form works on: the one its controls show.
+        ' The table that the form works on: the one its controls show, else the one its grid shows.
         Friend ReadOnly Property Table As Table
             Get
                 Build()
                 For Each c In Items.Values
                     If c.BoundTable IsNot Nothing Then Return c.BoundTable
+                Next
+                For Each c In Items.Values
+                    If TypeOf c Is TableControl Then Return CType(c, TableControl).Table
                 Next
                 Return Nothing
             End Get
