@@ -251,6 +251,7 @@ Partial Public Module UserCode
             ' row is checked for a 内码 equal to the current slip's.
             i = t.FindRow("[内码]='" & mr_nm & "'", t.position + 1, True)
             If i >= 0 Then
+                t.Position = i
                 Forms("贷记格式修改").Open(Integer.MaxValue, Integer.MaxValue)
             Else
                 MessageBox.Show("未找到对应行的打印参数,请在弹出的窗口中添加!")

@@ -50,6 +50,7 @@ Partial Public Module UserCode
             ' expression.
             Dim position As Integer = theTable.FindRow("[内码]='" & Replace(code, "'", "''") & "'", theTable.Position + 1, True)
             If position >= 0 Then
+                theTable.Position = position
                 GlobalProperties.Forms("贷记格式修改").Open(Int32.MaxValue, Int32.MaxValue)
             Else
                 MessageBox.Show("未找到对应行的打印参数,请在弹出的窗口中添加!")
