@@ -357,7 +357,7 @@ Partial Public Module UserCode
 	End Sub
 	
 	Public Sub DataFormat_40d79ebd(ByVal e As BindingEventArgs)
-		e.Value = ChineseFunctions.GetDigit(e.Value, - 1, "￥")
+		e.Value = ChineseFunctions.GetDigit(e.Value, - 2, "￥")
 	End Sub
 	
 	Public Sub DataFormat_41038dfd(ByVal e As BindingEventArgs)
