@@ -425,6 +425,7 @@ Partial Public Module UserCode
 
         Else
             MessageBox.Show("当前单据未定义打印格式,请在稍后弹出的窗口完善打印参数!")
+            tb.AddNew()
             ' Exit Sub leaves before tb is cleared, so that assignment runs only after a print.
             GlobalProperties.Forms("贷记格式添加").Open(Integer.MaxValue, Integer.MaxValue)
             Exit Sub
