@@ -331,6 +331,7 @@ Namespace Foxtable
         Friend ReadOnly CheckedRows As New HashSet(Of System.Data.DataRow)
         Friend Grid As System.Windows.Forms.DataGridView
         Private LastRow As System.Data.DataRow = Nothing
+        Private LastIndex As Integer = -1
 
         Friend Sub New(name As String, dataTable As DataTable, part As Part)
             Me.Name = name
@@ -464,17 +465,23 @@ Namespace Foxtable
         End Sub
 
         Private Sub OnListChanged(sender As Object, e As System.ComponentModel.ListChangedEventArgs)
-            OnPositionChanged(Me, EventArgs.Empty)
+            OnPositionChanged(View, EventArgs.Empty)
         End Sub
 
+        ' PositionChanged when the code sets Position, or the current row or its place moves; a change
+        ' of the rows that leaves both alone (an edit, a save) only shows the row again.
         Private Sub OnPositionChanged(sender As Object, e As EventArgs)
             Dim c = Current
             Dim now As System.Data.DataRow = If(c Is Nothing, Nothing, c.DataRow.Base)
-            If now Is LastRow AndAlso sender IsNot Me Then Return
+            If now Is LastRow AndAlso Position = LastIndex AndAlso sender IsNot Me Then
+                If sender Is View Then Host.RefreshBound(Me)
+                Return
+            End If
             Dim changed = now IsNot LastRow
             LastRow = now
+            LastIndex = Position
             Host.RefreshBound(Me)
-            If sender Is Me OrElse changed Then Host.Raise(Part, "PositionChanged", New TableEventArgs(Me))
+            Host.Raise(Part, "PositionChanged", New TableEventArgs(Me))
             If changed Then Host.Raise(Part, "CurrentChanged", New TableEventArgs(Me))
         End Sub
     End Class
