@@ -473,15 +473,13 @@ Namespace Foxtable
         Private Sub OnPositionChanged(sender As Object, e As EventArgs)
             Dim c = Current
             Dim now As System.Data.DataRow = If(c Is Nothing, Nothing, c.DataRow.Base)
-            If now Is LastRow AndAlso Position = LastIndex AndAlso sender IsNot Me Then
-                If sender Is View Then Host.RefreshBound(Me)
-                Return
-            End If
             Dim changed = now IsNot LastRow
+            Dim moved = changed OrElse Position <> LastIndex
+            If Not moved AndAlso sender IsNot Me AndAlso sender IsNot View Then Return
             LastRow = now
             LastIndex = Position
             Host.RefreshBound(Me)
-            Host.Raise(Part, "PositionChanged", New TableEventArgs(Me))
+            If moved OrElse sender Is Me Then Host.Raise(Part, "PositionChanged", New TableEventArgs(Me))
             If changed Then Host.Raise(Part, "CurrentChanged", New TableEventArgs(Me))
         End Sub
     End Class
