@@ -479,13 +479,13 @@ Namespace Foxtable
         End Sub
 
         ' Bound controls follow the current row; the part hears of another current row, or of
-        ' a position that its code set.
+        ' every position that its code sets.
         Private Sub OnPositionChanged(sender As Object, e As EventArgs)
             Dim c = Current
             Dim now As System.Data.DataRow = If(c Is Nothing, Nothing, c.DataRow.Base)
             Dim pos = Position
             Dim changed = now IsNot LastRow
-            If Not changed AndAlso (sender IsNot Me OrElse pos = LastPosition) Then
+            If Not changed AndAlso sender IsNot Me Then
                 LastPosition = pos
                 Return
             End If
