@@ -15,9 +15,9 @@ Friend Module Cheques
     End Function
 
     ' A saved cheque of 工行城中支行.
-    Friend Function Cheque(no As String, day As Date, payee As String, amount As Double, code As String, Optional voided As Boolean = False, Optional number As String = "") As Object()
+    Friend Function Cheque(no As String, day As Date, payee As String, amount As Double, code As String, Optional voided As Boolean = False, Optional number As String = Nothing) As Object()
         Return {"insert into [支票] (编号, 开票日期, 类别, 付款行, 付款行账号, 所属行, 收款人, 收款人L, 金额, 用途, 内码, 作废, 支票号码) values (?,?,?,?,?,?,?,?,?,?,?,?,?)",
-                no, day, "转账支票", "工行城中支行", "6222001", "工商银行", payee, payee, amount, "货款", code, voided, number}
+                no, day, "转账支票", "工行城中支行", "6222001", "工商银行", payee, payee, amount, "货款", code, voided, If(number, "9" & no.Substring(8))}
     End Function
 
     ' A layout of a 内码: the default row's positions moved by the offsets.
@@ -161,6 +161,84 @@ Public Class ChequeEntryTests
                 Assert.False(Forms("票据录入").Opened)
                 Assert.Equal(0, Tables("支票").Rows.Count)
                 Assert.False(DataTables("支票").HasChanges)
+            End Sub)
+    End Sub
+End Class
+
+' Job 11: the print view and the printed page.
+Public Class ChequePrintTests
+    ' Dark dots of a printed page in a box given in millimetres.
+    Private Shared Function Ink(file As String, x0 As Integer, y0 As Integer, x1 As Integer, y1 As Integer) As Integer
+        Using page As New Bitmap(file)
+            Dim n = 0
+            For x = x0 * 10 To x1 * 10 - 1 Step 2
+                For y = y0 * 10 To y1 * 10 - 1 Step 2
+                    If page.GetPixel(x, y).GetBrightness() < 0.5 Then n += 1
+                Next
+            Next
+            Return n
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub SavedChequePrintsFromItsLayoutRow()
+        Run(Sub()
+                Start(Account, Bank, Printer, Layout("302", 5, 40), Cheque("z261020-01", New Date(2026, 10, 20), "甲公司", 1234567.89, "302"))
+                OpenInList("z261020-01")
+                Click("支票修改列表", "Button5")
+                Click("票据修改", "Button2")
+                Assert.Equal({"贰零贰陆", "零壹拾", "零贰拾", "2026", "10", "20"}, {"年", "月", "日", "年副", "月副", "日副"}.Select(Function(n) Shown("票据打印", n)))
+                Assert.Equal("壹佰贰拾叁万肆仟伍佰陆拾柒元捌角玖分", Shown("票据打印", "金额大写"))
+                Assert.Equal("￥123456789", Digits("票据打印"))
+                Assert.Equal({"工商银行(转账支票)", "转账支票存根"}, {Shown("票据打印", "Label28"), Shown("票据打印", "Label30")})
+                Click("票据打印", "Button1")
+                Dim page = Foxtable.PrintDoc.LastFile
+                Using b As New Bitmap(page)
+                    Assert.Equal({2300, 800}, {b.Width, b.Height})
+                End Using
+                ' The digits (亿位_X 164, 分位_X 214, Y 26 in the default row) moved 5 right and 40 down.
+                Assert.True(Ink(page, 170, 67, 225, 71) > 20)
+                Assert.Equal(0, Ink(page, 160, 25, 230, 31))
+                Assert.Equal({"软件未注册前,开票金额超过5000,背景将出现水印,请慎重打印以免浪费票据"}, Messages)
+                Click("票据打印", "Button2")
+                Assert.NotEqual(page, Foxtable.PrintDoc.LastFile)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PrintingRefusesOrWarns()
+        Run(Sub()
+                Start(Account, Bank, Layout("302", 0, 0), Cheque("z261201-01", Date.Today, "甲公司", 5000, "302"),
+                      Cheque("z261201-02", Date.Today, "乙公司", 5000.5, "302"), Cheque("z261201-03", Date.Today, "丙公司", 10, "999"))
+                ' No default printer: the settings form opens, the page is still drawn.
+                OpenInList("z261201-01")
+                Click("支票修改列表", "Button5")
+                Click("票据修改", "Button2")
+                Messages.Clear()
+                Click("票据打印", "Button1")
+                Assert.Equal({"未设置默认打印,请在稍后弹出的窗口中选择默认打印机"}, Messages)
+                Assert.True(Forms("系统设置").Opened)
+                Forms("系统设置").Close()
+                ' Over 5000 unregistered: the watermark warning.
+                OpenInList("z261201-02")
+                Messages.Clear()
+                Click("票据打印", "Button1")
+                Assert.Equal("软件未注册前,开票金额超过5000,背景将出现水印,请慎重打印以免浪费票据", Messages(1))
+                ' No layout row of the cheque's 内码: nothing is printed, and 打印格式 offers a new layout.
+                OpenInList("z261201-03")
+                Dim before = Foxtable.PrintDoc.LastFile
+                Click("票据打印", "Button1")
+                Assert.Equal("当前单据未定义打印格式,请到格式定义处添加本行票据打印格式!", Last())
+                Click("票据打印", "Button2")
+                Assert.Equal(before, Foxtable.PrintDoc.LastFile)
+                Click("票据打印", "Button3")
+                Assert.StartsWith("未找到对应格式", Last())
+                Assert.True(Forms("添加打印参数").Opened)
+                Assert.True(Tables("支票_pconf").Current.IsNull("内码"))
+                ' An unsaved cheque is not printed.
+                Ribbon("新增支票")
+                Click("票据录入", "Button3")
+                Assert.Equal("请保存单据后再执行打印操作", Last())
             End Sub)
     End Sub
 End Class
