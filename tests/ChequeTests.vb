@@ -78,7 +78,7 @@ Public Class ChequeEntryTests
                 Pick("票据录入", "ComboBox2", "货款")
                 NextInput = "甲公司财务部"
                 Click("票据录入", "Button4")
-                Assert.Equal("甲公司财务部", r("收款人L"))
+                Assert.Equal({"甲公司财务部", "甲公司财务部"}, {r("收款人L"), Shown("票据录入", "Label3")})
                 Click("票据录入", "Button2")
                 Assert.Contains("数据保存成功", Messages)
                 Assert.Equal("302", Db("内码", "支票", "支票号码", "10001"))
@@ -98,7 +98,15 @@ Public Class ChequeEntryTests
                     ("请选择付款行名称", Sub() Type("票据录入", "ComboBox1", "工行城中支行")),
                     ("请输入金额,请输入", Sub() Type("票据录入", "TextBox3", "80")),
                     ("请选择用途", Sub() Type("票据录入", "ComboBox2", "货款")),
-                    ("请录入支票号码", Sub() Type("票据录入", "ComboBox5", "10001"))}
+                    ("请录入支票号码", Sub()
+                                    Type("票据录入", "ComboBox5", "10001")
+                                    NextInput = ""
+                                    Click("票据录入", "Button4")
+                                End Sub),
+                    ("存根处收款人不能为空请点击左下角添加或者重新选择一次收款人", Sub()
+                                                                     NextInput = "甲公司"
+                                                                     Click("票据录入", "Button4")
+                                                                 End Sub)}
                 For Each s In steps
                     Click("票据录入", "Button2")
                     Assert.Equal(s.Message, Last())
@@ -239,6 +247,102 @@ Public Class ChequePrintTests
                 Ribbon("新增支票")
                 Click("票据录入", "Button3")
                 Assert.Equal("请保存单据后再执行打印操作", Last())
+            End Sub)
+    End Sub
+End Class
+
+' Job 12: the list, editing, voiding, deleting; the query and its export.
+Public Class ChequeListTests
+    Private Shared Function Shows(table As String) As String
+        Return String.Join(",", Tables(table).Rows.Select(Function(r) CStr(r("收款人"))))
+    End Function
+
+    Private Shared Function Seeds(ParamArray more As Object()()) As Object()()
+        Dim d = Date.Today
+        Return {Account, Customer, Cheque("z261201-01", d.AddDays(-10), "甲", 100.5, "302"), Cheque("z261201-02", d.AddDays(-100), "乙", 2000, "302"),
+                Cheque("z261201-03", d.AddDays(-5), "丙", 150, "302", True), Cheque("z261201-04", d.AddDays(-300), "丁", 120, "302"),
+                Cheque("z261201-05", d.AddDays(-3), "戊", 90, "302"), New Object() {"update [支票] set 付款行 = ? where 编号 = ?", "建行东区支行", "z261201-05"}}.Concat(more).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ListFiltersCountsAndSorts()
+        Run(Sub()
+                Start(Seeds())
+                Ribbon("支票修改列表")
+                Const T = "支票修改列表_table1"
+                Assert.Equal("戊,甲", Shows(T))
+                Assert.Equal({"总开具数:5张", "作废张数:1张", "近一个月开票:3张", "客户数量:1个"}, Shown("支票修改列表", "Label4").Split({" "c}, StringSplitOptions.RemoveEmptyEntries))
+                For Each c In {("RadioButton1", "戊,乙,甲"), ("RadioButton2", "戊,甲"), ("RadioButton3", "戊,丁,乙,甲")}
+                    Check("支票修改列表", c.Item1, True)
+                    Assert.Equal(c.Item2, Shows(T))
+                Next
+                Click("支票修改列表", "Button2")
+                Assert.Equal("丁,乙,甲,戊", Shows(T))
+                Click("支票修改列表", "Button3")
+                Assert.Equal("戊,甲,乙,丁", Shows(T))
+                Enter("支票修改列表", "ComboBox1")
+                Pick("支票修改列表", "ComboBox1", "工行城中支行")
+                Assert.Equal("甲,乙,丁", Shows(T))
+                Check("支票修改列表", "RadioButton1", True)
+                Click("支票修改列表", "Button1")
+                Assert.Equal({"", "戊,甲,乙"}, {Shown("支票修改列表", "ComboBox1"), Shows(T)})
+                ' Voided cheques are listed when the setting says so.
+                Start(Seeds(Setting("显示作废单据", "是")))
+                Ribbon("支票修改列表")
+                Assert.Equal("戊,丙,甲", Shows(T))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CheckedChequesAreVoidedAndRestored()
+        Run(Sub()
+                Start(Seeds(Setting("显示作废单据", "是")))
+                Ribbon("支票修改列表")
+                Dim rows = Tables("支票修改列表_table1").Rows
+                Click("支票修改列表", "Button7")
+                Assert.Equal("请选择要作废的票据行", Last())
+                rows(2).Checked = True
+                Click("支票修改列表", "Button7")
+                Assert.Equal(False, rows(2)("作废"))
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click("支票修改列表", "Button7")
+                rows(2).Checked = False
+                rows(1).Checked = True
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click("支票修改列表", "Button7")
+                Assert.Equal("票据已经修改为正常状态!", Last())
+                Ribbon("保存全部数据")
+                Assert.Equal({True, Date.Today, False, Nothing}, {Db("作废", "支票", "收款人", "甲"), Db("作废日期", "支票", "收款人", "甲"), Db("作废", "支票", "收款人", "丙"), Db("作废日期", "支票", "收款人", "丙")})
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EditedChequeIsSavedAndDeletedWithItsNumber()
+        Run(Sub()
+                Start(Account, Bank, Customer, Purpose, Number("10001", "转账支票", True), Number("10002", "转账支票", False), Number("10003", "转账支票", True),
+                      Cheque("z261201-01", Date.Today, "甲公司", 100, "302", number:="10001"), Cheque("z261201-02", Date.Today, "甲公司", 300, "302", number:="10003"))
+                OpenInList("z261201-01")
+                Click("支票修改列表", "Button5")
+                Click("票据修改", "TextBox7")
+                Type("票据修改", "TextBox3", "200")
+                Assert.Equal("贰佰元整", Shown("票据修改", "TextBox7"))
+                Enter("票据修改", "ComboBox5")
+                Pick("票据修改", "ComboBox5", "10002")
+                Click("票据修改", "Button1")
+                Assert.Equal("数据保存成功", Last())
+                Assert.Equal({200.0, "10002", True, False}, {Db("金额", "支票", "编号", "z261201-01"), Db("支票号码", "支票", "编号", "z261201-01"), Db("使用否", "支票号码", "支票号码", "10002"), Db("使用否", "支票号码", "支票号码", "10001")})
+                ' From the list a checked cheque goes, its number stays used.
+                Click("支票修改列表", "Button8")
+                Assert.StartsWith("您未选择行", Last())
+                Tables("支票修改列表_table1").Rows.First(Function(r) CStr(r("编号")) = "z261201-02").Checked = True
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click("支票修改列表", "Button8")
+                Ribbon("保存全部数据")
+                Assert.Equal({1L, True}, {Sql("select count(*) from {支票}"), Db("使用否", "支票号码", "支票号码", "10003")})
+                ' The edit form's delete returns the number to stock.
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click("票据修改", "Button3")
+                Assert.Equal({0L, False}, {Sql("select count(*) from {支票}"), Db("使用否", "支票号码", "支票号码", "10002")})
             End Sub)
     End Sub
 End Class
