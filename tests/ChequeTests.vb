@@ -346,3 +346,212 @@ Public Class ChequeListTests
             End Sub)
     End Sub
 End Class
+
+Public Class ChequeQueryTests
+    <Fact>
+    Public Sub QueryByConditionsIsExported()
+        Run(Sub()
+                Dim d = Date.Today
+                Dim folder = Start(Account, Customer, Cheque("z261201-01", d.AddDays(-10), "甲公司", 100.5, "302"), Cheque("z261201-02", d.AddDays(-5), "乙公司", 2000, "302"),
+                                   Cheque("z261201-03", d.AddDays(-3), "甲公司", 150, "302", True), Cheque("z261201-04", d.AddDays(-60), "甲公司", 120, "302"))
+                Ribbon("支票查询")
+                Const Q = "zpcx_条件选择"
+                Click(Q, "Button3")
+                Assert.Equal("请查询出结果后再执行导出操作!", Last())
+                Type(Q, "TextBox1", "6222001")
+                Type(Q, "NumericComboBox1", "100")
+                Type(Q, "NumericComboBox2", "1000")
+                Pick(Q, "ComboBox1", "转账支票")
+                Enter(Q, "ComboBox4")
+                Pick(Q, "ComboBox4", "甲公司")
+                Click(Q, "Button1")
+                Assert.Equal("满足条件的结果有:1笔", Shown(Q, "Label10"))
+                Click(Q, "Button3")
+                Dim report = folder & "Reports\支票查询.xls"
+                Assert.Equal(report, Foxtable.Process.Started.Last())
+                Assert.Equal("z261201-01", New Foxtable.XLS.Book(report).Sheets(0)(3, 0).Value)
+                ' Voided cheques only when asked for; the reset empties every condition.
+                Check(Q, "CheckBox1", True)
+                Click(Q, "Button1")
+                Assert.Equal("满足条件的结果有:2笔", Shown(Q, "Label10"))
+                Click(Q, "Button2")
+                Assert.Equal({Nothing, Nothing, Nothing, Nothing}, {"DateTimePicker1", "TextBox1", "NumericComboBox2", "ComboBox4"}.Select(Function(n) Ctl(Q, n).Value))
+                Click(Q, "Button1")
+                Assert.Equal("满足条件的结果有:4笔", Shown(Q, "Label10"))
+            End Sub)
+    End Sub
+End Class
+
+' Job 13: the cheque-number stock.
+Public Class ChequeNumberTests
+    Private Shared Function Shows() As String
+        Return String.Join(",", Tables("支票号码维护_table1").Rows.Select(Function(r) CStr(r("支票号码"))).OrderBy(Function(s) s))
+    End Function
+
+    <Fact>
+    Public Sub RangeIsAddedInBatch()
+        Run(Sub()
+                Start(Account)
+                Ribbon("支票号码维护")
+                Click("支票号码维护", "Button3")
+                Const B = "批量录入"
+                Click(B, "Button1")
+                Assert.Equal("所属行不能为空,请检查", Last())
+                Enter(B, "ComboBox3")
+                Pick(B, "ComboBox3", "工商银行")
+                Enter(B, "ComboBox1")
+                Pick(B, "ComboBox1", "6222001")
+                Pick(B, "ComboBox2", "现金支票")
+                Type(B, "TextBox1", "0098")
+                Type(B, "TextBox2", "0102")
+                Click(B, "Button1")
+                Assert.False(Forms(B).Opened)
+                Assert.Equal("0098,0099,0100,0101,0102", Shows())
+                Click("支票号码维护", "Button6")
+                Assert.Equal(5L, Sql("select count(*) from {支票号码} where 所属行 = ? and 开户行账号 = ? and 支票类型 = ? and 使用否 = 0", "工商银行", "6222001", "现金支票"))
+                Click("支票号码维护", "Button8")
+                Ribbon("支票号码维护")
+                Assert.Equal("统计信息:总共:5张,其中未使用: 5 张;已使用: 0 张", Shown("支票号码维护", "Label6"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StockIsShownSearchedDeletedAndCleared()
+        Run(Sub()
+                Start(Account, Number("10001", "转账支票", False), Number("10002", "转账支票", True), Number("20001", "现金支票", False),
+                      {"insert into [支票号码] (开户行账号, 支票号码, 支票类型, 使用否) values (?,?,?,?)", "7000", "30001", "转账支票", False})
+                Ribbon("支票号码维护")
+                Const N = "支票号码维护"
+                Check(N, "CheckBox1", True)
+                Assert.Equal("10001,20001,30001", Shows())
+                Pick(N, "ComboBox1", "转账支票")
+                Enter(N, "ComboBox2")
+                Pick(N, "ComboBox2", "6222001")
+                Click(N, "Button1")
+                Assert.Equal("10001", Shows())
+                Check(N, "CheckBox1", False)
+                Click(N, "Button1")
+                Assert.Equal("10001,10002", Shows())
+                Click(N, "Button2")
+                Click(N, "Button4")
+                Assert.Equal("请选择要删除的行", Last())
+                Tables("支票号码维护_table1").Rows.First(Function(r) CStr(r("支票号码")) = "30001").Checked = True
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click(N, "Button4")
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click(N, "Button5")
+                Assert.Equal("10001,20001", Shows())
+                Click(N, "Button8")
+                Assert.Equal("请点击保存按钮保存", Last())
+                Click(N, "Button6")
+                Assert.Equal(2L, Sql("select count(*) from {支票号码}"))
+                Click(N, "Button8")
+                Assert.False(Forms(N).Opened)
+            End Sub)
+    End Sub
+End Class
+
+' Job 14: the print layouts of 支票_pconf.
+Public Class ChequeLayoutTests
+    <Fact>
+    Public Sub NewLayoutIsAddedFromTheList()
+        Run(Sub()
+                Start(Bank, Layout("302", 0, 0))
+                Ribbon("支票打印格式")
+                Const A = "添加打印参数"
+                Assert.Equal(1, Tables("格式列表_table1").Rows.Count)
+                Click("格式列表", "Button1")
+                Click(A, "Button4")
+                Assert.Equal("请选择开户行和票据类型", Last())
+                Pick(A, "ComboBox1", "转账支票")
+                Type(A, "ComboBox2", "工商银行")
+                Click(A, "Button4")
+                Assert.Equal("当前格式编号已经存在,不能重复添加,请修改!", Last())
+                Pick(A, "ComboBox1", "现金支票")
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click(A, "Button1")
+                Type(A, "长度", "230")
+                Type(A, "宽度", "80")
+                Check(A, "CheckBox3", True)
+                Assert.Equal("请输入各金额位的间隔值一般为4或者5毫米", Last())
+                Type(A, "TextBox1", "4")
+                Check(A, "CheckBox3", False)
+                Check(A, "CheckBox3", True)
+                Click(A, "Button4")
+                Assert.Equal({"工商银行-现金支票", 82.0, 204.0}, {Db("格式名称", "支票_pconf", "内码", "301"), Db("正_年_X", "支票_pconf", "内码", "301"), Db("分位_X", "支票_pconf", "内码", "301")})
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click(A, "Button5")
+                Assert.False(Forms(A).Opened)
+                Assert.Equal("301,302", String.Join(",", Tables("格式列表_table1").Rows.Select(Function(r) CStr(r("内码")))))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LayoutIsEditedOffsetRestoredAndDeleted()
+        Run(Sub()
+                Start(Layout("302", 0, 0))
+                Ribbon("支票打印格式")
+                Const M = "修改打印参数"
+                Click("格式列表", "Button2")
+                Type(M, "TextBox1", "4")
+                Check(M, "CheckBox2", True)
+                Type(M, "分位_Y", "30")
+                Check(M, "CheckBox1", True)
+                Assert.Equal({"168", "30"}, {Shown(M, "千万_X"), Shown(M, "亿位_Y")})
+                Click(M, "Button1")
+                Assert.Equal("0", Shown(M, "亿位_Y"))
+                Click(M, "Button3")
+                Type("整体偏移", "偏移_左", "2")
+                Type("整体偏移", "偏移_上", "3")
+                Click("整体偏移", "Button1")
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click(M, "Button4")
+                Assert.False(Forms(M).Opened)
+                Assert.Equal({168.0, 2.0, 3.0}, {Db("千万_X", "支票_pconf", "内码", "302"), Db("偏移_左", "支票_pconf", "内码", "302"), Db("偏移_上", "支票_pconf", "内码", "302")})
+                ' Restored from the defaults row, then left without saving.
+                Click("格式列表", "Button2")
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click(M, "Button2")
+                Assert.Equal("169", Shown(M, "千万_X"))
+                Type(M, "长度", "")
+                Click(M, "Button4")
+                Assert.Equal("长度不能为空,请检查", Last())
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click(M, "Button5")
+                Assert.Equal(168.0, Db("千万_X", "支票_pconf", "内码", "302"))
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click("格式列表", "Button3")
+                Assert.Equal(0, Tables("格式列表_table1").Rows.Count)
+                Ribbon("保存全部数据")
+                Assert.Equal({"8888"}, DataTables("支票_pconf").DataRows.Select(Function(r) CStr(r("内码"))))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DefaultsRowIsEditedWithAltF12()
+        Run(Sub()
+                Start(Layout("302", 0, 0))
+                Ribbon("支票打印格式")
+                Click("格式列表", "Button2")
+                Key("修改打印参数", SWF.Keys.Alt Or SWF.Keys.F12)
+                Assert.Equal("修改此参数一定要慎重!", Last())
+                Const D = "设置默认参数"
+                Assert.Equal("8888", Tables("支票_pconf").Current("内码"))
+                Type(D, "年_X", "85")
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click(D, "Button2")
+                Assert.False(Forms(D).Opened)
+                Assert.Equal(85.0, Db("正_年_X", "支票_pconf", "内码", "8888"))
+                ' With no defaults row: restore finds nothing, Alt+F12 adds a row.
+                Start(Layout("302", 0, 0), {"delete from [支票_pconf] where 内码 = ?", "8888"})
+                Ribbon("支票打印格式")
+                Click("格式列表", "Button2")
+                Answers.Enqueue(SWF.DialogResult.Yes)
+                Click("修改打印参数", "Button2")
+                Assert.Equal("没有找到默认数据,请确认", Last())
+                Key("修改打印参数", SWF.Keys.Alt Or SWF.Keys.F12)
+                Assert.StartsWith("没有找到默认参数", Last())
+                Assert.True(Tables("支票_pconf").Current.IsNull("内码"))
+            End Sub)
+    End Sub
+End Class
