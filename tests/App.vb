@@ -81,6 +81,30 @@ Public Module App
         Return {"update [系统设置] set 列值 = ? where 列名 = ?", value, name}
     End Function
 
+    ' Rows many tests start from: our account 6222001 at 工行城中支行 of 工商银行 (江苏 南京), 工商银行 as
+    ' 序号 3 of the bank list, customer 甲公司 (account 8888 at 建行城东支行, 浙江 杭州), purpose 货款.
+    Public ReadOnly Account As Object() = {"insert into [开户行] (开户行名, 单位名称, 银行账号, 所属行, 省份, 城市) values (?,?,?,?,?,?)", "工行城中支行", "本公司", "6222001", "工商银行", "江苏", "南京"}
+    Public ReadOnly Icbc As Object() = {"insert into [银行列表] (序号, 行名) values (?,?)", 3, "工商银行"}
+    Public ReadOnly Customer As Object() = {"insert into [客户资料] (序号, 单位名称, 开户行名称, 银行账号, 省, 市) values (?,?,?,?,?,?)", 1, "甲公司", "建行城东支行", "8888", "浙江", "杭州"}
+    Public ReadOnly Purpose As Object() = {"insert into [用途] (用途) values (?)", "货款"}
+
+    ' Those four rows, then more.
+    Public Function Basics(ParamArray more As Object()()) As Object()()
+        Return {Account, Icbc, Customer, Purpose}.Concat(more).ToArray()
+    End Function
+
+    ' A layout: the row of 内码 source of a layout table copied as 内码 code, with columns set (name, value, ...).
+    Public Function LayoutRow(table As String, source As String, code As String, ParamArray sets As Object()) As Object()
+        Dim pairs = Enumerable.Range(0, sets.Length \ 2)
+        Return New Object() {"create temp table c as select * from [" & table & "] where 内码 = ?; update c set _Identify = null, 内码 = ?" & String.Concat(pairs.Select(Function(i) ", " & sets(2 * i) & " = ?")) &
+                             "; insert into [" & table & "] select * from c; drop table c", source, code}.Concat(pairs.Select(Function(i) sets(2 * i + 1))).ToArray()
+    End Function
+
+    ' The 编号 of today's slip n of a kind (z, d, j).
+    Public Function Numbered(kind As String, n As Integer) As String
+        Return kind & Date.Today.ToString("yyMMdd") & "-" & n.ToString("00")
+    End Function
+
     Private Function Root() As String
         Dim d = AppDomain.CurrentDomain.BaseDirectory
         Do Until IO.File.Exists(IO.Path.Combine(d, "Project", "project.xml"))
@@ -104,6 +128,16 @@ Public Module App
         For i = 1 To 5
             SWF.Application.DoEvents()
         Next
+    End Sub
+
+    ' The last message box's text ("" before any).
+    Public Function Last() As String
+        Return If(Messages.Count = 0, "", Messages(Messages.Count - 1))
+    End Function
+
+    ' The next message box is answered Yes.
+    Public Sub Yes()
+        Answers.Enqueue(SWF.DialogResult.Yes)
     End Sub
 
     ' Answers the message box, input box or file dialog in front.
@@ -181,6 +215,17 @@ Public Module App
         Leave(Ctl(form, name))
     End Sub
 
+    ' Focus enters a combo box, then an item of its list is picked.
+    Public Sub Choose(form As String, name As String, item As String)
+        Enter(form, name)
+        Pick(form, name, item)
+    End Sub
+
+    ' The items a combo box offers ("a|b").
+    Public Function Offered(form As String, name As String) As String
+        Return CType(Ctl(form, name), Object).ComboList
+    End Function
+
     Public Sub Check(form As String, name As String, value As Boolean)
         CType(Ctl(form, name), Object).Checked = value
         Pump()
@@ -208,12 +253,48 @@ Public Module App
         Return Ctl(form, name).Base.Text
     End Function
 
+    ' What the named boxes of a form show, joined with "|".
+    Public Function Shows(form As String, ParamArray names() As String) As String
+        Return String.Join("|", names.Select(Function(n) Shown(form, n)))
+    End Function
+
+    ' What the digit boxes of an amount show, from the top place the form has (亿 or 千万) to 分; the boxes
+    ' are named 亿 … 元 … 分 or 金额_亿 … 金额_个 … 金额_分.
+    Public Function Digits(form As String) As String
+        Dim has = Forms(form).Controls.Select(Function(c) c.Name).ToList()
+        Return Shows(form, {"亿", "千万", "百万", "十万", "万", "千", "百", "十", "元", "个", "角", "分"}.SelectMany(Function(p) {p, "金额_" & p}).Where(AddressOf has.Contains).ToArray())
+    End Function
+
+    ' A column of the rows a table shows, joined with ",".
+    Public Function Listed(table As String, col As String) As String
+        Return String.Join(",", Tables(table).Rows.Select(Function(r) CStr(r(col))))
+    End Function
+
+    ' Dark pixels of the last printed page (10 a millimetre) in a box at x, y, w wide, h high (millimetres): those
+    ' whose red part is below the bound (200 counts the gray watermark too, 128 black only).
+    Public Function Ink(x As Double, y As Double, Optional w As Double = 4, Optional h As Double = 4, Optional below As Integer = 200) As Integer
+        Dim n = 0
+        Using page As New Drawing.Bitmap(Foxtable.PrintDoc.LastFile)
+            For i = CInt(x * 10) To CInt((x + w) * 10) - 1
+                For j = CInt(y * 10) To CInt((y + h) * 10) - 1
+                    If page.GetPixel(i, j).R < below Then n += 1
+                Next
+            Next
+        End Using
+        Return n
+    End Function
+
     Public Function Sql(text As String, ParamArray values() As Object) As Object
         Dim cmd As New SQLCommand With {.ConnectionName = "data", .CommandText = text}
         For Each v In values
             cmd.Parameters.Add("?", v)
         Next
         Return If(text.TrimStart().StartsWith("select", StringComparison.OrdinalIgnoreCase), cmd.ExecuteScalar(), cmd.ExecuteNonQuery())
+    End Function
+
+    ' Columns of the row of a table where key = value, as saved.
+    Public Function Db(table As String, key As String, value As Object, ParamArray cols() As String) As Object()
+        Return cols.Select(Function(c) Sql("select " & c & " from {" & table & "} where " & key & " = ?", value)).ToArray()
     End Function
 
     Public Function Status(i As Integer) As String

@@ -8,13 +8,6 @@ Friend Module Cheques
     Friend Const Fmt = "格式列表", AddF = "添加打印参数", ModF = "修改打印参数", DefF = "设置默认参数", Pconf = "支票_pconf"
     Friend Const Transfer = "转账支票", Cash = "现金支票"
     Friend Const Watermark = "软件未注册前,开票金额超过5000,背景将出现水印,请慎重打印以免浪费票据"
-    ' Account 6222001 (工行城中支行) of 工商银行 (序号 3), customer 甲公司, purpose 货款, then more rows.
-    Friend Function Seeds(ParamArray more As Object()()) As Object()()
-        Return {New Object() {"insert into [开户行] (开户行名, 单位名称, 银行账号, 所属行) values (?,?,?,?)", "工行城中支行", "本公司", "6222001", "工商银行"},
-                New Object() {"insert into [银行列表] (序号, 行名) values (?,?)", 3, "工商银行"}, New Object() {"insert into [客户资料] (单位名称) values (?)", "甲公司"},
-                New Object() {"insert into [用途] (用途) values (?)", "货款"}}.Concat(more).ToArray()
-    End Function
-
     Friend Function Number(no As String, kind As String, used As Boolean, Optional account As String = "6222001") As Object()
         Return {"insert into [支票号码] (开户行账号, 支票号码, 支票类型, 使用否, 添加时间) values (?,?,?,?,?)", account, no, kind, used, Date.Today}
     End Function
@@ -27,21 +20,8 @@ Friend Module Cheques
 
     ' A layout of a 内码: the default row's positions moved by the offsets.
     Friend Function Layout(code As String, left As Double, top As Double) As Object()
-        Return {"create temp table d as select * from [支票_pconf] where 内码 = '8888'; update d set _Identify = null, 内码 = ?, 格式名称 = ?, 偏移_左 = ?, 偏移_上 = ?; insert into [支票_pconf] select * from d", code, "工商银行-转账支票", left, top}
+        Return LayoutRow(Pconf, "8888", code, "格式名称", "工商银行-转账支票", "偏移_左", left, "偏移_上", top)
     End Function
-
-    Friend Function Last() As String
-        Return Messages(Messages.Count - 1)
-    End Function
-
-    Friend Sub Yes()
-        Answers.Enqueue(SWF.DialogResult.Yes)
-    End Sub
-
-    Friend Sub Choose(form As String, box As String, item As String)
-        Enter(form, box)
-        Pick(form, box, item)
-    End Sub
 
     ' The stub payee typed into the input box of 修改存根收款人.
     Friend Sub Stub(payee As String)
@@ -53,22 +33,9 @@ Friend Module Cheques
         Return Sql("select 使用否 from {支票号码} where 支票号码 = ?", no)
     End Function
 
-    Friend Function Db(table As String, key As String, value As Object, ParamArray cols() As String) As Object()
-        Return cols.Select(Function(c) Sql("select " & c & " from {" & table & "} where " & key & " = ?", value)).ToArray()
-    End Function
-
     Friend Sub Tick(table As String, col As String, value As String)
         Tables(table).Rows.First(Function(r) CStr(r(col)) = value).Checked = True
     End Sub
-
-    Friend Function Shows(table As String, Optional col As String = "收款人") As String
-        Return String.Join(",", Tables(table).Rows.Select(Function(r) CStr(r(col))))
-    End Function
-
-    ' The digits shown by the boxes 亿 … 分 of a form.
-    Friend Function Digits(form As String) As String
-        Return String.Concat({"亿", "千万", "百万", "十万", "万", "千", "百", "十", "元", "角", "分"}.Select(Function(n) Shown(form, n)))
-    End Function
 
     ' The list on every cheque, with cheque n current.
     Friend Sub OpenInList(n As Integer)
@@ -83,19 +50,19 @@ End Module
 Public Class ChequeEntryTests
     <Fact> Public Sub NewChequeIsFilledFromItsAccountAndSaved()
         Run(Sub()
-            Start(Seeds(Number("10001", Transfer, False), Number("10002", Cash, False), Number("10003", Transfer, True)))
+            Start(Basics(Number("10001", Transfer, False), Number("10002", Cash, False), Number("10003", Transfer, True)))
             Ribbon("新增支票")
             Dim r = Tables("支票").Current
-            Assert.Equal({Date.Today, "z" & Date.Today.ToString("yyMMdd") & "-01"}, {r("开票日期"), r("编号")})
+            Assert.Equal({Date.Today, Numbered("z", 1)}, {r("开票日期"), r("编号")})
             Choose(Entry, "ComboBox1", "工行城中支行")
             Assert.Equal({"工行城中支行", "工商银行", "工商银行"}, {r("付款行"), r("所属行"), Shown(Entry, "Label11")})
             Pick(Entry, "ComboBox4", Transfer)
             Enter(Entry, "ComboBox5")
-            Assert.Equal("10001", CType(Ctl(Entry, "ComboBox5"), Object).ComboList)
+            Assert.Equal("10001", Offered(Entry, "ComboBox5"))
             Pick(Entry, "ComboBox5", "10001")
             Choose(Entry, "ComboBox3", "甲公司")
             Type(Entry, "TextBox3", "1234567.89")
-            Assert.Equal({"壹佰贰拾叁万肆仟伍佰陆拾柒元捌角玖分", "￥123456789"}, {Shown(Entry, "TextBox7"), Digits(Entry)})
+            Assert.Equal({"壹佰贰拾叁万肆仟伍佰陆拾柒元捌角玖分", "|￥|1|2|3|4|5|6|7|8|9"}, {Shown(Entry, "TextBox7"), Digits(Entry)})
             Choose(Entry, "ComboBox2", "货款")
             Stub("财务部")
             Assert.Equal("财务部", Shown(Entry, "Label3"))
@@ -107,7 +74,7 @@ Public Class ChequeEntryTests
 
     <Fact> Public Sub SaveStopsAtTheFirstEmptyField()
         Run(Sub()
-            Start(Seeds(Number("10001", Cash, False)))
+            Start(Basics(Number("10001", Cash, False)))
             Ribbon("新增支票")
             ' Each empty field stops the save with its message, the blanked stub payee too.
             For Each s In {("请选择支票类别,请输入", "ComboBox4", Cash), ("收款单位不能为空,请输入", "ComboBox3", "甲公司"), ("请选择付款行名称", "ComboBox1", "工行城中支行"),
@@ -128,7 +95,7 @@ Public Class ChequeEntryTests
 
     <Fact> Public Sub NumberPayeeAmountAndLeavingAreChecked()
         Run(Sub()
-            Start(Seeds(Number("10001", Transfer, False)))
+            Start(Basics(Number("10001", Transfer, False)))
             Ribbon("新增支票")
             Dim r = Tables("支票").Current
             Enter(Entry, "ComboBox5")
@@ -168,29 +135,22 @@ End Class
 
 ' Job 11: the print view and the printed page.
 Public Class ChequePrintTests
-    ' Dark dots of a printed page in a box given in millimetres.
-    Private Shared Function Ink(file As String, x0 As Integer, y0 As Integer, x1 As Integer, y1 As Integer) As Integer
-        Using page As New Bitmap(file)
-            Return Enumerable.Range(x0 * 5, (x1 - x0) * 5).Sum(Function(x) Enumerable.Range(y0 * 5, (y1 - y0) * 5).Count(Function(y) page.GetPixel(2 * x, 2 * y).GetBrightness() < 0.5))
-        End Using
-    End Function
-
     <Fact> Public Sub SavedChequePrintsFromItsLayoutRow()
         Run(Sub()
-            Start(Seeds(Setting("默认打印机", "票据打印机"), Layout("302", 5, 40), Cheque(1, 0, "甲公司", 1234567.89), {"update [支票] set 开票日期 = ?", New Date(2026, 10, 20)}))
+            Start(Basics(Setting("默认打印机", "票据打印机"), Layout("302", 5, 40), Cheque(1, 0, "甲公司", 1234567.89), {"update [支票] set 开票日期 = ?", New Date(2026, 10, 20)}))
             OpenInList(1)
             Click(Lst, "Button5")
             Click(Edit, "Button2")
-            Assert.Equal({"贰零贰陆", "零壹拾", "零贰拾", "2026", "10", "20"}, {"年", "月", "日", "年副", "月副", "日副"}.Select(Function(n) Shown(View, n)))
-            Assert.Equal({"壹佰贰拾叁万肆仟伍佰陆拾柒元捌角玖分", "￥123456789"}, {Shown(View, "金额大写"), Digits(View)})
+            Assert.Equal("贰零贰陆|零壹拾|零贰拾|2026|10|20", Shows(View, "年", "月", "日", "年副", "月副", "日副"))
+            Assert.Equal({"壹佰贰拾叁万肆仟伍佰陆拾柒元捌角玖分", "|￥|1|2|3|4|5|6|7|8|9"}, {Shown(View, "金额大写"), Digits(View)})
             Click(View, "Button1")
             Dim page = Foxtable.PrintDoc.LastFile
             Using b As New Bitmap(page)
                 Assert.Equal({2300, 800}, {b.Width, b.Height})
             End Using
             ' The digits (X 164 to 214, Y 26 in the default row) moved 5 right, 40 down.
-            Assert.True(Ink(page, 170, 67, 225, 71) > 20)
-            Assert.Equal(0, Ink(page, 160, 25, 230, 31))
+            Assert.True(Ink(170, 67, 55, 4, 128) > 80)
+            Assert.Equal(0, Ink(160, 25, 70, 6, 128))
             Assert.Equal({Watermark}, Messages)
             Click(View, "Button2")
             Assert.NotEqual(page, Foxtable.PrintDoc.LastFile)
@@ -199,8 +159,8 @@ Public Class ChequePrintTests
 
     <Fact> Public Sub PrintingRefusesOrWarns()
         Run(Sub()
-            Start(Seeds(Layout("302", 0, 0), Cheque(1, 0, "甲公司", 5000),
-                  Cheque(2, 0, "乙公司", 5000.5), Cheque(3, 0, "丙公司", 10, "999")))
+            Start(Basics(Layout("302", 0, 0), Cheque(1, 0, "甲公司", 5000),
+                    Cheque(2, 0, "乙公司", 5000.5), Cheque(3, 0, "丙公司", 10, "999")))
             ' No default printer: the settings open, the page is drawn; 5000 has no watermark.
             OpenInList(1)
             Click(Lst, "Button5")
@@ -232,31 +192,31 @@ End Class
 ' Job 12: the list, editing, voiding and deleting; the query and its export.
 Public Class ChequeListTests
     Private Shared Function ListSeeds(ParamArray more As Object()()) As Object()()
-        Return Seeds(Cheque(1, 10, "甲", 100.5), Cheque(2, 100, "乙", 2000), Cheque(3, 5, "丙", 150, voided:=True), Cheque(4, 300, "丁", 120),
-                     Cheque(5, 3, "戊", 90), New Object() {"update [支票] set 付款行 = ? where 收款人 = ?", "建行东区支行", "戊"}).Concat(more).ToArray()
+        Return Basics(Cheque(1, 10, "甲", 100.5), Cheque(2, 100, "乙", 2000), Cheque(3, 5, "丙", 150, voided:=True), Cheque(4, 300, "丁", 120),
+                      Cheque(5, 3, "戊", 90), New Object() {"update [支票] set 付款行 = ? where 收款人 = ?", "建行东区支行", "戊"}).Concat(more).ToArray()
     End Function
 
     <Fact> Public Sub ListIsFilteredCountedSortedAndVoided()
         Run(Sub()
             Start(ListSeeds())
             Ribbon(Lst)
-            Assert.Equal("戊,甲", Shows(Grid))
+            Assert.Equal("戊,甲", Listed(Grid, "收款人"))
             Assert.Equal({"总开具数:5张", "作废张数:1张", "近一个月开票:3张", "客户数量:1个"}, Shown(Lst, "Label4").Split({" "c}, StringSplitOptions.RemoveEmptyEntries))
             For Each c In {("RadioButton1", "戊,乙,甲"), ("RadioButton2", "戊,甲"), ("RadioButton3", "戊,丁,乙,甲")}
                 Check(Lst, c.Item1, True)
-                Assert.Equal(c.Item2, Shows(Grid))
+                Assert.Equal(c.Item2, Listed(Grid, "收款人"))
             Next
             Click(Lst, "Button2")
-            Assert.Equal("丁,乙,甲,戊", Shows(Grid))
+            Assert.Equal("丁,乙,甲,戊", Listed(Grid, "收款人"))
             Choose(Lst, "ComboBox1", "工行城中支行")
-            Assert.Equal("丁,乙,甲", Shows(Grid))
+            Assert.Equal("丁,乙,甲", Listed(Grid, "收款人"))
             Check(Lst, "RadioButton1", True)
             Click(Lst, "Button1")
-            Assert.Equal({"", "乙,甲,戊"}, {Shown(Lst, "ComboBox1"), Shows(Grid)})
+            Assert.Equal({"", "乙,甲,戊"}, {Shown(Lst, "ComboBox1"), Listed(Grid, "收款人")})
             ' Voided cheques are listed when the setting says so; checked ones are voided or restored.
             Start(ListSeeds(Setting("显示作废单据", "是")))
             Ribbon(Lst)
-            Assert.Equal("戊,丙,甲", Shows(Grid))
+            Assert.Equal("戊,丙,甲", Listed(Grid, "收款人"))
             Dim rows = Tables(Grid).Rows
             Click(Lst, "Button7")
             Assert.Equal("请选择要作废的票据行", Last())
@@ -278,8 +238,8 @@ Public Class ChequeListTests
 
     <Fact> Public Sub EditedChequeIsSavedAndDeletedWithItsNumber()
         Run(Sub()
-            Start(Seeds(Number("10001", Transfer, True), Number("10002", Transfer, False), Number("10003", Transfer, True),
-                  Cheque(1, 0, "甲公司", 100, number:="10001"), Cheque(2, 0, "甲公司", 300, number:="10003")))
+            Start(Basics(Number("10001", Transfer, True), Number("10002", Transfer, False), Number("10003", Transfer, True),
+                    Cheque(1, 0, "甲公司", 100, number:="10001"), Cheque(2, 0, "甲公司", 300, number:="10003")))
             OpenInList(1)
             Click(Lst, "Button5")
             Click(Edit, "TextBox7")
@@ -306,8 +266,8 @@ Public Class ChequeListTests
 
     <Fact> Public Sub QueryByConditionsIsExported()
         Run(Sub()
-            Dim folder = Start(Seeds(Cheque(1, 10, "甲公司", 100.5), Cheque(2, 5, "乙公司", 2000),
-                               Cheque(3, 3, "甲公司", 150, voided:=True), Cheque(4, 60, "甲公司", 120)))
+            Dim folder = Start(Basics(Cheque(1, 10, "甲公司", 100.5), Cheque(2, 5, "乙公司", 2000),
+                                 Cheque(3, 3, "甲公司", 150, voided:=True), Cheque(4, 60, "甲公司", 120)))
             Ribbon("支票查询")
             Click(Qry, "Button3")
             Assert.Equal("请查询出结果后再执行导出操作!", Last())
@@ -335,13 +295,13 @@ End Class
 
 ' Job 13: the cheque-number stock.
 Public Class ChequeNumberTests
-    Private Shared Function Shows() As String
+    Private Shared Function Numbers() As String
         Return String.Join(",", Tables("支票号码维护_table1").Rows.Select(Function(r) CStr(r("支票号码"))).OrderBy(Function(s) s))
     End Function
 
     <Fact> Public Sub StockIsAddedShownSearchedDeletedAndCleared()
         Run(Sub()
-            Start(Seeds(Number("10001", Transfer, False), Number("10002", Transfer, True), Number("30001", Transfer, False, "7000")))
+            Start(Basics(Number("10001", Transfer, False), Number("10002", Transfer, True), Number("30001", Transfer, False, "7000")))
             Ribbon(Stock)
             Assert.Equal("统计信息:总共:3张,其中未使用: 2 张;已使用: 1 张", Shown(Stock, "Label6"))
             Click(Stock, "Button3")
@@ -357,11 +317,11 @@ Public Class ChequeNumberTests
             Click(Stock, "Button6")
             Assert.Equal(5L, Sql("select count(*) from {支票号码} where 所属行 = ? and 支票类型 = ? and 使用否 = 0", "工商银行", Cash))
             Check(Stock, "CheckBox1", True)
-            Assert.Equal("0098,0099,0100,0101,0102,10001,30001", Shows())
+            Assert.Equal("0098,0099,0100,0101,0102,10001,30001", Numbers())
             Pick(Stock, "ComboBox1", Transfer)
             Choose(Stock, "ComboBox2", "6222001")
             Click(Stock, "Button1")
-            Assert.Equal("10001", Shows())
+            Assert.Equal("10001", Numbers())
             Click(Stock, "Button2")
             Click(Stock, "Button4")
             Assert.Equal("请选择要删除的行", Last())
@@ -370,7 +330,7 @@ Public Class ChequeNumberTests
             Click(Stock, "Button4")
             Yes()
             Click(Stock, "Button5")
-            Assert.Equal("0098,0099,0100,0101,0102,10001", Shows())
+            Assert.Equal("0098,0099,0100,0101,0102,10001", Numbers())
             Click(Stock, "Button8")
             Assert.Equal("请点击保存按钮保存", Last())
             Click(Stock, "Button6")
@@ -383,9 +343,9 @@ End Class
 Public Class ChequeLayoutTests
     <Fact> Public Sub NewLayoutIsAddedFromTheList()
         Run(Sub()
-            Start(Seeds(Layout("302", 0, 0)))
+            Start(Basics(Layout("302", 0, 0)))
             Ribbon("支票打印格式")
-            Assert.Equal("302", Shows("格式列表_table1", "内码"))
+            Assert.Equal("302", Listed("格式列表_table1", "内码"))
             Click(Fmt, "Button1")
             Click(AddF, "Button4")
             Assert.Equal("请选择开户行和票据类型", Last())
@@ -403,7 +363,7 @@ Public Class ChequeLayoutTests
             Yes()
             Click(AddF, "Button5")
             Assert.False(Forms(AddF).Opened)
-            Assert.Equal("301,302", Shows("格式列表_table1", "内码"))
+            Assert.Equal("301,302", Listed("格式列表_table1", "内码"))
         End Sub)
     End Sub
 
@@ -447,7 +407,7 @@ Public Class ChequeLayoutTests
             Assert.Equal({168.0}, Db(Pconf, "内码", "302", "千万_X"))
             Yes()
             Click(Fmt, "Button3")
-            Assert.Equal("", Shows("格式列表_table1", "内码"))
+            Assert.Equal("", Listed("格式列表_table1", "内码"))
             Ribbon("保存全部数据")
             Assert.Equal("8888", String.Join(",", DataTables(Pconf).DataRows.Select(Function(r) r("内码"))))
             ' With no defaults row: restore finds nothing, Alt+F12 adds a row.

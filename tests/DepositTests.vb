@@ -2,14 +2,12 @@
 Imports SWF = System.Windows.Forms
 
 Public MustInherit Class DepositSteps
+    Protected Const Pconf = "进账_pconf"
+
     ' Two own accounts (only 工商银行 is in 银行列表, as 序号 3), a customer, a printer.
     Protected Shared Function Base(ParamArray more As Object()()) As Object()()
-        Dim ins = "insert into [开户行] (开户行名, 单位名称, 银行账号, 所属行) values (?,?,?,?)"
-        Return {New Object() {ins, "工行城中支行", "本公司", "6222001", "工商银行"},
-                New Object() {ins, "农行东门支行", "本公司", "6228009", "农业银行"},
-                New Object() {"insert into [银行列表] (序号, 行名) values (?,?)", 3, "工商银行"},
-                New Object() {"insert into [客户资料] (序号, 单位名称, 开户行名称, 银行账号) values (?,?,?,?)", 1, "甲公司", "建行城东支行", "8888"},
-                Setting("默认打印机", "P1")}.Concat(more).ToArray()
+        Return {Account, New Object() {"insert into [开户行] (开户行名, 单位名称, 银行账号, 所属行) values (?,?,?,?)", "农行东门支行", "本公司", "6228009", "农业银行"},
+                Icbc, Customer, Setting("默认打印机", "P1")}.Concat(more).ToArray()
     End Function
 
     ' A saved slip dated some days ago, paid into the account of the bank.
@@ -21,58 +19,15 @@ Public MustInherit Class DepositSteps
 
     ' A layout for 内码 code with the positions of the default 88.
     Protected Shared Function Layout(code As String) As Object()
-        Return {"create temp table x as select * from [进账_pconf] where 内码 = ?; update x set _Identify = null, 内码 = ?; insert into [进账_pconf] select * from x", "88", code}
+        Return LayoutRow(Pconf, "88", code)
     End Function
-
-    Protected Shared Sub Yes()
-        Answers.Enqueue(SWF.DialogResult.Yes)
-    End Sub
 
     Protected Shared Function Said() As String
         Return String.Join(" | ", Messages)
     End Function
 
-    ' What the boxes show, joined by "|".
-    Protected Shared Function Shows(form As String, ParamArray names() As String) As String
-        Return String.Join("|", names.Select(Function(n) Shown(form, n)))
-    End Function
-
-    Protected Shared Function Digits(form As String) As String
-        Return Shows(form, {"亿", "千万", "百万", "十万", "万", "千", "百", "十", "个", "角", "分"}.Select(Function(p) "金额_" & p).ToArray())
-    End Function
-
     Protected Shared Function Vals(r As Row, ParamArray cols() As String) As String
         Return String.Join("|", cols.Select(Function(c) CStr(r(c))))
-    End Function
-
-    Protected Shared Function Today(Optional n As String = "01") As String
-        Return "j" & Format(Date.Today, "yyMMdd") & "-" & n
-    End Function
-
-    ' A click on a control that is no button (the text box that shows the amount in words).
-    Protected Shared Sub ClickOn(form As String, name As String)
-        GetType(SWF.Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Ctl(form, name).Base, {EventArgs.Empty})
-        Pump()
-    End Sub
-
-    ' A double click on a row of a grid.
-    Protected Shared Sub DoubleClickRow(form As String, grid As String, row As Integer)
-        CType(Ctl(form, grid), Object).Table.Position = row
-        GetType(SWF.DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Ctl(form, grid).Base, {New SWF.DataGridViewCellEventArgs(0, row)})
-        Pump()
-    End Sub
-
-    ' Dark pixels of the last printed page in a box given in millimetres (10 pixels a millimetre).
-    Protected Shared Function Ink(x As Double, y As Double, w As Double, h As Double) As Integer
-        Dim n = 0
-        Using b As New Drawing.Bitmap(Foxtable.PrintDoc.LastFile)
-            For px = CInt(x * 10) To CInt((x + w) * 10) - 1
-                For py = CInt(y * 10) To CInt((y + h) * 10) - 1
-                    If b.GetPixel(px, py).R < 200 Then n += 1
-                Next
-            Next
-        End Using
-        Return n
     End Function
 End Class
 
@@ -87,16 +42,16 @@ Public Class DepositEntryTests
             Start(Base())
             Ribbon("新增进账单")
             Dim r = Tables("进账单").Current
-            Assert.Equal(Today(), r("编号"))
+            Assert.Equal(Numbered("j", 1), r("编号"))
             Assert.Equal(Date.Today.Year & "|" & Format(Date.Today.Day, "00"), Shows(F, "年", "日"))
             Enter(F, "出票人全称")
-            Assert.Equal("甲公司", CType(Ctl(F, "出票人全称"), Object).ComboList)
+            Assert.Equal("甲公司", Offered(F, "出票人全称"))
             Pick(F, "出票人全称", "甲公司")
             Assert.Equal("8888|建行城东支行", Shows(F, "出票人账号", "出票人行名"))
             Type(F, "收款人账号", "6222001")
             Assert.Equal("本公司|工行城中支行", Shows(F, "收款人全称", "收款人行名"))
             Assert.False(Ctl(F, "金额").Visible)
-            ClickOn(F, "TextBox7")
+            Click(F, "TextBox7")
             Type(F, "金额", "12345.67")
             Assert.Equal("壹万贰仟叁佰肆拾伍元陆角柒分|￥12345.67", Shows(F, "TextBox7", "小写金额"))
             Assert.Equal("|||￥|1|2|3|4|5|6|7", Digits(F))
@@ -105,9 +60,9 @@ Public Class DepositEntryTests
             Next
             Click(F, "Button2")
             Assert.Equal("当前单据保存成功", Said())
-            Assert.Equal("3", Sql("select 内码 from {进账单} where 编号 = ? and 金额 = ? and 票据号码 = ?", Today(), 12345.67, "2"))
+            Assert.Equal("3", Sql("select 内码 from {进账单} where 编号 = ? and 金额 = ? and 票据号码 = ?", Numbered("j", 1), 12345.67, "2"))
             Click(F, "Button1")
-            Assert.Equal(Today("02"), Tables("进账单").Current("编号"))
+            Assert.Equal(Numbered("j", 2), Tables("进账单").Current("编号"))
         End Sub)
     End Sub
 
@@ -189,9 +144,9 @@ Public Class DepositPrintTests
             Assert.Equal("软件未注册前,开票金额超过5000,背景将出现水印,请慎重打印以免浪费票据", Said())
             ' Layout 88: year at 95,12; drawer at 30,22; payee at 135,22; digits from 亿 at 163 every 5 mm on 48.
             Assert.True(Ink(95, 12, 8, 4) > 0 AndAlso Ink(30, 22, 10, 4) > 0 AndAlso Ink(135, 22, 10, 4) > 0)
-            Assert.Equal(0, Ink(163, 48, 14, 4))
+            Assert.Equal(0, Ink(163, 48, 14))
             For x = 178 To 213 Step 5
-                Assert.True(Ink(x, 48, 4, 4) > 0, "digit at " & x)
+                Assert.True(Ink(x, 48) > 0, "digit at " & x)
             Next
             Assert.True(Ink(105, 38, 20, 8) > 0, "watermark")
             Click(P, "Button2")
@@ -211,14 +166,14 @@ Public Class DepositPrintTests
             Assert.Equal("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", Said())
             Assert.True(Forms("系统设置").Opened)
             Assert.Equal(0, Ink(105, 38, 20, 8))
-            Assert.True(Ink(208, 48, 4, 4) > 0)
+            Assert.True(Ink(208, 48) > 0)
             Dim page = Foxtable.PrintDoc.LastFile
             Messages.Clear()
             Tables(L & "_table1").Position = 1
             Click(L, "Button7")
             Assert.Equal("当前单据未定义打印格式,请到格式定义处添加本行票据打印格式!", Said())
             Assert.Equal(page, Foxtable.PrintDoc.LastFile)
-            DoubleClickRow(L, "Table1", 0)
+            DoubleClick(L, "Table1", 0)
             Assert.Equal("5", Shown("进账单打印", "金额_千"))
         End Sub)
     End Sub
@@ -243,8 +198,7 @@ Public Class DepositListTests
                 counts.Add(t.Rows.Count)
             Next
             Assert.Equal({1, 3, 4, 1, 3, 3}, counts)
-            Enter(L, "ComboBox1")
-            Pick(L, "ComboBox1", "工行城中支行")
+            Choose(L, "ComboBox1", "工行城中支行")
             Assert.Equal({"j1", "j3"}, t.Rows.Select(Function(x) CStr(x("编号"))).OrderBy(Function(s) s))
             Click(L, "RadioButton3")
             Click(L, "Button2")
@@ -277,18 +231,18 @@ Public Class DepositListTests
             Dim r = Tables("进账单").Current
             Assert.Equal("j1|乙公司", r("编号") & "|" & Shown(E, "出票人全称"))
             Click(E, "Button7")
-            DoubleClickRow("客户列表", "Table1", 0)
+            DoubleClick("客户列表", "Table1", 0)
             Assert.False(Forms("客户列表").Opened)
             Assert.Equal("甲公司|8888", Shows(E, "出票人全称", "出票人账号"))
             Click(E, "Button1")
             Click(E, "Button8")
-            DoubleClickRow("开户行列表", "Table1", 0)
+            DoubleClick("开户行列表", "Table1", 0)
             Assert.Equal("工行城中支行", Shown(E, "收款人行名"))
             Click(E, "Button1")
             Assert.Equal("取内码出错,请检查单位开户行信息是否正确! | 当前单据保存成功", Said())
             Assert.Equal("3", Sql("select 内码 from {进账单} where 编号 = ? and 出票人_全称 = ?", "j1", "甲公司"))
             Click(E, "Button4")
-            Assert.Equal("3", Tables("进账_pconf").Current("内码"))
+            Assert.Equal("3", Tables(Pconf).Current("内码"))
             Click("进账格式修改", "Button4")
             Type(E, "票据号码", "Z99")
             Click(E, "Button6")
@@ -315,7 +269,7 @@ Public Class DepositListTests
             Assert.Equal("满足条件的结果有:3笔", Shown(Q, "Label3"))
             Click(Q, "Button2")
             Click(Q, "Button4")
-            DoubleClickRow("开户行列表", "Table1", 0)
+            DoubleClick("开户行列表", "Table1", 0)
             Assert.Equal("6222001", Shown(Q, "TextBox1"))
             Type(Q, "NumericComboBox1", "150")
             Type(Q, "ComboBox4", "甲公司")
@@ -334,10 +288,6 @@ Public Class DepositLayoutTests
     Inherits DepositSteps
     Const L = "进账格式列表", A = "进账格式添加", E = "进账格式修改", D = "进账格式默认"
 
-    Private Shared Function Db(col As String, code As String) As Object
-        Return Sql("select " & col & " from {进账_pconf} where 内码 = ?", code)
-    End Function
-
     <Fact>
     Public Sub AddEditDefaultsAndDeleteALayout()
         Run(Sub()
@@ -353,7 +303,7 @@ Public Class DepositLayoutTests
             Type(A, "宽度", "95")
             Click(A, "Button2")
             Assert.EndsWith("保存成功", Said())
-            Assert.Equal("工商银行-进账单", Db("格式名称", "3"))
+            Assert.Equal({"工商银行-进账单"}, Db(Pconf, "内码", "3", "格式名称"))
             Assert.Equal(1, t.Rows.Count)
             t.Position = 0
             Click(L, "Button2")
@@ -361,12 +311,12 @@ Public Class DepositLayoutTests
             Type(E, "年_X", "99")
             Yes()
             Click(E, "Button3")
-            Assert.Equal(99.0, Db("年_X", "3"))
+            Assert.Equal({99.0}, Db(Pconf, "内码", "3", "年_X"))
             Click(L, "Button2")
             Messages.Clear()
             Key(E, SWF.Keys.Alt Or SWF.Keys.F12)
             Assert.Equal("修改此参数一定要慎重!", Said())
-            Assert.Equal("88", Tables("进账_pconf").Current("内码"))
+            Assert.Equal("88", Tables(Pconf).Current("内码"))
             Type(D, "年_X", "90")
             Yes()
             Click(D, "Button1")
@@ -374,8 +324,8 @@ Public Class DepositLayoutTests
             Type(D, "年_X", "91")
             Yes()
             Click(D, "Button2")
-            Assert.Equal(91.0, Db("年_X", "88"))
-            Assert.Equal(99.0, Db("年_X", "3"))
+            Assert.Equal({91.0}, Db(Pconf, "内码", "88", "年_X"))
+            Assert.Equal({99.0}, Db(Pconf, "内码", "3", "年_X"))
             Click(E, "Button4")
             t.Position = 0
             Yes()
@@ -393,7 +343,7 @@ Public Class DepositLayoutTests
             Ribbon("进账单打印格式")
             Tables(L & "_table1").Position = 0
             Click(L, "Button2")
-            Dim r = Tables("进账_pconf").Current
+            Dim r = Tables(Pconf).Current
             Check(E, "CheckBox2", True)
             Assert.Equal("请输入各金额位的间隔值一般为4或者5毫米", Said())
             Type(E, "TextBox1", "4")
@@ -413,7 +363,7 @@ Public Class DepositLayoutTests
             Assert.Equal("13|13|23", Vals(r, "月_Y", "日_Y", "收款人_全称_Y"))
             ' The same on the defaults form (its gap is TextBox1) and on the add form (TextBox3).
             Key(E, SWF.Keys.Alt Or SWF.Keys.F12)
-            Dim m = Tables("进账_pconf").Current
+            Dim m = Tables(Pconf).Current
             Type(D, "TextBox1", "6")
             Check(D, "CheckBox2", True)
             Type(D, "分位_Y", "40")
@@ -422,10 +372,10 @@ Public Class DepositLayoutTests
             Yes()
             Click(D, "Button4")
             Assert.False(Forms(D).Opened)
-            Assert.Equal(213.0, DataTables("进账_pconf").Find("内码 = '88'")("分位_X"))
+            Assert.Equal(213.0, DataTables(Pconf).Find("内码 = '88'")("分位_X"))
             Click(E, "Button4")
             Click(L, "Button1")
-            Dim n = Tables("进账_pconf").Current
+            Dim n = Tables(Pconf).Current
             Type(A, "亿位_X", "100")
             Type(A, "TextBox3", "5")
             Check(A, "CheckBox2", True)
@@ -465,8 +415,8 @@ Public Class DepositLayoutTests
             Yes()
             Click(E, "Button4")
             Assert.False(Forms(E).Opened)
-            Assert.Equal(95.0, Db("年_X", "3"))
-            Assert.Equal(95.0, DataTables("进账_pconf").Find("内码 = '3'")("年_X"))
+            Assert.Equal({95.0}, Db(Pconf, "内码", "3", "年_X"))
+            Assert.Equal(95.0, DataTables(Pconf).Find("内码 = '3'")("年_X"))
         End Sub)
     End Sub
 End Class

@@ -1,5 +1,4 @@
 ' Jobs 7 to 9: customers, bank accounts, the bank list, purposes and the batch of cheque numbers.
-Imports SWF = System.Windows.Forms
 
 ' Job 7: customers (客户列表, 客户资料, 客户资料修改; part 010_My on 客户列表_table1).
 Public Class CustomerTests
@@ -30,9 +29,9 @@ Public Class CustomerTests
                 Type("客户列表", "TextBox1", "")
                 Click("客户列表", "Button1")
                 Tables("客户列表_table1").Position = 1
-                Answers.Enqueue(SWF.DialogResult.Yes)
+                Yes()
                 Click("客户列表", "Button4")
-                Assert.Equal("确认要删除当前客户资料吗?", Messages.Last())
+                Assert.Equal("确认要删除当前客户资料吗?", Last())
                 Assert.Equal("甲公司", Assert.Single(Tables("客户列表_table1").Rows)("单位名称"))
                 Ribbon("保存全部数据")
                 Assert.Equal(1L, Sql("select count(*) from [客户资料]"))
@@ -56,11 +55,11 @@ Public Class CustomerTests
                 Assert.Equal(0L, Sql("select count(*) from [客户资料]"))
                 Check("客户资料", "CheckBox1", True)
                 Click("客户资料", "Button2")
-                Assert.Equal("保存成功", Messages.Last())
+                Assert.Equal("保存成功", Last())
                 Assert.Equal(1L, Sql("select count(*) from [客户资料]"))
                 Click("客户资料", "Button1")
                 Click("客户资料", "Button2")
-                Assert.Equal("请输入单位全称", Messages.Last())
+                Assert.Equal("请输入单位全称", Last())
                 Assert.Equal(1L, Sql("select count(*) from [客户资料]"))
             End Sub)
     End Sub
@@ -80,17 +79,17 @@ Public Class CustomerTests
                 Assert.Equal({"请点击<保存>或者<删除>按钮!", "当前客户信息未保存确认退出?", "请先<保存>或者<删除>数据后再退出!"}, Messages)
                 Assert.True(Forms("客户资料").Opened)
                 Assert.Equal(2, Tables("客户资料").Rows.Count)
-                Answers.Enqueue(SWF.DialogResult.Yes)
+                Yes()
                 Click("客户资料", "Button5")
                 Assert.False(Forms("客户资料").Opened)
                 Assert.Equal(1, Tables("客户资料").Rows.Count)
                 Click("客户列表", "Button3")
-                Answers.Enqueue(SWF.DialogResult.Yes)
+                Yes()
                 Click("客户资料", "Button3")
                 Click("客户资料", "Button5")
                 Assert.False(Forms("客户资料").Opened)
                 Assert.Equal(1, Tables("客户资料").Rows.Count)
-                Assert.Equal("确认要删除当前客户资料吗?", Messages.Last())
+                Assert.Equal("确认要删除当前客户资料吗?", Last())
 
                 Click("客户列表", "Button2")
                 Assert.Equal("甲公司", Shown("客户资料修改", "TextBox1"))
@@ -98,7 +97,7 @@ Public Class CustomerTests
                 Type("客户资料修改", "TextBox1", "甲公司二")
                 Forms("客户资料修改").BaseForm.Close()
                 Assert.True(Forms("客户资料修改").Opened)
-                Answers.Enqueue(SWF.DialogResult.Yes)
+                Yes()
                 Click("客户资料修改", "Button3")
                 Assert.False(Forms("客户资料修改").Opened)
                 Assert.Equal("甲公司", Tables("客户资料").Current("单位名称"))
@@ -106,10 +105,10 @@ Public Class CustomerTests
                 Click("客户列表", "Button2")
                 Click("客户资料修改", "Button2")
                 Assert.Equal(1, Tables("客户资料").Rows.Count)
-                Answers.Enqueue(SWF.DialogResult.Yes)
+                Yes()
                 Click("客户资料修改", "Button2")
                 Assert.Equal(0, Tables("客户资料").Rows.Count)
-                Assert.Equal("确认要删除当前客户资料吗?", Messages.Last())
+                Assert.Equal("确认要删除当前客户资料吗?", Last())
             End Sub)
     End Sub
 
@@ -124,12 +123,12 @@ Public Class CustomerTests
                 Enter("客户资料", "ComboBox2")
                 Assert.Equal({"请先选择所在的省再选择市!"}, Messages)
                 Enter("客户资料", "ComboBox1")
-                Assert.Contains("|上海市|", "|" & CStr(CType(Ctl("客户资料", "ComboBox1"), Object).ComboList) & "|")
+                Assert.Contains("|上海市|", "|" & Offered("客户资料", "ComboBox1") & "|")
                 Pick("客户资料", "ComboBox1", "上海市")
                 Enter("客户资料", "ComboBox2")
-                Assert.Contains("浦东新区", CStr(CType(Ctl("客户资料", "ComboBox2"), Object).ComboList))
-                Assert.DoesNotContain("东城区", CStr(CType(Ctl("客户资料", "ComboBox2"), Object).ComboList))
-                Answers.Enqueue(SWF.DialogResult.Yes)
+                Assert.Contains("浦东新区", Offered("客户资料", "ComboBox2"))
+                Assert.DoesNotContain("东城区", Offered("客户资料", "ComboBox2"))
+                Yes()
                 Click("客户资料", "Button5")
 
                 Click("客户列表", "Button2")
@@ -173,13 +172,13 @@ End Class
 
 ' Job 8: bank accounts (开户行列表, 开户行; part 003_My on 开户行列表_table1).
 Public Class BankAccountTests
-    Private Shared ReadOnly Account As Object() = {"insert into [开户行] (开户行名, 所属行, 银行账号, 单位名称, 地址, 省份, 城市) values (?, ?, ?, ?, ?, ?, ?)", "工行东城支行", "工行", "6222001", "本公司", "东大街1号", "北京市", "北京"}
+    Private Shared ReadOnly First As Object() = {"insert into [开户行] (开户行名, 所属行, 银行账号, 单位名称, 地址, 省份, 城市) values (?, ?, ?, ?, ?, ?, ?)", "工行东城支行", "工行", "6222001", "本公司", "东大街1号", "北京市", "北京"}
     Private Shared ReadOnly Second As Object() = {"insert into [开户行] (开户行名, 所属行, 银行账号) values (?, ?, ?)", "建行西城支行", "建行", "6227002"}
 
     <Fact>
     Public Sub AddSaveSearchAndDeleteFromTheRibbon()
         Run(Sub()
-                Start(Account)
+                Start(First)
                 Ribbon("开户行")
                 Assert.True(Forms("开户行列表").Opened)
                 Click("开户行列表", "Button2")
@@ -203,9 +202,9 @@ Public Class BankAccountTests
                 Type("开户行列表", "TextBox1", "")
                 Click("开户行列表", "Button1")
                 Tables("开户行列表_table1").Position = 1
-                Answers.Enqueue(SWF.DialogResult.Yes)
+                Yes()
                 Click("开户行列表", "Button3")
-                Assert.Equal("确认要删除当前前银行账户资料吗?", Messages.Last())
+                Assert.Equal("确认要删除当前前银行账户资料吗?", Last())
                 Assert.Equal("工行东城支行", Assert.Single(Tables("开户行列表_table1").Rows)("开户行名"))
                 Ribbon("保存全部数据")
                 Assert.Equal(1L, Sql("select count(*) from [开户行]"))
@@ -217,7 +216,7 @@ Public Class BankAccountTests
     <Fact>
     Public Sub SaveNeedsEveryFieldAndExitAsks()
         Run(Sub()
-                Start(Account)
+                Start(First)
                 Ribbon("开户行")
                 Click("开户行列表", "Button2")
                 Click("开户行", "Button1")
@@ -233,7 +232,7 @@ Public Class BankAccountTests
                 Forms("开户行").BaseForm.Close()
                 Assert.Equal({"不保存退出?", "请先<保存>数据后再退出!"}, Messages.Skip(3))
                 Assert.True(Forms("开户行").Opened)
-                Answers.Enqueue(SWF.DialogResult.Yes)
+                Yes()
                 Click("开户行", "Button2")
                 Assert.False(Forms("开户行").Opened)
                 Assert.Equal(1, Tables("开户行").Rows.Count)
@@ -246,7 +245,7 @@ Public Class BankAccountTests
     <Fact>
     Public Sub DoubleClickPicksTheAccountIntoTheOpenForm()
         Run(Sub()
-                Start(Account, Second)
+                Start(First, Second)
                 Ribbon("开户行")
                 DoubleClick("开户行列表", "Table1", 1)
                 Assert.True(Forms("开户行").Opened)
@@ -295,7 +294,7 @@ Public Class BankListAndPurposeTests
                 Assert.Equal(12L, Sql("select 序号 from [银行列表] where 行名 = ?", "工行"))
 
                 Tables("银行列表").Position = 0
-                Answers.Enqueue(SWF.DialogResult.Yes)
+                Yes()
                 Click("使用行维护", "Button3")
                 Click("使用行维护", "Button4")
                 Assert.Equal({"确认要删此行吗?", "有未保存的数据,请先保存再退出"}, Messages.Skip(4))
@@ -311,7 +310,7 @@ Public Class BankListAndPurposeTests
     <Fact>
     Public Sub PurposeAddSaveDeleteAndTheSlipList()
         Run(Sub()
-                Start({"insert into [用途] (用途) values (?)", "货款"})
+                Start(Purpose)
                 Ribbon("用途维护")
                 Click("用途维护", "Button1")
                 Click("用途维护", "Button2")
@@ -323,7 +322,7 @@ Public Class BankListAndPurposeTests
                 Tables("用途").Position = 0
                 Click("用途维护", "Button3")
                 Assert.Equal(2, Tables("用途").Rows.Count)
-                Answers.Enqueue(SWF.DialogResult.Yes)
+                Yes()
                 Click("用途维护", "Button3")
                 Forms("用途维护").BaseForm.Close()
                 Assert.Equal({"确认要删除用途吗?", "确认要删除用途吗?", "有未保存的数据,请先保存再退出"}, Messages.Skip(4))
@@ -334,7 +333,7 @@ Public Class BankListAndPurposeTests
 
                 Ribbon("新增支票")
                 Enter("票据录入", "ComboBox2")
-                Assert.Equal("差旅费", CType(Ctl("票据录入", "ComboBox2"), Object).ComboList)
+                Assert.Equal("差旅费", Offered("票据录入", "ComboBox2"))
             End Sub)
     End Sub
 
@@ -348,7 +347,7 @@ Public Class BankListAndPurposeTests
                 Assert.True(Forms("批量录入").Opened)
                 Pick("批量录入", "ComboBox3", "工行")
                 Pick("批量录入", "ComboBox1", "6222001")
-                Assert.Equal("6222001", CType(Ctl("批量录入", "ComboBox1"), Object).ComboList)
+                Assert.Equal("6222001", Offered("批量录入", "ComboBox1"))
                 Click("批量录入", "Button1")
                 Pick("批量录入", "ComboBox2", "转账支票")
                 Type("批量录入", "TextBox1", "0098")

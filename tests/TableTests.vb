@@ -1,20 +1,16 @@
 ' The table parts on their tables' events: numbering, look-ups, cheque numbers, list tables.
 Public Class TableTests
-    Private Shared ReadOnly Account As Object() = {"insert into [开户行] (开户行名, 单位名称, 银行账号, 所属行, 省份, 城市) values (?,?,?,?,?,?)", "工行城中支行", "本公司", "6222001", "工商银行", "江苏省", "南京市"}
-    Private Shared ReadOnly Customer As Object() = {"insert into [客户资料] (单位名称, 开户行名称, 银行账号, 省, 市) values (?,?,?,?,?)", "甲公司", "建行新街口支行", "8888", "江苏省", "苏州市"}
-
     <Fact>
     Public Sub NewSlipsAreDatedTodayAndNumberedPerDate()
         Run(Sub()
                 Start()
-                Dim today = Date.Today.ToString("yyMMdd")
                 For Each kind In {("支票", "z"), ("电汇单", "d"), ("进账单", "j"), ("贷记凭证", "d")}
                     Dim t = Tables(kind.Item1)
                     Dim first = t.AddNew()
                     Dim second = t.AddNew()
                     Assert.Equal(Date.Today, CDate(second("开票日期")))
-                    Assert.Equal(kind.Item2 & today & "-01", first("编号"))
-                    Assert.Equal(kind.Item2 & today & "-02", second("编号"))
+                    Assert.Equal(Numbered(kind.Item2, 1), first("编号"))
+                    Assert.Equal(Numbered(kind.Item2, 2), second("编号"))
                     second("开票日期") = New Date(2026, 3, 14)
                     Assert.Equal(kind.Item2 & "260314-01", second("编号"))
                 Next
@@ -35,20 +31,20 @@ Public Class TableTests
                 Dim wire = Tables("电汇单").AddNew()
                 wire("汇款人_账号") = "6222001"
                 wire("收款人_全称") = "甲公司"
-                Assert.Equal({"本公司", "工行城中支行", "江苏省", "南京市"}, {wire("汇款人_全称"), wire("汇款人_行名"), wire("汇款人_省"), wire("汇款人_市")})
-                Assert.Equal({"8888", "建行新街口支行", "苏州市"}, {wire("收款人_账号"), wire("收款人_行名"), wire("收款人_市")})
+                Assert.Equal({"本公司", "工行城中支行", "江苏", "南京"}, {wire("汇款人_全称"), wire("汇款人_行名"), wire("汇款人_省"), wire("汇款人_市")})
+                Assert.Equal({"8888", "建行城东支行", "杭州"}, {wire("收款人_账号"), wire("收款人_行名"), wire("收款人_市")})
 
                 Dim deposit = Tables("进账单").AddNew()
                 deposit("出票人_全称") = "甲公司"
                 deposit("收款人_账号") = "6222001"
-                Assert.Equal({"建行新街口支行", "8888", "工行城中支行", "本公司"}, {deposit("出票人_开户行"), deposit("出票人_账号"), deposit("收款人_开户行"), deposit("收款人_全称")})
+                Assert.Equal({"建行城东支行", "8888", "工行城中支行", "本公司"}, {deposit("出票人_开户行"), deposit("出票人_账号"), deposit("收款人_开户行"), deposit("收款人_全称")})
                 deposit("出票人_全称") = "乙公司"
                 Assert.Equal("8888", deposit("出票人_账号"))
 
                 Dim credit = Tables("贷记凭证").AddNew()
                 credit("收款人全称") = "甲公司"
                 credit("付款人账号") = "6222001"
-                Assert.Equal({"建行新街口支行", "8888", "工行城中支行", "本公司"}, {credit("收款人开户行"), credit("收款人账号"), credit("付款人开户行"), credit("付款人全称")})
+                Assert.Equal({"建行城东支行", "8888", "工行城中支行", "本公司"}, {credit("收款人开户行"), credit("收款人账号"), credit("付款人开户行"), credit("付款人全称")})
             End Sub)
     End Sub
 

@@ -10,12 +10,10 @@ Public MustInherit Class WireBase
     Protected Const EditLayout = "电汇修改格式"
     Protected Const Defaults = "电汇默认参数"
 
-    ' The user's account at 工行城中支行 (bank 工商银行 = 序号 3), one at a bank missing from 银行列表, a customer.
-    Protected Shared Function Banks() As Object()()
-        Return {New Object() {"insert into [开户行] (开户行名, 所属行, 银行账号, 单位名称, 省份, 城市) values (?,?,?,?,?,?), (?,?,?,?,?,?)",
-                    "工行城中支行", "工商银行", "6222001", "本公司", "江苏", "南京", "农行城西支行", "农业银行", "6228001", "本公司", "江苏", "苏州"},
-                New Object() {"insert into [银行列表] (序号, 行名) values (?,?)", 3, "工商银行"},
-                New Object() {"insert into [客户资料] (单位名称, 开户行名称, 银行账号, 省, 市) values (?,?,?,?,?)", "甲公司", "建行城东支行", "8888", "浙江", "杭州"}}
+    ' An account of ours at a bank missing from 银行列表; with ours, 工商银行 (序号 3) and the customer, the banks.
+    Protected Shared ReadOnly West As Object() = {"insert into [开户行] (开户行名, 所属行, 银行账号, 单位名称, 省份, 城市) values (?,?,?,?,?,?)", "农行城西支行", "农业银行", "6228001", "本公司", "江苏", "苏州"}
+    Protected Shared Function Banks(ParamArray more As Object()()) As Object()()
+        Return {Account, West, Icbc, Customer}.Concat(more).ToArray()
     End Function
 
     ' A saved slip of 内码 3 (or another).
@@ -29,30 +27,11 @@ Public MustInherit Class WireBase
         Return {"update [电汇_pconf] set 内码 = ? where 内码 = ?", "3", "88"}
     End Function
 
-    ' Dark pixels of the last printed page in a box at (x, y) mm, 10 pixels a millimetre.
-    Protected Shared Function Ink(x As Double, y As Double, Optional w As Double = 4, Optional h As Double = 4) As Integer
-        Dim n = 0
-        Using bmp As New Bitmap(Foxtable.PrintDoc.LastFile)
-            For i = CInt(x * 10) To CInt((x + w) * 10) - 1
-                For j = CInt(y * 10) To CInt((y + h) * 10) - 1
-                    If bmp.GetPixel(i, j).R < 200 Then n += 1
-                Next
-            Next
-        End Using
-        Return n
-    End Function
-
     Protected Shared Function Said() As String
         Dim s = String.Join(" | ", Messages)
         Messages.Clear()
         Return s
     End Function
-
-    Protected Shared Sub Answer(ParamArray a As DialogResult())
-        For Each x In a
-            Answers.Enqueue(x)
-        Next
-    End Sub
 End Class
 
 ' Job 15: enter and save a wire transfer.
@@ -64,26 +43,24 @@ Public Class WireEntryTests
                 Start(Banks())
                 Ribbon("新增电汇单")
                 Dim r = Tables("电汇单").Current
-                Assert.Equal("d" & Format(Date.Today, "yyMMdd") & "-01", r("编号"))
+                Assert.Equal(Numbered("d", 1), r("编号"))
                 Assert.Equal(Date.Today, r("开票日期"))
-                Enter(Entry, "汇款人行名")
-                Pick(Entry, "汇款人行名", "工行城中支行")
+                Choose(Entry, "汇款人行名", "工行城中支行")
                 Assert.Equal({"6222001", "本公司", "江苏", "南京"}, {r("汇款人_账号"), r("汇款人_全称"), r("汇款人_省"), r("汇款人_市")})
-                Enter(Entry, "收款人全称")
-                Pick(Entry, "收款人全称", "甲公司")
+                Choose(Entry, "收款人全称", "甲公司")
                 Assert.Equal({"8888", "建行城东支行", "浙江", "杭州"}, {r("收款人_账号"), r("收款人_行名"), r("收款人_省"), r("收款人_市")})
                 Assert.False(Ctl(Entry, "金额").Visible)
                 Click(Entry, "TextBox7")
                 Type(Entry, "金额", "1234.56")
                 Assert.Equal("壹仟贰佰叁拾肆元伍角陆分", Shown(Entry, "TextBox7"))
-                Assert.Equal({"￥", "1", "6"}, {Shown(Entry, "万"), Shown(Entry, "千"), Shown(Entry, "分")})
+                Assert.Equal("￥|1|6", Shows(Entry, "万", "千", "分"))
                 Check(Entry, "CheckBox2", False)
                 Check(Entry, "CheckBox1", True)
                 Click(Entry, "Button2")
                 Assert.Equal("当前单据保存成功", Said())
                 Assert.Equal("普通", Sql("select 汇款方式 from {电汇单} where 内码 = ?", "3"))
                 Click(Entry, "Button1")
-                Assert.Equal("d" & Format(Date.Today, "yyMMdd") & "-02", Tables("电汇单").Current("编号"))
+                Assert.Equal(Numbered("d", 2), Tables("电汇单").Current("编号"))
             End Sub)
     End Sub
 
@@ -137,11 +114,12 @@ Public Class WireEntryTests
                 Assert.True(Ctl(Entry, "CheckBox2").Value)
                 Click(Entry, "Button1")
                 Assert.Equal("若想增加单据请先<保存按钮>或者<删除按钮>!", Said())
-                Answer(DialogResult.Yes, DialogResult.OK)
+                Yes()
+                Answers.Enqueue(DialogResult.OK)
                 Click(Entry, "Button10")
                 Assert.Equal("当前单据已经修改过,是否保存当前单据? | 请点击<保存>按钮保存", Said())
                 ' The new slip deleted, the saved 普通 slip is left alone and its box shows.
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(Entry, "Button3")
                 Assert.Equal(1, Tables("电汇单").Rows.Count)
                 Assert.True(Ctl(Entry, "CheckBox1").Value)
@@ -160,11 +138,11 @@ Public Class WirePrintTests
     <Fact>
     Public Sub PrintsTheSlipFromItsLayout()
         Run(Sub()
-                Start(Banks().Concat({Slip("d261201-01", "普通", 5000), Layout3(), Setting("默认打印机", "P1")}).ToArray())
+                Start(Banks(Slip("d261201-01", "普通", 5000), Layout3(), Setting("默认打印机", "P1")))
                 Ribbon("电汇单修改列表")
                 Click(List, "Button6")
                 Click(Edit, "Button3")
-                Assert.Equal({"5", "￥", "伍仟元整", "￥5000"}, {"千", "万", "金额大写", "小写金额"}.Select(Function(c) Shown(View, c)))
+                Assert.Equal("5|￥|伍仟元整|￥5000", Shows(View, "千", "万", "金额大写", "小写金额"))
                 Assert.True(Ctl(View, "CheckBox1").Value)
                 Click(View, "Button1")
                 Assert.Equal("", Said())
@@ -175,7 +153,7 @@ Public Class WirePrintTests
                 Assert.Equal("3", Tables("电汇_pconf").Current("内码"))
                 Check(EditLayout, "CheckBox11", True)
                 Type(EditLayout, "TextBox11", "10")
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(EditLayout, "Button1")
                 Assert.Equal("当前配置参数已经修改,是否保存? | 参数修改成功", Said())
                 Click(View, "Button1")
@@ -198,12 +176,12 @@ Public Class WirePrintTests
                 Ribbon("新增电汇单")
                 Click(Entry, "Button5")
                 Assert.Equal("请保存单据后再执行打印操作", Said())
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(Entry, "Button3")
                 Said()
                 Click(Entry, "Button5")
                 Assert.Equal("当前单据未定义打印格式,请到格式定义处添加本行电汇打印格式!", Said())
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(Entry, "Button3")
                 Said()
                 Click(Entry, "Button5")
@@ -219,7 +197,7 @@ Public Class WireListTests
     <Fact>
     Public Sub ListFiltersCountsSortsAndDeletesCheckedRows()
         Run(Sub()
-                Start(Slip("d261215-01", "普通", 100), Slip("d261015-01", "普通", 200, 60, bank:="农行城西支行"), Slip("d260115-01", "普通", 300, 330), Banks()(0))
+                Start(Slip("d261215-01", "普通", 100), Slip("d261015-01", "普通", 200, 60, bank:="农行城西支行"), Slip("d260115-01", "普通", 300, 330), Account, West)
                 Ribbon("电汇单修改列表")
                 Dim t = Tables("电汇单修改列表_table1")
                 Assert.Equal(1, t.Rows.Count)
@@ -230,8 +208,7 @@ Public Class WireListTests
                 Assert.Equal(2, t.Rows.Count)
                 Check(List, "RadioButton3", True)
                 Assert.Equal(3, t.Rows.Count)
-                Enter(List, "ComboBox1")
-                Pick(List, "ComboBox1", "工行城中支行")
+                Choose(List, "ComboBox1", "工行城中支行")
                 Assert.Equal(2, t.Rows.Count)
                 Click(List, "Button1")
                 Assert.Equal(3, t.Rows.Count)
@@ -247,7 +224,7 @@ Public Class WireListTests
                 Click(List, "Button7")
                 Assert.Equal("您未选择行,请选择后再点击删除按钮", Said())
                 t.Rows(0).Checked = True
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(List, "Button7")
                 Assert.Equal(2, t.Rows.Count)
                 Assert.Null(DataTables("电汇单").Find("编号 = 'd261215-01'"))
@@ -257,7 +234,7 @@ Public Class WireListTests
     <Fact>
     Public Sub EditSaveLeaveAndDeleteASlip()
         Run(Sub()
-                Start(Banks().Concat({Slip("d261201-01", "加急", 100)}).ToArray())
+                Start(Banks(Slip("d261201-01", "加急", 100)))
                 Ribbon("电汇单修改列表")
                 Click(List, "Button6")
                 Assert.True(Ctl(Edit, "CheckBox2").Value)
@@ -274,7 +251,7 @@ Public Class WireListTests
                 Assert.False(Forms(Edit).Opened)
                 Assert.Equal(100000000.0, Tables("电汇单").Current("金额"))
                 Click(List, "Button6")
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(Edit, "Button2")
                 Assert.Equal(0, Tables("电汇单").Rows.Count)
                 Said()
@@ -286,7 +263,7 @@ Public Class WireListTests
     <Fact>
     Public Sub QueryAndExport()
         Run(Sub()
-                Dim p = Start(Slip("d261215-01", "普通", 100), Slip("d261214-01", "普通", 900, 1), Slip("d261015-01", "普通", 200, 60), Banks()(2))
+                Dim p = Start(Slip("d261215-01", "普通", 100), Slip("d261214-01", "普通", 900, 1), Slip("d261015-01", "普通", 200, 60), Customer)
                 Ribbon("电汇单查询")
                 Dim t = Tables("电汇单条件查询_table1")
                 Assert.Equal(0, t.Rows.Count)
@@ -296,8 +273,7 @@ Public Class WireListTests
                 Assert.Equal(2, t.Rows.Count)
                 Click(Query, "Button2")
                 Type(Query, "NumericComboBox1", "150")
-                Enter(Query, "ComboBox4")
-                Pick(Query, "ComboBox4", "甲公司")
+                Choose(Query, "ComboBox4", "甲公司")
                 Click(Query, "Button1")
                 Assert.Equal(2, t.Rows.Count)
                 Assert.Equal("满足条件的结果有:2笔", Shown(Query, "Label3"))
@@ -321,7 +297,7 @@ Public Class WireLayoutTests
                 Click(AddLayout, "Button1")
                 Assert.Equal("请选择所属行名!", Said())
                 Type(AddLayout, "ComboBox2", "工商银行")
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(AddLayout, "Button2")
                 Said()
                 Assert.Equal("40", Shown(AddLayout, "汇款省_Y"))
@@ -331,7 +307,7 @@ Public Class WireLayoutTests
                 Type(AddLayout, "亿位_X", "150")
                 Check(AddLayout, "CheckBox6", False)
                 Check(AddLayout, "CheckBox6", True)
-                Assert.Equal({"154", "190"}, {Shown(AddLayout, "千万_X"), Shown(AddLayout, "分位_X")})
+                Assert.Equal("154|190", Shows(AddLayout, "千万_X", "分位_X"))
                 Type(AddLayout, "分位_Y", "60")
                 Check(AddLayout, "CheckBox1", True)
                 Assert.Equal("60", Shown(AddLayout, "亿位_Y"))
@@ -343,17 +319,17 @@ Public Class WireLayoutTests
                 Assert.Equal("保存成功", Said())
                 Assert.False(Forms(AddLayout).Opened)
                 Assert.Equal("工商银行-电汇单", Tables("电汇格式列表_table1").Rows(0)("格式名称"))
-                Assert.Equal(154.0, Sql("select 千万_X from {电汇_pconf} where 内码 = ?", "3"))
+                Assert.Equal({154.0}, Db("电汇_pconf", "内码", "3", "千万_X"))
                 ' A second layout for the same bank is refused; leaving drops it.
                 Click(Layouts, "Button1")
                 Type(AddLayout, "ComboBox2", "工商银行")
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(AddLayout, "Button2")
                 Type(AddLayout, "长度", "230")
                 Type(AddLayout, "宽度", "100")
                 Click(AddLayout, "Button1")
                 Assert.Contains("当前格式编号已经存在,不能重复添加,请修改!", Said())
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(AddLayout, "Button3")
                 Assert.Equal(3, Tables("电汇_pconf").Rows.Count)
             End Sub)
@@ -366,40 +342,40 @@ Public Class WireLayoutTests
                 Ribbon("电汇单打印格式")
                 Click(Layouts, "Button2")
                 Assert.Equal("3", Tables("电汇_pconf").Current("内码"))
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(EditLayout, "Button2")
-                Assert.Equal({"163", "50"}, {Shown(EditLayout, "亿位_X"), Shown(EditLayout, "汇款省_Y")})
+                Assert.Equal("163|50", Shows(EditLayout, "亿位_X", "汇款省_Y"))
                 Type(EditLayout, "年_Y", "13")
                 Type(EditLayout, "汇款省_Y", "51")
-                Assert.Equal({"13", "13", "51", "51", "51"}, {"月_Y", "日_Y", "汇款市_Y", "汇入省_Y", "汇入市_Y"}.Select(Function(c) Shown(EditLayout, c)))
+                Assert.Equal("13|13|51|51|51", Shows(EditLayout, "月_Y", "日_Y", "汇款市_Y", "汇入省_Y", "汇入市_Y"))
                 Type(EditLayout, "TextBox1", "6")
                 Check(EditLayout, "CheckBox6", True)
                 Type(EditLayout, "分位_Y", "61")
                 Check(EditLayout, "CheckBox5", True)
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(EditLayout, "Button1")
                 Assert.Contains("参数修改成功", Said())
-                Assert.Equal({223.0, 61.0}, {Sql("select 分位_X from {电汇_pconf} where 内码 = ?", "3"), Sql("select 亿位_Y from {电汇_pconf} where 内码 = ?", "3")})
+                Assert.Equal({223.0, 61.0}, Db("电汇_pconf", "内码", "3", "分位_X", "亿位_Y"))
                 ' Alt+F12 leads to the defaults (row 88).
                 Click(Layouts, "Button2")
                 Key(EditLayout, Keys.Alt Or Keys.F12)
                 Assert.Equal("修改此参数一定要慎重!", Said())
                 Assert.Equal("88", Tables("电汇_pconf").Current("内码"))
                 Type(Defaults, "年_X", "151")
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(Defaults, "Button2")
                 Assert.Equal("当前配置参数已经修改,是否保存? | 保存成功", Said())
-                Assert.Equal(151.0, Sql("select 年_X from {电汇_pconf} where 内码 = ?", "88"))
+                Assert.Equal({151.0}, Db("电汇_pconf", "内码", "88", "年_X"))
                 ' Leaving: with changes it asks and drops them, else it just closes.
                 Type(EditLayout, "长度", "999")
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(EditLayout, "Button3")
                 Assert.Equal("数据有变动,确认不保存退出吗?", Said())
                 Assert.Empty(DataTables("电汇_pconf").Select("长度 = 999"))
                 Click(Layouts, "Button2")
                 Click(EditLayout, "Button3")
                 Assert.False(Forms(EditLayout).Opened)
-                Answer(DialogResult.Yes)
+                Yes()
                 Click(Layouts, "Button3")
                 Assert.Equal("确认删除当前格式吗?", Said())
                 Assert.Null(DataTables("电汇_pconf").Find("内码 = '3'"))

@@ -138,14 +138,8 @@ Namespace Foxtable.WinForm
             For Each c In Items.Values
                 c.Refresh()
             Next
-            Dim args As New FormEventArgs(Me)
-            If Def.@Modal = "True" Then
-                AddHandler Built.Shown, Sub() Host.Fire(Def.@Id, "AfterLoad", args)
-                Built.ShowDialog(Host.MainWindow)
-            Else
-                Built.Show()
-                Host.Fire(Def.@Id, "AfterLoad", args)
-            End If
+            Built.Show()
+            Host.Fire(Def.@Id, "AfterLoad", New FormEventArgs(Me))
         End Sub
 
         ' Closed as the host closes a form: its controls are not validated on the way (Mono's
@@ -535,9 +529,6 @@ Namespace Foxtable.WinForm
         Public Sub New()
             Base = New SWF.Button With {.AutoSize = True}
         End Sub
-        Public Sub PerformClick()
-            CType(Base, SWF.Button).PerformClick()
-        End Sub
     End Class
 
     ' A grid on a form: the Table named <form>_<control>, or with Shows="表" the Table 表 itself
@@ -551,8 +542,22 @@ Namespace Foxtable.WinForm
                 .SelectionMode = SWF.DataGridViewSelectionMode.FullRowSelect, .DataSource = table.Binding}
             Base = grid
             table.Grid = grid
+            ' The first column ticks rows (Row.Checked, GetCheckedRows).
+            Dim tick As New SWF.DataGridViewCheckBoxColumn With {.HeaderText = "选", .Width = 30}
+            grid.Columns.Add(tick)
+            AddHandler grid.CellContentClick,
+                Sub(s, e)
+                    If e.ColumnIndex <> tick.Index OrElse e.RowIndex < 0 Then Return
+                    Dim r = table.Rows(e.RowIndex)
+                    r.Checked = Not r.Checked
+                    grid.InvalidateCell(e.ColumnIndex, e.RowIndex)
+                End Sub
             AddHandler grid.CellDoubleClick, Sub() Host.Raise(table.Part, "DoubleClick", New RowColEventArgs(table, table.Current))
-            AddHandler grid.CellFormatting, Sub(s, e) Host.DrawCell(table, e)
+            AddHandler grid.CellFormatting,
+                Sub(s, e)
+                    If e.ColumnIndex = tick.Index AndAlso e.RowIndex >= 0 AndAlso e.RowIndex < table.View.Count Then e.Value = table.Rows(e.RowIndex).Checked
+                    Host.DrawCell(table, e)
+                End Sub
             AddHandler grid.DataBindingComplete, Sub() Host.HideOwnColumns(grid)
         End Sub
     End Class
