@@ -45,6 +45,7 @@ Public Module App
 
     ' Starts the program on a fresh copy of Project/; each seed is {SQL, values...} run on its
     ' data first.
+    Private Previous As String
     Public Function Start(ParamArray seed As Object()()) As String
         Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "slips-" & Guid.NewGuid().ToString("N"))
         Copy(IO.Path.Combine(Root(), "Project"), folder)
@@ -72,6 +73,8 @@ Public Module App
             Ticker.Start()
         End If
         Host.Start(folder)
+        If Previous IsNot Nothing Then IO.Directory.Delete(Previous, True)
+        Previous = folder
         Pump()
         Return folder & IO.Path.DirectorySeparatorChar
     End Function
@@ -298,7 +301,7 @@ Public Module App
     End Function
 
     Public Function Status(i As Integer) As String
-        Return Host.MainWindow.Status.Items(i - 1).Text
+        Return Host.MainWindow.Status.Controls(i - 1).Text
     End Function
 
     ' Clicks a ribbon button by its caption.

@@ -190,8 +190,8 @@ Namespace Foxtable
     End Class
 
     Public Class StatusBar
-        Private Function Part(i As Integer) As SWF.ToolStripItem
-            Return Host.MainWindow.Status.Items(i)
+        Private Function Part(i As Integer) As SWF.Control
+            Return Host.MainWindow.Status.Controls(i)
         End Function
         Public Property Message1 As String
             Get

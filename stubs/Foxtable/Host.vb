@@ -33,20 +33,20 @@ Namespace Foxtable
         Inherits SWF.Form
         Friend ReadOnly Menu As New SWF.MenuStrip()
         Friend ReadOnly Grid As New SWF.DataGridView With {.Dock = SWF.DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False}
-        Friend ReadOnly Status As New SWF.StatusStrip()
+        ' The status bar: Message1..3, one line each.
+        Friend ReadOnly Status As New SWF.FlowLayoutPanel With {.Dock = SWF.DockStyle.Bottom, .FlowDirection = SWF.FlowDirection.TopDown, .AutoSize = True}
         Public Sub New()
             Text = "票据打印"
             Width = 1000
             Height = 700
             For i = 1 To 3
-                Status.Items.Add(New SWF.ToolStripStatusLabel With {.Name = "Message" & i})
+                Status.Controls.Add(New SWF.Label With {.Name = "Message" & i, .AutoSize = True})
             Next
             Controls.Add(Grid)
             Controls.Add(Menu)
             Controls.Add(Status)
             MainMenuStrip = Menu
             AddHandler Grid.DataBindingComplete, Sub() HideOwnColumns(Grid)
-            Status.LayoutStyle = SWF.ToolStripLayoutStyle.Flow
         End Sub
     End Class
 
