@@ -165,7 +165,7 @@ Partial Public Module UserCode
     Public Sub Click_d8607c25(ByVal e As Foxtable.ControlEventArgs)
 
         If DataTables("支票_pconf").DataRows.Count > 0 Then
-            If Tables("支票_pconf").Current.DataRow.RowState <> Foxtable.DataRowState.Deleted Then
+            If Tables("支票_pconf").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then
                 If (MessageBox.Show("确认不保存退出吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)) = System.Windows.Forms.DialogResult.Yes Then
                     e.Form.Close()
                     DataTables("支票_pconf").Load(False)
