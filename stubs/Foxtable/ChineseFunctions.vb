@@ -14,18 +14,20 @@ Namespace Foxtable
         ''' The digit of an amount at a place: 8 is 亿 ... 0 is 个, -1 is 角, -2 is 分.
         ''' The prefix (e.g. "￥") stands in the place just above the highest digit; places above
         ''' that are empty, places below it show their digit (0 included).
-        ''' Example 1234.5: place 3 "1", 4 "￥", 5 "", -1 "5", -2 "0".
+        ''' Example 1234.5: place 3 "1", 4 "￥", 5 "", -1 "5", -2 "0". With no place (a total box),
+        ''' the whole amount after the prefix: "￥1234.50".
         ''' </summary>
-        Public Function GetDigit(ByVal value As Object, Optional ByVal place As Integer = 0, Optional ByVal prefix As String = "") As String
+        Public Function GetDigit(ByVal value As Object, Optional ByVal place As Integer? = Nothing, Optional ByVal prefix As String = "") As String
             Dim amount As Decimal
             If Not TryGetAmount(value, amount) Then Return ""
+            If place Is Nothing Then Return prefix & amount.ToString("0.00", CultureInfo.InvariantCulture)
             If place < -2 Then Return ""
             ' Whole fen, sign dropped: "123450" for 1234.5.
             Dim fen As Decimal = Math.Round(Math.Abs(amount) * 100D, 0, MidpointRounding.AwayFromZero)
             Dim digits As String = fen.ToString("000", CultureInfo.InvariantCulture)
             Dim highest As Integer = digits.Length - 3    ' place of the highest digit (0 when below 1 yuan)
             If place <= highest Then
-                Return digits.Substring(highest - place, 1)
+                Return digits.Substring(highest - place.Value, 1)
             ElseIf place = highest + 1 Then
                 Return If(prefix, "")
             Else
