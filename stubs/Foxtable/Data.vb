@@ -53,10 +53,6 @@ Namespace Foxtable
             Base.Delete()
         End Sub
 
-        Friend Shared Function Wrap(r As System.Data.DataRow) As DataRow
-            Return If(r Is Nothing, Nothing, New DataRow(r))
-        End Function
-
         Public Overrides Function Equals(obj As Object) As Boolean
             Dim o = TryCast(obj, DataRow)
             Return o IsNot Nothing AndAlso o.Base Is Base
@@ -109,7 +105,6 @@ Namespace Foxtable
         Public ReadOnly Property Name As String
         Friend ReadOnly Base As New System.Data.DataTable()
         Friend Part As Part
-        Private Raising As Boolean
 
         Friend Sub New(name As String, part As Part)
             Me.Name = name
@@ -225,12 +220,6 @@ Namespace Foxtable
             Return String.Join("|", values)
         End Function
 
-        Public Function AddNew() As DataRow
-            Dim r = Base.NewRow()
-            Base.Rows.Add(r)
-            Return New DataRow(r)
-        End Function
-
         Private Sub OnNewRow(sender As Object, e As System.Data.DataTableNewRowEventArgs)
             If Loading Then Return
             Host.Raise(Part, "DataRowAdding", New DataRowEventArgs(Me, e.Row))
@@ -254,7 +243,7 @@ Namespace Foxtable
             ' Setting a column to the value it has changes nothing.
             If Object.Equals(old, e.ProposedValue) Then Return
             Host.Raise(Part, "DataColChanged", New DataColEventArgs(Me, e.Row, e.Column.ColumnName, old, e.ProposedValue))
-            Host.RefreshBound(Me, e.Row, e.Column.ColumnName)
+            Host.RefreshBound(Function(t) t.DataTable Is Me AndAlso t.Current IsNot Nothing AndAlso t.Current.DataRow.Base Is e.Row)
         End Sub
     End Class
 
@@ -372,8 +361,10 @@ Namespace Foxtable
                 Return If(View.Count = 0, -1, Binding.Position)
             End Get
             Set(value As Integer)
+                ' Another row made current raised its events already; the same row still raises.
+                Dim before = LastRow
                 Binding.Position = value
-                OnPositionChanged(Me, EventArgs.Empty)
+                If LastRow Is before Then OnPositionChanged(Me, EventArgs.Empty)
             End Set
         End Property
 
@@ -467,35 +458,26 @@ Namespace Foxtable
             If Grid IsNot Nothing Then Grid.AutoResizeColumnHeadersHeight()
         End Sub
 
-        ' An edit, a new row or a filter shows again, but raises PositionChanged only when the
-        ' current row moves.
         Private Sub OnListChanged(sender As Object, e As System.ComponentModel.ListChangedEventArgs)
-            Dim c = Current
-            If If(c Is Nothing, Nothing, c.DataRow.Base) Is LastRow Then
-                Host.RefreshBound(Me)
-            Else
-                OnPositionChanged(View, EventArgs.Empty)
-            End If
+            OnPositionChanged(View, EventArgs.Empty)
         End Sub
 
         ' Bound controls follow the current row; the part hears of another current row, or of
-        ' every position that its code sets.
+        ' every position that its code sets. A change of the rows (an edit, a new row, a filter)
+        ' that leaves the current row shows it again without raising anything.
         Private Sub OnPositionChanged(sender As Object, e As EventArgs)
             Dim c = Current
             Dim now As System.Data.DataRow = If(c Is Nothing, Nothing, c.DataRow.Base)
-            Dim pos = Position
             Dim changed = now IsNot LastRow
-            If Not changed AndAlso sender IsNot Me Then
-                LastPosition = pos
-                Return
+            If changed OrElse sender Is Me Then
+                LastRow = now
+                Host.RefreshBound(Function(t) t Is Me)
+                Host.Raise(Part, "PositionChanged", New TableEventArgs(Me))
+                If changed Then Host.Raise(Part, "CurrentChanged", New TableEventArgs(Me))
+            ElseIf sender Is View Then
+                Host.RefreshBound(Function(t) t Is Me)
             End If
-            LastRow = now
-            LastPosition = pos
-            Host.RefreshBound(Me)
-            Host.Raise(Part, "PositionChanged", New TableEventArgs(Me))
-            If changed Then Host.Raise(Part, "CurrentChanged", New TableEventArgs(Me))
         End Sub
-        Private LastPosition As Integer = -1
     End Class
 
     Public Class LoadEventArgs

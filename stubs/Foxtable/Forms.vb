@@ -73,7 +73,7 @@ Namespace Foxtable.WinForm
         Public ReadOnly Property Name As String
         Friend ReadOnly Def As XElement
         Private Built As SWF.Form
-        Private Items As Dictionary(Of String, Control)
+        Private Items As ControlCollection
         Friend LastOpened As Long
 
         Friend Sub New(def As XElement)
@@ -106,7 +106,7 @@ Namespace Foxtable.WinForm
         Public ReadOnly Property Controls As ControlCollection
             Get
                 Build()
-                Return New ControlCollection(Items)
+                Return Items
             End Get
         End Property
 
@@ -114,7 +114,7 @@ Namespace Foxtable.WinForm
         Friend ReadOnly Property Table As Table
             Get
                 Build()
-                For Each c In Items.Values
+                For Each c As Control In Items
                     If c.BoundTable IsNot Nothing Then Return c.BoundTable
                     If TypeOf c Is TableControl Then Return CType(c, TableControl).Table
                 Next
@@ -135,7 +135,7 @@ Namespace Foxtable.WinForm
                 Built.Location = New Drawing.Point(x, y)
             End If
             LastOpened = Host.NextStamp()
-            For Each c In Items.Values
+            For Each c As Control In Items
                 c.Refresh()
             Next
             Built.Show()
@@ -163,12 +163,12 @@ Namespace Foxtable.WinForm
             If Built IsNot Nothing AndAlso Not Built.IsDisposed Then Return
             Built = New SWF.Form With {.Text = If(Def.@Text, Name), .KeyPreview = True, .AutoScroll = True,
                 .Width = If(Def.@Width Is Nothing, 800, CInt(Def.@Width)), .Height = If(Def.@Height Is Nothing, 600, CInt(Def.@Height))}
-            Items = New Dictionary(Of String, Control)(StringComparer.OrdinalIgnoreCase)
+            Items = New ControlCollection()
             Dim flow As New SWF.FlowLayoutPanel With {.Dock = SWF.DockStyle.Fill, .AutoScroll = True}
             Built.Controls.Add(flow)
             For Each cd In Def.Elements("Control")
                 Dim c = Control.Make(Me, cd)
-                Items(c.Name) = c
+                Items.Items(c.Name) = c
                 If TypeOf c Is Label OrElse TypeOf c Is Button OrElse TypeOf c Is CheckBox OrElse TypeOf c Is RadioButton OrElse TypeOf c Is TableControl Then
                     flow.Controls.Add(c.Base)
                 Else
@@ -191,11 +191,6 @@ Namespace Foxtable.WinForm
 
     Public Class ControlCollection
         Inherits NamedCollection(Of Control)
-        Friend Sub New(items As Dictionary(Of String, Control))
-            For Each kv In items
-                Me.Items.Add(kv.Key, kv.Value)
-            Next
-        End Sub
         Default Public Shadows ReadOnly Property Item(name As String) As Object
             Get
                 Return Items(name)

@@ -216,29 +216,21 @@ Namespace Foxtable
             End Try
         End Sub
 
-        ' Bound controls of open forms show the current row of their table again.
-        Friend Sub RefreshBound(t As Table)
+        ' Bound controls of open forms whose table is one of these show its current row again.
+        Friend Sub RefreshBound(shows As Func(Of Table, Boolean))
             For Each f In Forms
                 If Not f.Opened Then Continue For
                 For Each c In f.Controls
-                    If c.BoundTable Is t Then c.Refresh()
-                Next
-            Next
-        End Sub
-
-        Friend Sub RefreshBound(dt As DataTable, row As System.Data.DataRow, column As String)
-            For Each f In Forms
-                If Not f.Opened Then Continue For
-                For Each c In f.Controls
-                    If c.BoundTable IsNot Nothing AndAlso c.BoundTable.DataTable Is dt AndAlso c.BoundTable.Current IsNot Nothing AndAlso c.BoundTable.Current.DataRow.Base Is row Then c.Refresh()
+                    If c.BoundTable IsNot Nothing AndAlso shows(c.BoundTable) Then c.Refresh()
                 Next
             Next
         End Sub
 
         Friend Sub DrawCell(t As Table, e As SWF.DataGridViewCellFormattingEventArgs)
-            If e.RowIndex < 0 OrElse e.RowIndex >= t.View.Count OrElse t.Part Is Nothing OrElse t.Part.Method("DrawCell") Is Nothing Then Return
+            Dim m = If(t.Part Is Nothing, Nothing, t.Part.Method("DrawCell"))
+            If m Is Nothing OrElse e.RowIndex < 0 OrElse e.RowIndex >= t.View.Count Then Return
             Dim args As New DrawCellEventArgs(t, New Row(t, t.View(e.RowIndex).Row))
-            Raise(t.Part, "DrawCell", args)
+            Invoke(m, args)
             If args.Style = "完成" Then e.CellStyle.BackColor = Drawing.Color.LightGray
         End Sub
 
