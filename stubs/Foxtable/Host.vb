@@ -142,7 +142,7 @@ Namespace Foxtable
                 Dim kv = item.Split({"="c}, 2)
                 If kv(0).Trim().Equals("Data Source", StringComparison.OrdinalIgnoreCase) Then source = kv(1).Trim()
             Next
-            source = source.Replace("\"c, IO.Path.DirectorySeparatorChar)
+            source = LocalPath(source)
             Dim create = Not IO.File.Exists(source)
             Connection = New SqliteConnection("Data Source=" & source)
             Connection.Open()
@@ -153,6 +153,11 @@ Namespace Foxtable
                 End Using
             End If
         End Sub
+
+        ' The code writes Windows paths ("data\data.mdb"); the separators become this system's.
+        Friend Function LocalPath(path As String) As String
+            Return path.Replace("\"c, IO.Path.DirectorySeparatorChar)
+        End Function
 
         Private Sub BuildRibbon(ribbon As XElement)
             For Each b In ribbon.Elements("Button")

@@ -66,10 +66,7 @@ Namespace Foxtable
         End Sub
 
         Private Shared Function NextFileName() As String
-            Dim root As String = Foxtable.GlobalProperties.ProjectPath
-            If String.IsNullOrEmpty(root) Then root = Directory.GetCurrentDirectory()
-            If Path.DirectorySeparatorChar <> "\"c Then root = root.Replace("\"c, Path.DirectorySeparatorChar)
-            Dim folder As String = Path.Combine(root, "Printed")
+            Dim folder As String = Path.Combine(Foxtable.GlobalProperties.ProjectPath, "Printed")
             Directory.CreateDirectory(folder)
             SyncLock FileLock
                 _counter += 1

@@ -15,7 +15,7 @@ Namespace Foxtable.XLS
 
         ''' <summary>Opens an .xls file (the template).</summary>
         Public Sub New(path As String)
-            Using stream As New FileStream(LocalPath(path), FileMode.Open, FileAccess.Read)
+            Using stream As New FileStream(Host.LocalPath(path), FileMode.Open, FileAccess.Read)
                 _workbook = New HSSFWorkbook(stream)
             End Using
         End Sub
@@ -73,19 +73,13 @@ Namespace Foxtable.XLS
 
         ''' <summary>Writes the workbook to a file, creating its folder when needed.</summary>
         Public Sub Save(path As String)
-            Dim file As String = LocalPath(path)
+            Dim file As String = Host.LocalPath(path)
             Dim folder As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(file))
             If Not String.IsNullOrEmpty(folder) Then Directory.CreateDirectory(folder)
             Using stream As New FileStream(file, FileMode.Create, FileAccess.Write)
                 _workbook.Write(stream)
             End Using
         End Sub
-
-        ' The code writes Windows paths ("Attachments\x.xls"); turn the separators into this system's.
-        Friend Shared Function LocalPath(path As String) As String
-            If System.IO.Path.DirectorySeparatorChar = "\"c Then Return path
-            Return path.Replace("\"c, System.IO.Path.DirectorySeparatorChar)
-        End Function
 
     End Class
 
