@@ -282,6 +282,24 @@ Public Class WireListTests
                 Assert.Contains(p & "Reports\电汇单查询.xls", Foxtable.Process.Started)
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub EditThePickedSlip()
+        Run(Sub()
+                Start(Banks(Slip("d261201-01", "普通", 100), Slip("d261201-02", "普通", 200), Slip("d261201-03", "普通", 300), Slip("d261201-04", "普通", 400)))
+                Ribbon("电汇单修改列表")
+                Dim t = Tables("电汇单修改列表_table1")
+                t.Position = 2
+                Dim no = t.Current("编号")
+                Click(List, "Button6")
+                Assert.Equal(no, Shown(Edit, "编号"))
+                Click(Edit, "TextBox7")
+                Type(Edit, "金额", "555")
+                Click(Edit, "Button1")
+                Assert.Equal("当前单据保存成功", Said())
+                Assert.Equal(no, Sql("select 编号 from {电汇单} where 金额 = 555"))
+            End Sub)
+    End Sub
 End Class
 
 ' Job 18: print layouts.
