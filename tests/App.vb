@@ -273,6 +273,18 @@ Public Module App
         Return String.Join(",", Tables(table).Rows.Select(Function(r) CStr(r(col))))
     End Function
 
+    ' The headers of an exported report (its row 3) under which the first row does not hold the value the first
+    ' row of the grid has in the column of that name, joined with ",".
+    Public Function Misplaced(file As String, grid As String) As String
+        Dim sheet As NPOI.SS.UserModel.ISheet
+        Using s = IO.File.OpenRead(file)
+            sheet = New NPOI.HSSF.UserModel.HSSFWorkbook(s).GetSheetAt(0)
+        End Using
+        Dim r = Tables(grid).Rows(0), f As New NPOI.SS.UserModel.DataFormatter()
+        Return String.Join(",", sheet.GetRow(2).Cells.Select(Function(h) h.StringCellValue).Where(Function(h, i) Not String.Equals(f.FormatCellValue(sheet.GetRow(3).GetCell(i)),
+            If(TypeOf r(h) Is Date, CDate(r(h)).ToString("yyyy-MM-dd"), r(h) & ""), StringComparison.OrdinalIgnoreCase)))
+    End Function
+
     ' Dark pixels of the last printed page (10 a millimetre) in a box at x, y, w wide, h high (millimetres): those
     ' whose red part is below the bound (200 counts the gray watermark too, 128 black only).
     Public Function Ink(x As Double, y As Double, Optional w As Double = 4, Optional h As Double = 4, Optional below As Integer = 200) As Integer

@@ -282,6 +282,7 @@ Public Class ChequeListTests
             Dim report = folder & "Reports\支票查询.xls"
             Assert.Equal(report, Foxtable.Process.Started.Last())
             Assert.Equal("z261201-01", New Foxtable.XLS.Book(report).Sheets(0)(3, 0).Value)
+            Assert.Equal("", Misplaced(report, "zpcx_条件选择_table1"))
             ' Voided cheques when asked for; the reset empties the conditions.
             Check(Qry, "CheckBox1", True)
             Click(Qry, "Button1")

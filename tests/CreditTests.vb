@@ -315,6 +315,7 @@ Public Class CreditListTests
             Dim sheet = New Foxtable.XLS.Book(file).Sheets(0)
             Assert.Equal({"d2", "甲公司", "100.5"}, {sheet(3, 0).Value, sheet(3, 5).Value, sheet(3, 8).Value}.Select(Function(v) CStr(v)))
             Assert.Null(sheet(4, 0).Value)
+            Assert.Equal("", Misplaced(file, grid))
         End Sub)
     End Sub
 End Class

@@ -279,6 +279,7 @@ Public Class DepositListTests
             Dim sheet = New Foxtable.XLS.Book(folder & "Reports" & IO.Path.DirectorySeparatorChar & "进账单查询.xls").Sheets(0)
             Assert.Equal({"j2", "j3"}, {CStr(sheet(3, 0).Value), CStr(sheet(4, 0).Value)}.OrderBy(Function(s) s))
             Assert.Contains(Foxtable.Process.Started, Function(s) s.EndsWith("进账单查询.xls"))
+            Assert.Equal("", Misplaced(folder & "Reports/进账单查询.xls", Q & "_table1"))
         End Sub)
     End Sub
 End Class

@@ -280,6 +280,7 @@ Public Class WireListTests
                 Click(Query, "Button3")
                 Assert.True(IO.File.Exists(p & "Reports/电汇单查询.xls"))
                 Assert.Contains(p & "Reports\电汇单查询.xls", Foxtable.Process.Started)
+                Assert.Equal("", Misplaced(p & "Reports/电汇单查询.xls", Query & "_table1"))
             End Sub)
     End Sub
 
