@@ -419,4 +419,25 @@ Public Class DepositLayoutTests
             Assert.Equal(95.0, DataTables(Pconf).Find("内码 = '3'")("年_X"))
         End Sub)
     End Sub
+
+    ' No to the save of the defaults of each kind (and of the wire layout's edit form) keeps the form and saves nothing.
+    <Fact>
+    Public Sub NoToTheSaveOfTheDefaultsSavesNothing()
+        Run(Sub()
+            For Each k In {"进账单打印格式 进账格式列表 进账格式修改 进账格式默认 Button2 进账_pconf 年_X", "电汇单打印格式 电汇格式列表 电汇修改格式 电汇默认参数 Button2 电汇_pconf 年_X",
+                           "贷记凭证打印格式 贷记格式列表 贷记格式修改 贷记默认参数 Button1 贷记_pconf 年_X", "支票打印格式 格式列表 修改打印参数 设置默认参数 Button2 支票_pconf 正_年_X",
+                           "电汇单打印格式 电汇格式列表 电汇修改格式 电汇修改格式 Button1 电汇_pconf 年_X"}.Select(Function(s) s.Split(" "c))
+                Start(Layout("3"), LayoutRow("电汇_pconf", "88", "3"), LayoutRow("贷记_pconf", "88", "3"), Cheques.Layout("302", 0, 0))
+                Ribbon(k(0))
+                Click(k(1), "Button2")
+                If k(3) <> k(2) Then Key(k(2), SWF.Keys.Alt Or SWF.Keys.F12)
+                Dim code = Tables(k(5)).Current("内码")
+                Dim was = Db(k(5), "内码", code, k(6))
+                Type(k(3), "年_X", "1")
+                Click(k(3), k(4))
+                Assert.True(Forms(k(3)).Opened, k(3))
+                Assert.Equal(was, Db(k(5), "内码", code, k(6)))
+            Next
+        End Sub)
+    End Sub
 End Class

@@ -346,6 +346,7 @@ Partial Public Module UserCode
                 DataTables("贷记_pconf").Save()
             Else
                 e.Cancel = True
+                Exit Sub
             End If
         Else
             e.Form.Close()

@@ -71,6 +71,7 @@ Partial Public Module UserCode
                 DataTables("进账_pconf").Save()
             Else
                 e.Cancel = True
+                Exit Sub
             End If
         Else
             e.Form.Close

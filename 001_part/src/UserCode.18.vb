@@ -303,6 +303,7 @@ Partial Public Module UserCode
                 DataTables("电汇_pconf").Save()
             Else
                 e.Cancel = True
+                Exit Sub
             End If
         Else
             e.Form.Close()

@@ -194,7 +194,7 @@ Partial Public Module UserCode
                 e.Form.Close()
             Else
                 e.Cancel = True
-
+                Exit Sub
             End If
         Else
             e.Form.Close()

@@ -342,6 +342,7 @@ Partial Public Module UserCode
             Else
                 '提问时选择的是NO，设置参数终止窗体的关闭
                 e.Cancel = True
+                Exit Sub
             End If
         Else
             '没有修改状态的行时,直接关闭窗体
@@ -351,7 +352,6 @@ Partial Public Module UserCode
         ' the same value.
         Tables("电汇_pconf").Current.Item("内码") = "88"
         Tables("电汇_pconf").Current.Item("格式名称") = "电汇单默认格式"
-        ' This save runs after the prompt whatever the answer was.
         DataTables("电汇_pconf").Save()
         DataTables("电汇_pconf").Load(True)
         MessageBox.Show("保存成功")
