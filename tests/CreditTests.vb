@@ -317,6 +317,27 @@ Public Class CreditListTests
             Assert.Null(sheet(4, 0).Value)
         End Sub)
     End Sub
+
+    ' No on leaving the edit form of a voucher or of a cheque drops the edit, not the saved slip.
+    <Fact>
+    Public Sub NoOnLeavingAnEditFormKeepsTheSavedSlip()
+        Run(Sub()
+            Start(Basics(Voucher("d2", Date.Today, "甲公司", "建行", 100, "3"), Cheques.Cheque(1, 0, "甲公司", 100)))
+            Ribbon(DL)
+            Click(DL, "Button6")
+            Click(DM, "textbox7")
+            Type(DM, "金额", "321")
+            Click(DM, "Button5")
+            Cheques.OpenInList(1)
+            Click(Cheques.Lst, "Button5")
+            Click(Cheques.Edit, "TextBox7")
+            Type(Cheques.Edit, "TextBox3", "200")
+            Click(Cheques.Edit, "Button7")
+            Assert.False(Forms(DM).Opened OrElse Forms(Cheques.Edit).Opened)
+            Ribbon("保存全部数据")
+            Assert.Equal({100.0, 100.0}, {CDbl(Sql("select 金额 from {贷记凭证}")), CDbl(Sql("select 金额 from {支票}"))})
+        End Sub)
+    End Sub
 End Class
 
 ' Job 26: the print layouts of credit vouchers.

@@ -380,10 +380,8 @@ Partial Public Module UserCode
     Public Sub Click_c0d81255(ByVal e As Foxtable.ControlEventArgs)
         If Tables("支票").Rows.Count > 0 Then   '如果列表中没有行，不比较数据源
             If Tables("支票").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then   '如果数据发生改变，则提示
-                ' Answering No discards the edit by deleting the current cheque row, not by
-                ' reverting it.
                 If MessageBox.Show("当前单据已经修改过,是否保存当前单据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = DialogResult.No Then
-                    Tables("支票").Current.Delete()
+                    Tables("支票").Current.Reject()
                     e.Form.Close()
                 Else
                     MessageBox.Show("请点击保存按钮保存", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -208,13 +208,12 @@ Partial Public Module UserCode
 
     Public Sub Click_ffc6cb0d(ByVal e As Foxtable.ControlEventArgs)
         If GlobalProperties.Tables("贷记凭证").Rows.Count>0 Then
-            ' The same close guard as the wire-transfer form, but "No" deletes the current row
-            ' here instead of rejecting it.
+            ' The same close guard as the wire-transfer form.
             If GlobalProperties.Tables("贷记凭证").Current.DataRow.RowState <> DataRowState.Unchanged Then
                 Dim eve As DialogResult
                 eve = MessageBox.Show("当前单据已经修改过,是否保存当前单据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
                 If eve = DialogResult.No Then
-                    GlobalProperties.Tables("贷记凭证").Current.Delete()
+                    GlobalProperties.Tables("贷记凭证").Current.Reject
                     e.Form.Close()
                 Else
                     MessageBox.Show("请点击<保存>按钮保存", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
