@@ -221,7 +221,7 @@ End Sub
         With tb1
             If .Value IsNot Nothing Then
                 If f > "" Then f &= " And "
-                f &= "收款人账号" & " = '" & Replace(CStr(.Value), "'", "''") & "'" '如果不用上述定义变量方法则无法添加单引号
+                f &= "付款人账号" & " = '" & Replace(CStr(.Value), "'", "''") & "'" '如果不用上述定义变量方法则无法添加单引号
             End If
         End With
 		With tb2
