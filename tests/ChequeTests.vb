@@ -356,6 +356,8 @@ Public Class ChequeLayoutTests
             Pick(AddF, "ComboBox1", Cash)
             Yes()
             Click(AddF, "Button1")
+            Click(AddF, "Button4")
+            Assert.Equal("长度不能为空,请检查", Last())
             Type(AddF, "长度", "230")
             Type(AddF, "宽度", "80")
             Click(AddF, "Button4")

@@ -49,7 +49,7 @@ Partial Public Module UserCode
 
         Dim Row2 As Foxtable.Row
         For Each Row2 In Tables("支票_pconf").Rows
-            If yhx & khx = Row2("内码") Then
+            If yhx & khx = Row2("内码") AndAlso Not Row2.DataRow.Equals(Row1.DataRow) Then
                 MessageBox.Show("当前格式编号已经存在,不能重复添加,请修改!")
                 Exit Sub
             End If
