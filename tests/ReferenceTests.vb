@@ -26,12 +26,12 @@ Public Class CustomerTests
                 Type("客户列表", "TextBox1", "丙")
                 Click("客户列表", "Button1")
                 Assert.Equal("丙公司", Assert.Single(Tables("客户列表_table1").Rows)("单位名称"))
-                Type("客户列表", "TextBox1", "")
-                Click("客户列表", "Button1")
-                Tables("客户列表_table1").Position = 1
+                Tables("客户列表_table1").Position = 0
                 Yes()
                 Click("客户列表", "Button4")
                 Assert.Equal("确认要删除当前客户资料吗?", Last())
+                Type("客户列表", "TextBox1", "")
+                Click("客户列表", "Button1")
                 Assert.Equal("甲公司", Assert.Single(Tables("客户列表_table1").Rows)("单位名称"))
                 Ribbon("保存全部数据")
                 Assert.Equal(1L, Sql("select count(*) from [客户资料]"))
@@ -199,12 +199,12 @@ Public Class BankAccountTests
                 Type("开户行列表", "TextBox1", "南开")
                 Click("开户行列表", "Button1")
                 Assert.Equal("95599001", Assert.Single(Tables("开户行列表_table1").Rows)("银行账号"))
-                Type("开户行列表", "TextBox1", "")
-                Click("开户行列表", "Button1")
-                Tables("开户行列表_table1").Position = 1
+                Tables("开户行列表_table1").Position = 0
                 Yes()
                 Click("开户行列表", "Button3")
                 Assert.Equal("确认要删除当前前银行账户资料吗?", Last())
+                Type("开户行列表", "TextBox1", "")
+                Click("开户行列表", "Button1")
                 Assert.Equal("工行东城支行", Assert.Single(Tables("开户行列表_table1").Rows)("开户行名"))
                 Ribbon("保存全部数据")
                 Assert.Equal(1L, Sql("select count(*) from [开户行]"))

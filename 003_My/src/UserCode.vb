@@ -5,9 +5,8 @@ Imports Foxtable
 Public Module UserCode
     '这是开户行选择的代码
     Public Sub PositionChanged(ByVal e As Foxtable.TableEventArgs)
-        ' Only the position index is copied, not a key, so both tables must list the same rows in
-        ' the same order.
-        Tables("开户行").Position = Tables("开户行列表_table1").Position
+        ' Moves to the record picked in the list, whatever the list's filter or order.
+        If e.Table.Current IsNot Nothing Then Tables("开户行").Position = Tables("开户行").FindRow(e.Table.Current.DataRow)
     End Sub
     Public Sub DoubleClick(ByVal e As Foxtable.RowColEventArgs)
         ' Branches are tested in this order, so when several of these forms are open, only the

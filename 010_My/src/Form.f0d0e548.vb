@@ -8,9 +8,8 @@ Public Module UserCode
 
 
     Public Sub PositionChanged(ByVal e As Foxtable.TableEventArgs)
-        ' Copies the row index, not the record, so both tables must hold the same rows in the same
-        ' order for the detail to match the list.
-        Tables("客户资料").Position = Tables("客户列表_table1").Position
+        ' Moves to the record picked in the list, whatever the list's filter or order.
+        If e.Table.Current IsNot Nothing Then Tables("客户资料").Position = Tables("客户资料").FindRow(e.Table.Current.DataRow)
     End Sub
 
     Public Sub DoubleClick(ByVal e As Foxtable.RowColEventArgs)
