@@ -230,6 +230,7 @@ Public Class DepositListTests
             Const E = "进账单修改"
             Dim r = Tables("进账单").Current
             Assert.Equal("j1|乙公司|￥100.00", r("编号") & "|" & Shown(E, "出票人全称") & "|" & Shown(E, "合计"))
+            Assert.Equal("|||||￥|1|0|0|0", Digits(E))
             Click(E, "Button7")
             DoubleClick("客户列表", "Table1", 0)
             Assert.False(Forms("客户列表").Opened)

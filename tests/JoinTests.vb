@@ -35,7 +35,8 @@ Public Class JoinTests
                         If Not If(isHandler, ids.Contains(m.Name.Substring(i + 1)), joined.Contains(p.Name & "." & m.Name)) Then missing.Add(p.Name & "." & m.Name)
                     Next
                 Next
-                Assert.True(missing.Count = 0, "not joined: " & String.Join(", ", missing))
+                ' DataFormat_7144fa72 (place 2) is the one handler of a form that is not in the project.
+                Assert.True(missing.SequenceEqual({"001_part.DataFormat_7144fa72"}), "not joined: " & String.Join(", ", missing))
             End Sub)
     End Sub
 End Class
