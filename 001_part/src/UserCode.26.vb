@@ -190,7 +190,6 @@ Partial Public Module UserCode
             For Each srow1 In srows
                 srow1.Delete()
             Next
-            ' Mended: the deletions are saved first; the reload alone dropped them.
             DataTables("支票_pconf").Save()
             DataTables("支票_pconf").Load(True)
 

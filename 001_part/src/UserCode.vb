@@ -85,13 +85,11 @@ Partial Public Module UserCode
     ''' </summary>
     Sub DataFormat_08acd2e0(ByVal e As Foxtable.BindingEventArgs)  '万_支票录入窗体  '01baf0da81234b2d9bf2db0eea3411ba
         '请在此处编写事件代码
-        ' Mended: the 万 box is place 4; the code had 6, the 百万 place.
         e.Value = Foxtable.ChineseFunctions.GetDigit(e.Value, 4, "￥")
     End Sub
 
     Sub DataFormat_0ce5628d(ByVal e As Foxtable.BindingEventArgs) '角_支票录入窗体  '0d4d9e1f9cb146658a0318c5241be95c
         '请在此处编写事件代码
-        ' Mended: the 角 box is place -1; the code had -2, the 分 place.
         e.Value = Foxtable.ChineseFunctions.GetDigit(e.Value,-1, "￥")
 
 
@@ -129,14 +127,12 @@ Partial Public Module UserCode
     Sub DataFormat_0b1bb9bf(ByVal e As Foxtable.BindingEventArgs)  '百_支票录入窗体  '496f98ba91aa49ee97c90279c3741dfa
         '请在此处编写事件代码
 
-        ' Mended: the 百 box is place 2; the code had 4, the 万 place.
         e.Value = Foxtable.ChineseFunctions.GetDigit(e.Value, 2, "￥")
     End Sub
 
     Sub DataFormat_046dcf84(ByVal e As Foxtable.BindingEventArgs)  '百万_支票录入窗体  '4d747c59ae9b45c99d41df7c757eb46b
         '请在此处编写事件代码
 
-        ' Mended: the 百万 box is place 6; the code had 5, the 十万 place.
         e.Value = Foxtable.ChineseFunctions.GetDigit(e.Value, 6, "￥")
     End Sub
 
