@@ -168,6 +168,38 @@ Public Class CustomerTests
                 Assert.Equal("甲公司", Tables("贷记凭证").Current("收款人全称"))
             End Sub)
     End Sub
+
+    ' A saved person (个人) with no province or city closes at once: the empty boxes leave the row unchanged.
+    <Fact>
+    Public Sub ASavedPersonWithoutProvinceOrCityCloses()
+        Run(Sub()
+                Start()
+                Ribbon("客户资料")
+                Click("客户列表", "Button3")
+                Type("客户资料", "TextBox1", "丁某")
+                Check("客户资料", "CheckBox1", True)
+                Click("客户资料", "Button2")
+                Click("客户资料", "Button5")
+                Assert.Equal({"保存成功"}, Messages)
+                Assert.False(Forms("客户资料").Opened)
+                Assert.Equal(1L, Sql("select count(*) from [客户资料]"))
+            End Sub)
+    End Sub
+
+    ' Clicking back into the province box fills its list again and keeps the chosen city.
+    <Fact>
+    Public Sub EnteringTheProvinceAgainKeepsTheCity()
+        Run(Sub()
+                Start()
+                Ribbon("客户资料")
+                Click("客户列表", "Button3")
+                Pick("客户资料", "ComboBox1", "河北省")
+                Pick("客户资料", "ComboBox2", "保定市")
+                Enter("客户资料", "ComboBox1")
+                Assert.Equal("河北省|保定市", Shows("客户资料", "ComboBox1", "ComboBox2"))
+                Assert.Equal("保定市", Tables("客户资料").Current("市"))
+            End Sub)
+    End Sub
 End Class
 
 ' Job 8: bank accounts (开户行列表, 开户行; part 003_My on 开户行列表_table1).

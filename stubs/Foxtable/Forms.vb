@@ -287,7 +287,8 @@ Namespace Foxtable.WinForm
         Protected Sub Store(value As Object)
             If Showing OrElse BoundTable Is Nothing OrElse BoundTable.Current Is Nothing Then Return
             Dim r = BoundTable.Current
-            If Not Object.Equals(r(BoundColumn), value) Then r(BoundColumn) = value
+            ' An empty box and a null column hold the same value.
+            If Not Object.Equals(If(r(BoundColumn), ""), If(value, "")) Then r(BoundColumn) = value
         End Sub
 
         Public Overridable Property Value As Object
@@ -425,9 +426,12 @@ Namespace Foxtable.WinForm
             Set(v As String)
                 Dim box = CType(Base, SWF.ComboBox)
                 Dim t = box.Text
+                ' A new list keeps the text and value and raises no event.
+                Showing = True
                 box.Items.Clear()
                 If v <> "" Then box.Items.AddRange(v.Split("|"c))
                 box.Text = t
+                Showing = False
             End Set
         End Property
         Protected Overrides Sub WriteBack()
