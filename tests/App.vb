@@ -304,13 +304,13 @@ Public Module App
         Return Host.MainWindow.Status.Controls(i - 1).Text
     End Function
 
-    ' Clicks a ribbon button by its caption.
+    ' Clicks a ribbon button by its caption, reached through its tab (which a disabled menu does not open).
     Public Sub Ribbon(caption As String)
         For Each tabItem As SWF.ToolStripMenuItem In Host.MainWindow.Menu.Items
             For Each group As SWF.ToolStripMenuItem In tabItem.DropDownItems
                 For Each b As SWF.ToolStripItem In group.DropDownItems
                     If b.Text = caption Then
-                        b.PerformClick()
+                        If tabItem.Enabled Then b.PerformClick()
                         Pump()
                         Return
                     End If

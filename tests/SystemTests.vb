@@ -57,6 +57,22 @@ Public Class LoginTests
                 Assert.True(Host.Exited)
             End Sub)
     End Sub
+
+    ' The login holds the program: the ribbon opens nothing until the right password is in.
+    <Fact>
+    Public Sub TheRibbonWaitsForTheRightPassword()
+        Run(Sub()
+                Start(WithPassword("abc"))
+                Ribbon("系统设置")
+                Assert.False(Forms("系统设置").Opened)
+                Type("登陆密码", "TextBox1", "abc")
+                Click("登陆密码", "Button1")
+                Assert.True(Forms("背景").Opened)
+                Assert.Equal("提示:本软件尚未注册,已经使用2次!", Status(3))
+                Ribbon("系统设置")
+                Assert.True(Forms("系统设置").Opened)
+            End Sub)
+    End Sub
 End Class
 
 ' Job 3: registration. The code is stored, the licence check stays: the next start is unregistered.

@@ -138,7 +138,17 @@ Namespace Foxtable.WinForm
             For Each c As Control In Items
                 c.Refresh()
             Next
-            Built.Show()
+            If Def.@Modal = "True" Then
+                ' A modal form holds the main window's controls until it closes (Mono does not enable a
+                ' running main form again).
+                For Each c As SWF.Control In Host.MainWindow.Controls
+                    c.Enabled = False
+                    AddHandler Built.FormClosed, Sub() c.Enabled = True
+                Next
+                Built.Show(Host.MainWindow)
+            Else
+                Built.Show()
+            End If
             Host.Fire(Def.@Id, "AfterLoad", New FormEventArgs(Me))
         End Sub
 
