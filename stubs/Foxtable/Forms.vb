@@ -138,7 +138,17 @@ Namespace Foxtable.WinForm
             For Each c As Control In Items
                 c.Refresh()
             Next
-            Built.Show()
+            If Def.@Modal = "True" Then
+                ' A modal form holds the main window's controls until it closes (Mono does not enable a
+                ' running main form again).
+                For Each c As SWF.Control In Host.MainWindow.Controls
+                    c.Enabled = False
+                    AddHandler Built.FormClosed, Sub() c.Enabled = True
+                Next
+                Built.Show(Host.MainWindow)
+            Else
+                Built.Show()
+            End If
             Host.Fire(Def.@Id, "AfterLoad", New FormEventArgs(Me))
         End Sub
 
@@ -287,7 +297,8 @@ Namespace Foxtable.WinForm
         Protected Sub Store(value As Object)
             If Showing OrElse BoundTable Is Nothing OrElse BoundTable.Current Is Nothing Then Return
             Dim r = BoundTable.Current
-            If Not Object.Equals(r(BoundColumn), value) Then r(BoundColumn) = value
+            ' An empty box and a null column hold the same value.
+            If Not Object.Equals(If(r(BoundColumn), ""), If(value, "")) Then r(BoundColumn) = value
         End Sub
 
         Public Overridable Property Value As Object
@@ -425,9 +436,12 @@ Namespace Foxtable.WinForm
             Set(v As String)
                 Dim box = CType(Base, SWF.ComboBox)
                 Dim t = box.Text
+                ' A new list keeps the text and value and raises no event.
+                Showing = True
                 box.Items.Clear()
                 If v <> "" Then box.Items.AddRange(v.Split("|"c))
                 box.Text = t
+                Showing = False
             End Set
         End Property
         Protected Overrides Sub WriteBack()
