@@ -234,8 +234,21 @@ Public Module App
         Pump()
     End Sub
 
-    Public Sub Key(form As String, keys As SWF.Keys)
-        Raise(Forms(form).BaseForm, "OnKeyDown", New SWF.KeyEventArgs(keys))
+    ' A key pressed on a form, or on one of its controls.
+    Public Sub Key(form As String, keys As SWF.Keys, Optional name As String = Nothing)
+        Raise(If(name Is Nothing, Forms(form).BaseForm, Ctl(form, name).Base), "OnKeyDown", New SWF.KeyEventArgs(keys))
+        Pump()
+    End Sub
+
+    ' Clicks row i of a form's grid with the mouse: in its tick box, or in its first shown column.
+    Public Sub ClickRow(form As String, grid As String, i As Integer, Optional tick As Boolean = False)
+        Dim g = CType(Ctl(form, grid).Base, SWF.DataGridView)
+        Dim col = If(tick, 0, g.Columns.Cast(Of SWF.DataGridViewColumn).First(Function(c) c.Visible AndAlso c.Index > 0).Index)
+        Dim cell = g.GetCellDisplayRectangle(col, i, False)
+        Dim mouse As New SWF.MouseEventArgs(SWF.MouseButtons.Left, 1, cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2, 0)
+        For Each method In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+            Raise(g, method, mouse)
+        Next
         Pump()
     End Sub
 

@@ -314,11 +314,57 @@ Namespace Foxtable
         End Function
     End Class
 
+    ' The rows a Table shows. Its filter and sort set (even to what they were) pick the DataView's
+    ' rows anew; else the rows shown keep their places while they are in the table, and rows new
+    ' to the DataView (added, or brought into its filter by an edit) come in at its places for
+    ' them: an edit neither drops nor moves a shown row.
+    Friend Class ShownRows
+        Inherits System.ComponentModel.BindingList(Of System.Data.DataRowView)
+        Implements System.ComponentModel.ITypedList
+        Friend ReadOnly Live As System.Data.DataView
+        Private Setting As Boolean
+        Friend Sub New(live As System.Data.DataView)
+            Me.Live = live
+            AddHandler live.ListChanged, Sub() If Not Setting Then Take(False)
+        End Sub
+        Friend Sub Apply(filter As String, sort As String)
+            Setting = True
+            Live.RowFilter = filter
+            Live.Sort = sort
+            Setting = False
+            Take(True)
+        End Sub
+        Private Sub Take(all As Boolean)
+            Dim rows = Live.Cast(Of System.Data.DataRowView)().ToList()
+            If Not all Then
+                Dim kept = Me.Where(Function(r) (r.Row.RowState And (System.Data.DataRowState.Deleted Or System.Data.DataRowState.Detached)) = 0).ToList()
+                Dim had As New HashSet(Of System.Data.DataRow)(kept.Select(Function(r) r.Row))
+                For i = 0 To rows.Count - 1
+                    If Not had.Contains(rows(i).Row) Then kept.Insert(Math.Min(i, kept.Count), rows(i))
+                Next
+                rows = kept
+            End If
+            ' The same rows in the same order show nothing anew.
+            If rows.Select(Function(r) r.Row).SequenceEqual(Me.Select(Function(r) r.Row)) Then Return
+            RaiseListChangedEvents = False
+            Clear()
+            rows.ForEach(AddressOf Add)
+            RaiseListChangedEvents = True
+            ResetBindings()
+        End Sub
+        Public Function GetItemProperties(accessors() As System.ComponentModel.PropertyDescriptor) As System.ComponentModel.PropertyDescriptorCollection Implements System.ComponentModel.ITypedList.GetItemProperties
+            Return CType(Live, System.ComponentModel.ITypedList).GetItemProperties(accessors)
+        End Function
+        Public Function GetListName(accessors() As System.ComponentModel.PropertyDescriptor) As String Implements System.ComponentModel.ITypedList.GetListName
+            Return Live.Table.TableName
+        End Function
+    End Class
+
     ' A view over a DataTable: filter, sort, position and current row; shown by a grid.
     Public Class Table
         Public ReadOnly Property Name As String
         Public ReadOnly Property DataTable As DataTable
-        Friend ReadOnly View As System.Data.DataView
+        Friend ReadOnly View As ShownRows
         Friend ReadOnly Binding As New System.Windows.Forms.BindingSource()
         Friend Part As Part
         Friend ReadOnly CheckedRows As New HashSet(Of System.Data.DataRow)
@@ -329,30 +375,31 @@ Namespace Foxtable
             Me.Name = name
             Me.DataTable = dataTable
             Me.Part = part
-            View = New System.Data.DataView(dataTable.Base)
+            View = New ShownRows(New System.Data.DataView(dataTable.Base))
             Binding.DataSource = View
             AddHandler Binding.PositionChanged, AddressOf OnPositionChanged
             AddHandler View.ListChanged, AddressOf OnListChanged
+            ' The grid shows new values, also of a row that its filter no longer picks.
+            AddHandler dataTable.Base.RowChanged, Sub() Grid?.Invalidate()
         End Sub
 
         Public ReadOnly Property Rows As New RowCollection(Me)
 
         Public Property Filter As String
             Get
-                Return View.RowFilter
+                Return View.Live.RowFilter
             End Get
             Set(value As String)
-                View.RowFilter = value
-                Binding.ResetBindings(False)
+                View.Apply(value, Sort)
             End Set
         End Property
 
         Public Property Sort As String
             Get
-                Return View.Sort
+                Return View.Live.Sort
             End Get
             Set(value As String)
-                View.Sort = value
+                View.Apply(Filter, value)
             End Set
         End Property
 
@@ -432,6 +479,13 @@ Namespace Foxtable
             Filter = ""
         End Sub
 
+        ' A form's new grid shows its view afresh: every row, unsorted, the first current (which
+        ' raises PositionChanged as any move does).
+        Friend Sub Afresh()
+            View.Apply("", "")
+            Position = 0
+        End Sub
+
         Public Function GetCheckedRows() As List(Of Row)
             Dim l As New List(Of Row)
             For Each r In Rows
@@ -441,7 +495,7 @@ Namespace Foxtable
         End Function
 
         Public Function Compute(expression As String, Optional filter As String = "") As Object
-            Dim f = View.RowFilter
+            Dim f = View.Live.RowFilter
             If filter <> "" Then f = If(f = "", filter, "(" & f & ") And (" & filter & ")")
             Return DataTable.Compute(expression, f)
         End Function

@@ -527,12 +527,14 @@ Namespace Foxtable.WinForm
     End Class
 
     ' A grid on a form: the Table named <form>_<control>, or with Shows="表" the Table 表 itself
-    ' (choosing a row in it moves that Table's Current).
+    ' (choosing a row in it moves that Table's Current). A form is built anew for each opening
+    ' after a close, and so is its grid: a grid of the form's own view shows that view afresh.
     Public Class TableControl
         Inherits Control
         Public ReadOnly Property Table As Table
         Friend Sub New(table As Table)
             Me.Table = table
+            If table.Name <> table.DataTable.Name Then table.Afresh()
             Dim grid As New SWF.DataGridView With {.Width = 760, .Height = 300, .ReadOnly = True, .AllowUserToAddRows = False,
                 .SelectionMode = SWF.DataGridViewSelectionMode.FullRowSelect, .DataSource = table.Binding}
             Base = grid
@@ -548,11 +550,9 @@ Namespace Foxtable.WinForm
                     grid.InvalidateCell(e.ColumnIndex, e.RowIndex)
                 End Sub
             AddHandler grid.CellDoubleClick, Sub() Host.Raise(table.Part, "DoubleClick", New RowColEventArgs(table, table.Current))
-            AddHandler grid.CellFormatting,
-                Sub(s, e)
-                    If e.ColumnIndex = tick.Index AndAlso e.RowIndex >= 0 AndAlso e.RowIndex < table.View.Count Then e.Value = table.Rows(e.RowIndex).Checked
-                    Host.DrawCell(table, e)
-                End Sub
+            ' The grid draws a tick from the cell's value, which it asks for.
+            AddHandler grid.CellValueNeeded, Sub(s, e) If e.ColumnIndex = tick.Index AndAlso e.RowIndex < table.View.Count Then e.Value = table.Rows(e.RowIndex).Checked
+            AddHandler grid.CellFormatting, Sub(s, e) Host.DrawCell(table, e)
             AddHandler grid.DataBindingComplete, Sub() Host.HideOwnColumns(grid)
         End Sub
     End Class

@@ -51,9 +51,9 @@ Namespace Foxtable.XLS
         Private Shared Sub Fill(sheet As ISheet, firstRow As Integer, firstCol As Integer, tableName As String)
             Dim table As Foxtable.Table = Foxtable.GlobalProperties.Tables(tableName)
             If table Is Nothing Then Throw New ArgumentException("没有这个表: " & tableName)
-            Dim view As System.Data.DataView = table.View
+            Dim view = table.View
             Dim columns As New List(Of System.Data.DataColumn)()
-            For Each col As System.Data.DataColumn In view.Table.Columns
+            For Each col As System.Data.DataColumn In table.DataTable.Base.Columns
                 If Not col.ColumnName.StartsWith("_") Then columns.Add(col)
             Next
             ' The marker goes, also when the table has no rows.
