@@ -298,7 +298,13 @@ Namespace Foxtable.WinForm
             If Showing OrElse BoundTable Is Nothing OrElse BoundTable.Current Is Nothing Then Return
             Dim r = BoundTable.Current
             ' An empty box and a null column hold the same value.
-            If Not Object.Equals(If(r(BoundColumn), ""), If(value, "")) Then r(BoundColumn) = value
+            If Object.Equals(If(r(BoundColumn), ""), If(value, "")) Then Return
+            Try
+                r(BoundColumn) = value
+            Catch ex As ArgumentException
+                ' The column refuses a value of another kind: the box shows the column's value again.
+                Refresh()
+            End Try
         End Sub
 
         Public Overridable Property Value As Object
