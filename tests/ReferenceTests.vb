@@ -200,6 +200,30 @@ Public Class CustomerTests
                 Assert.Equal("保定市", Tables("客户资料").Current("市"))
             End Sub)
     End Sub
+
+    ' On empty tables, discarding the only new 开户行 or customer closes its form with no error box
+    ' and stores nothing; 客户资料修改 with no customer closes too.
+    <Fact>
+    Public Sub DiscardingTheOnlyNewRowClosesQuietly()
+        Run(Sub()
+                Start()
+                ' The form (and its ribbon button), its list, the list's 新增 and the form's 退出.
+                For Each f In {({"开户行", "开户行列表", "Button2", "Button2"}), ({"客户资料", "客户列表", "Button3", "Button5"})}
+                    Ribbon(f(0))
+                    Click(f(1), f(2))
+                    Type(f(0), "TextBox1", "临时")
+                    Yes()
+                    Click(f(0), f(3))
+                    Assert.False(Forms(f(0)).Opened)
+                Next
+                Click("客户列表", "Button2")
+                Forms("客户资料修改").BaseForm.Close()
+                Assert.False(Forms("客户资料修改").Opened)
+                Assert.Equal({"不保存退出?", "当前客户信息未保存确认退出?"}, Messages)
+                Ribbon("保存全部数据")
+                Assert.Equal(0L, Sql("select (select count(*) from [开户行]) + (select count(*) from [客户资料])"))
+            End Sub)
+    End Sub
 End Class
 
 ' Job 8: bank accounts (开户行列表, 开户行; part 003_My on 开户行列表_table1).

@@ -322,9 +322,11 @@ Partial Public Module UserCode
     Public Sub BeforeClose_7017c548(ByVal e As Foxtable.FormEventArgs)
         ' A row just created by AddNew also counts as changed, so a new customer must be saved or
         ' deleted before this form can close.
-        If Tables("客户资料").Current.DataRow.RowState <> DataRowState.Unchanged Then
-            MessageBox.Show("请先<保存>或者<删除>数据后再退出!")
-            e.Cancel = True
+        If Tables("客户资料").Rows.Count > 0 Then
+            If Tables("客户资料").Current.DataRow.RowState <> DataRowState.Unchanged Then
+                MessageBox.Show("请先<保存>或者<删除>数据后再退出!")
+                e.Cancel = True
+            End If
         End If
     End Sub
 

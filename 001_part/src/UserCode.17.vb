@@ -120,9 +120,11 @@ Partial Public Module UserCode '用户代码,请不要改动本行
     Public Sub BeforeClose_8033204f(ByVal e As FormEventArgs)
         ' Any pending change to the current 开户行 row (added, modified or deleted) blocks closing
         ' until it is saved.
-        If GlobalProperties.Tables("开户行").Current.DataRow.RowState <> DataRowState.Unchanged Then
-            MessageBox.Show("请先<保存>数据后再退出!")
-            e.Cancel = True
+        If GlobalProperties.Tables("开户行").Rows.Count > 0 Then
+            If GlobalProperties.Tables("开户行").Current.DataRow.RowState <> DataRowState.Unchanged Then
+                MessageBox.Show("请先<保存>数据后再退出!")
+                e.Cancel = True
+            End If
         End If
     End Sub
 

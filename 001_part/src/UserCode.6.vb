@@ -13,9 +13,11 @@ Partial Public Module UserCode
 
 
     Public Sub BeforeClose_2c51116c(ByVal e As Foxtable.FormEventArgs) '窗体即将关闭 FormBeforeClose
-        If GlobalProperties.Tables("客户资料").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then
-            MessageBox.Show("请先<保存>或者<删除>数据后再退出!")
-            e.Cancel = True
+        If GlobalProperties.Tables("客户资料").Rows.Count > 0 Then
+            If GlobalProperties.Tables("客户资料").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then
+                MessageBox.Show("请先<保存>或者<删除>数据后再退出!")
+                e.Cancel = True
+            End If
         End If
     End Sub
 
