@@ -18,6 +18,23 @@ Public Class TableTests
     End Sub
 
     <Fact>
+    Public Sub ASlipMovedToAnotherDateTakesItsNextNumberAndKeepsItWhenTheDateIsWrittenAgain()
+        Run(Sub()
+                Start()
+                For Each kind In {("支票", "z"), ("电汇单", "d"), ("进账单", "j"), ("贷记凭证", "d")}
+                    Dim t = Tables(kind.Item1)
+                    Dim first = t.AddNew(), moved = t.AddNew()
+                    first("开票日期") = New Date(2026, 3, 14)
+                    moved("开票日期") = New Date(2026, 3, 14)
+                    ' The same date again, as a bound box writes it: as text (an equal value raises no event).
+                    first("开票日期") = "2026-03-14"
+                    moved("开票日期") = "2026-03-14"
+                    Assert.Equal({kind.Item2 & "260314-01", kind.Item2 & "260314-02"}, {first("编号"), moved("编号")})
+                Next
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub LookUpsFillTheSlipAndNoMatchLeavesIt()
         Run(Sub()
                 Start(Account, Customer)
@@ -59,6 +76,11 @@ Public Class TableTests
                 Assert.Equal(False, old("使用否"))
                 Assert.Equal("", old("开具单位"))
                 Assert.Contains("支票号码已经变更确认吗?", Messages)
+                old("使用否") = True
+                cheque("支票号码") = "10001"
+                cheque("类别") = "现金支票"
+                Assert.Equal("", cheque("支票号码"))
+                Assert.Equal(False, old("使用否"))
             End Sub)
     End Sub
 

@@ -44,10 +44,10 @@ Public Module UserCode
                 e.DataRow.Item("编号") = Nothing
             Else
                 Dim s3 As String = Format(e.DataRow.Item("开票日期"), "yyMMdd")
-                If e.DataRow.Item("编号").startswith(s3) = False Then
+                If e.DataRow.Item("编号").startswith("d" & s3) = False Then
                     ' Max runs on the serial text, and two-digit zero padding keeps text order
                     ' equal to numeric order.
-                    Dim s As String = e.DataTable.Compute("Max(编号)", "开票日期 = #" & e.DataRow.Item("开票日期") & "#")
+                    Dim s As String = e.DataTable.Compute("Max(编号)", "开票日期 = #" & e.DataRow.Item("开票日期") & "# And 编号 <> '" & e.DataRow.Item("编号") & "'")
                     Dim n As Integer
                     ' An empty max means no slip exists yet for this date, so numbering starts at
                     ' 01.

@@ -32,10 +32,10 @@ Public Module UserCode
             Else
 
                 Dim str As String = Format(e.DataRow("开票日期"), "yyMMdd")
-                If e.DataRow("编号").StartsWith(str) = False Then
+                If e.DataRow("编号").StartsWith("j" & str) = False Then
                     ' Sequences are zero-padded to two digits, so the string maximum is the
                     ' highest number issued for this date.
-                    Dim max As String = e.DataTable.Compute("Max(编号)", "开票日期 = #" & e.DataRow("开票日期") & "#")
+                    Dim max As String = e.DataTable.Compute("Max(编号)", "开票日期 = #" & e.DataRow("开票日期") & "# And 编号 <> '" & e.DataRow("编号") & "'")
                     Dim i As Integer
                     If max > "" Then
                         ' Numbers look like "j240315-07", so characters 8 and 9 hold the daily

@@ -22,8 +22,8 @@ Public Module UserCode
                 Dim count As Integer
                 Dim maxbh As String
                 str = Format(e.DataRow("开票日期"), "yyMMdd")
-                If e.DataRow("编号").StartsWith(str) = False Then
-                    maxbh = e.DataTable.Compute("Max(编号)", "开票日期 = #" & e.DataRow("开票日期") & "#")
+                If e.DataRow("编号").StartsWith("z" & str) = False Then
+                    maxbh = e.DataTable.Compute("Max(编号)", "开票日期 = #" & e.DataRow("开票日期") & "# And 编号 <> '" & e.DataRow("编号") & "'")
                     If maxbh > "" Then
                         ' The number has the form "z" + yyMMdd + "-" + two digits, so characters
                         ' 8–9 are the day's counter. For example, "z250314-07" gives 07 + 1 = 8.
@@ -54,8 +54,7 @@ Public Module UserCode
 
         dt = GlobalProperties.Tables("支票").Current
         If e.DataCol.Name = "支票号码" Then
-            ' Clearing the number skips this, so the old number stays marked as used.
-            If e.DataRow("支票号码") <> "" Then
+            If e.OldValue & "" <> "" Then
                 ' Looks up the replaced (old) number so it can be released: its issue time and
                 ' unit are cleared and it is marked unused. The message does not cancel the
                 ' change.

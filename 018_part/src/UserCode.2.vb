@@ -35,10 +35,10 @@ Partial Module UserCode
                 e.DataRow("编号")=Nothing
             Else            
                 Dim fdp As String=Format(e.DataRow("开票日期"),"yyMMdd")
-                If e.DataRow("编号").StartsWith(fdp)=False Then
+                If e.DataRow("编号").StartsWith("d"&fdp)=False Then
                     Dim dn As Integer
-                    ' Highest existing number among rows with the same date.
-                    Dim ordhh As String = e.DataTable.Compute("Max(编号)","开票日期 = #" & e.DataRow("开票日期") & "#")
+                    ' Highest existing number among the other rows with the same date.
+                    Dim ordhh As String = e.DataTable.Compute("Max(编号)","开票日期 = #" & e.DataRow("开票日期") & "# And 编号 <> '" & e.DataRow("编号") & "'")
                     If ordhh>"" Then
                         ' The counter is the two digits after the 8-character prefix "d", yyMMdd,
                         ' "-", so "-07" gives 8.
