@@ -69,6 +69,11 @@ Public Class ChequeEntryTests
             Click(Entry, "Button2")
             Assert.Equal({"302", 1234567.89, "财务部"}, Db("支票", "支票号码", "10001", "内码", "金额", "收款人L"))
             Assert.Equal({True, "甲公司"}, Db("支票号码", "支票号码", "10001", "使用否", "开具单位"))
+            ' An edit of the saved cheque left with No is dropped, the cheque kept.
+            Type(Entry, "TextBox3", "1")
+            Click(Entry, "Button9")
+            Ribbon("保存全部数据")
+            Assert.Equal(1234567.89, Db("支票", "支票号码", "10001", "金额")(0))
         End Sub)
     End Sub
 
@@ -137,7 +142,7 @@ End Class
 Public Class ChequePrintTests
     <Fact> Public Sub SavedChequePrintsFromItsLayoutRow()
         Run(Sub()
-            Start(Basics(Setting("默认打印机", "票据打印机"), Layout("302", 5, 40), Cheque(1, 0, "甲公司", 1234567.89), {"update [支票] set 开票日期 = ?", New Date(2026, 10, 20)}))
+            Start(Basics(Setting("默认打印机", "票据打印机"), Setting("显示零", "是"), Layout("302", 5, 40), Cheque(1, 0, "甲公司", 1234567.89), {"update [支票] set 开票日期 = ?", New Date(2026, 10, 20)}))
             OpenInList(1)
             Click(Lst, "Button5")
             Click(Edit, "Button2")
@@ -154,6 +159,9 @@ Public Class ChequePrintTests
             Assert.Equal({Watermark}, Messages)
             Click(View, "Button2")
             Assert.NotEqual(page, Foxtable.PrintDoc.LastFile)
+            ' With 显示零 = 是, January the 5th takes a leading 零 in month and day.
+            Tables("支票").Current("开票日期") = New Date(2026, 1, 5)
+            Assert.Equal("零壹|零伍", Shows(View, "月", "日"))
         End Sub)
     End Sub
 
@@ -161,20 +169,27 @@ Public Class ChequePrintTests
         Run(Sub()
             Start(Basics(Layout("302", 0, 0), Cheque(1, 0, "甲公司", 5000),
                     Cheque(2, 0, "乙公司", 5000.5), Cheque(3, 0, "丙公司", 10, "999")))
-            ' No default printer: the settings open, the page is drawn; 5000 has no watermark.
+            ' No default printer: the settings open, nothing is printed; with one, 5000 has no watermark.
             OpenInList(1)
             Click(Lst, "Button5")
             Click(Edit, "Button2")
-            Click(View, "Button1")
+            Dim before = Foxtable.PrintDoc.LastFile
+            Click(View, "Button2")
             Assert.Equal("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", Last())
             Assert.True(Forms("系统设置").Opened)
+            Assert.Equal(before, Foxtable.PrintDoc.LastFile)
             Forms("系统设置").Close()
+            DataTables("系统设置").Find("列名 = '默认打印机'")("列值") = "P1"
+            Messages.Clear()
+            Click(View, "Button1")
+            Assert.Empty(Messages)
+            Assert.NotEqual(before, Foxtable.PrintDoc.LastFile)
             OpenInList(2)
             Click(View, "Button1")
             Assert.Equal(Watermark, Last())
             ' No layout of the cheque's 内码: no page; 打印格式 offers a new layout.
             OpenInList(3)
-            Dim before = Foxtable.PrintDoc.LastFile
+            before = Foxtable.PrintDoc.LastFile
             Click(View, "Button1")
             Assert.StartsWith("当前单据未定义打印格式", Last())
             Assert.Equal(before, Foxtable.PrintDoc.LastFile)

@@ -76,6 +76,11 @@ Public Class CreditEntryTests
             Assert.Equal({"当前单据保存成功"}, Messages)
             Assert.Equal("3", Vouchers.Current("内码"))
             Assert.Equal(1234.56, Sql("select 金额 from {贷记凭证} where 编号 = ?", Numbered("d", 2)))
+            ' An edit of the saved voucher left with No is dropped, the voucher kept.
+            Type(DE, "金额", "99")
+            Click(DE, "Button8")
+            Ribbon("保存全部数据")
+            Assert.Equal(1234.56, Sql("select 金额 from {贷记凭证} where 编号 = ?", Numbered("d", 2)))
         End Sub)
     End Sub
 
@@ -151,9 +156,14 @@ Public Class CreditPrintTests
             DoubleClick(DL, "Table1", 0)
             Assert.Equal("贰零贰陆|零壹拾|零贰拾|壹仟贰佰叁拾肆元伍角陆分|￥1234.56", Shows(DP, "年", "月", "日", "金额大写", "小写金额"))
             Assert.Equal("|||￥|1|2|3|4|5|6", Digits(DP))
+            Dim before = Foxtable.PrintDoc.LastFile
             Click(DP, "Button1")
             Assert.Single(Messages)
             Said("未设置默认打印")
+            Assert.Equal(before, Foxtable.PrintDoc.LastFile)
+            DataTables("系统设置").Find("列名 = '默认打印机'")("列值") = "P1"
+            Click(DP, "Button1")
+            Assert.Single(Messages)
             Dim page = Foxtable.PrintDoc.LastFile
             Assert.StartsWith(project & "Printed", page)
             ' The default places: the date, both parties, capitals, purpose, password, the digits

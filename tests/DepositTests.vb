@@ -60,9 +60,11 @@ Public Class DepositEntryTests
             Next
             Click(F, "Button2")
             Assert.Equal("当前单据保存成功", Said())
+            ' An edit of the saved slip left with No is dropped, the slip kept.
+            Type(F, "票据号码", "3")
+            Click(F, "Button7")
+            Ribbon("保存全部数据")
             Assert.Equal("3", Sql("select 内码 from {进账单} where 编号 = ? and 金额 = ? and 票据号码 = ?", Numbered("j", 1), 12345.67, "2"))
-            Click(F, "Button1")
-            Assert.Equal(Numbered("j", 2), Tables("进账单").Current("编号"))
         End Sub)
     End Sub
 
@@ -92,6 +94,10 @@ Public Class DepositEntryTests
             Click(F, "Button2")
             Assert.Equal("票据类型(张数/号码) 未输入是否继续? | 若想增加单据请先<保存按钮>或者<删除按钮>! | 票据类型(张数/号码) 未输入是否继续? | 取内码出错,请检查单位开户行信息是否正确!", Said())
             Assert.Equal(0L, Sql("select count(*) from {进账单}"))
+            ' A cleared year box empties the date: the date boxes show nothing.
+            Messages.Clear()
+            Type(F, "年", "")
+            Assert.Equal("|", Said() & "|" & Shown(F, "日"))
         End Sub)
     End Sub
 
@@ -162,9 +168,13 @@ Public Class DepositPrintTests
             Const L = "进账单修改列表"
             Ribbon(L)
             Tables(L & "_table1").Position = 0
+            Dim before = Foxtable.PrintDoc.LastFile
             Click(L, "Button7")
             Assert.Equal("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", Said())
             Assert.True(Forms("系统设置").Opened)
+            Assert.Equal(before, Foxtable.PrintDoc.LastFile)
+            DataTables("系统设置").Find("列名 = '默认打印机'")("列值") = "P1"
+            Click(L, "Button7")
             Assert.Equal(0, Ink(105, 38, 20, 8))
             Assert.True(Ink(208, 48) > 0)
             Dim page = Foxtable.PrintDoc.LastFile
@@ -428,7 +438,7 @@ Public Class DepositLayoutTests
         Run(Sub()
             For Each k In {"进账单打印格式 进账格式列表 进账格式修改 进账格式默认 Button2 进账_pconf 年_X", "电汇单打印格式 电汇格式列表 电汇修改格式 电汇默认参数 Button2 电汇_pconf 年_X",
                            "贷记凭证打印格式 贷记格式列表 贷记格式修改 贷记默认参数 Button1 贷记_pconf 年_X", "支票打印格式 格式列表 修改打印参数 设置默认参数 Button2 支票_pconf 正_年_X",
-                           "电汇单打印格式 电汇格式列表 电汇修改格式 电汇修改格式 Button1 电汇_pconf 年_X"}.Select(Function(s) s.Split(" "c))
+                           "电汇单打印格式 电汇格式列表 电汇修改格式 电汇修改格式 Button1 电汇_pconf 年_X", "支票打印格式 格式列表 修改打印参数 修改打印参数 Button4 支票_pconf 正_年_X"}.Select(Function(s) s.Split(" "c))
                 Start(Layout("3"), LayoutRow("电汇_pconf", "88", "3"), LayoutRow("贷记_pconf", "88", "3"), Cheques.Layout("302", 0, 0))
                 Ribbon(k(0))
                 Click(k(1), "Button2")
@@ -439,7 +449,44 @@ Public Class DepositLayoutTests
                 Click(k(3), k(4))
                 Assert.True(Forms(k(3)).Opened, k(3))
                 Assert.Equal(was, Db(k(5), "内码", code, k(6)))
+                Assert.Equal("1", Shown(k(3), "年_X"))
             Next
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AnUnchangedLayoutSavedClosesWithoutASuccessMessage()
+        Run(Sub()
+            For Each k In {"进账单打印格式 进账格式列表 进账格式修改 进账格式修改 Button3", "进账单打印格式 进账格式列表 进账格式修改 进账格式默认 Button2", "电汇单打印格式 电汇格式列表 电汇修改格式 电汇修改格式 Button1",
+                           "电汇单打印格式 电汇格式列表 电汇修改格式 电汇默认参数 Button2", "贷记凭证打印格式 贷记格式列表 贷记格式修改 贷记默认参数 Button1"}.Select(Function(s) s.Split(" "c))
+                Start(Layout("3"), LayoutRow("电汇_pconf", "88", "3"), LayoutRow("贷记_pconf", "88", "3"))
+                Ribbon(k(0))
+                Click(k(1), "Button2")
+                If k(3) <> k(2) Then Key(k(2), SWF.Keys.Alt Or SWF.Keys.F12)
+                Messages.Clear()
+                Click(k(3), k(4))
+                Assert.False(Forms(k(3)).Opened, k(3))
+                Assert.Empty(Messages)
+            Next
+        End Sub)
+    End Sub
+
+    ' 删除格式 deletes the layout picked in its list, whatever form is in front, and nothing when the list is empty.
+    <Fact>
+    Public Sub DeleteTakesTheListedLayoutOnly()
+        Run(Sub()
+            Start(Icbc, Cheques.Layout("302", 0, 0))
+            Ribbon("支票打印格式")
+            Click("格式列表", "Button5")
+            Yes()
+            Click("格式列表", "Button3")
+            Assert.Equal({"", "1"}, {Listed("格式列表_table1", "内码"), CStr(Tables("银行列表").Rows.Count)})
+            Ribbon("进账单打印格式")
+            Messages.Clear()
+            Yes()
+            Click(L, "Button3")
+            Assert.Empty(Messages)
+            Answers.Clear()
         End Sub)
     End Sub
 End Class

@@ -95,7 +95,7 @@ Partial Public Module UserCode
         '出票人账号
         If F出票人账号.Value IsNot Nothing Then
             If Filter > "" Then Filter &= " And "
-            Filter &= ("汇款人_账号 = '" & F出票人账号.Value & "'")
+            Filter &= ("汇款人_账号 = '" & Replace(F出票人账号.Value, "'", "''") & "'")
         End If
 
         '金额下限
@@ -114,7 +114,7 @@ Partial Public Module UserCode
         '收款人
         If F收款人.Value IsNot Nothing Then
             If Filter > "" Then Filter &= " And "
-            Filter &= ("收款人_全称 = '" & F收款人.Value & "'")
+            Filter &= ("收款人_全称 = '" & Replace(F收款人.Value, "'", "''") & "'")
         End If
         t.Filter = Filter
         t.AutoSizeCols(2)
@@ -350,6 +350,7 @@ Partial Public Module UserCode
             End If
         Else
             e.Form.Close()
+            Exit Sub
         End If
         ' The row is stamped with 内码 "88" as the default format; the restore handler looks up the
         ' same key in 电汇_pconf.

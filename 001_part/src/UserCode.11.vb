@@ -14,7 +14,7 @@ Partial Public Module UserCode
             tDate = Date.Today '将变量赋值为当前日期
             ' For example, on the 31st of a 31-day month the cutoff is the 1st of that month.
             tDate = tDate.AddDays(-30) ' tDate减去30天
-            Tables("进账单修改列表_table1").Filter = "[开票日期]>='# " & tDate & "#'"
+            Tables("进账单修改列表_table1").Filter = "[开票日期]>=#" & tDate & "#"
 
         End If
     End Sub
@@ -75,6 +75,7 @@ Partial Public Module UserCode
             End If
         Else
             e.Form.Close
+            Exit Sub
         End If
 
         '由于进账单公用一个录入窗体，所以需要给一些默认参数

@@ -94,7 +94,7 @@ Partial Module UserCode
 		pd.PageSetting.LeftMargin = 1
 		pd.PageSetting.BottomMargin = 1
 		pd.PageSetting.TopMargin = 1
-		pd.PageSetting.LeftMargin = 1
+		pd.PageSetting.RightMargin = 1
 
 
 		REM 纸张大小自定义
@@ -107,10 +107,11 @@ Partial Module UserCode
 		REM 获取默认打印机
 		Dim r1 As DataRow = DataTables("系统设置").Find("列名 = '默认打印机'", "", 0)
 		If r1("列值") = "" Then
-			' After this message the settings form opens, and printing goes on without a printer
-			' name being set.
+			' After this message the settings form opens, and nothing is printed until a printer
+			' is chosen there.
 			MessageBox.Show("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", "提示信息")
 			Forms("系统设置").Open()
+			Return
 		Else
 			pd.PrinterName = r1("列值")
 		End If

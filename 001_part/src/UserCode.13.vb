@@ -201,12 +201,12 @@ Partial Public Module UserCode
 #Region "支票登记窗体"
     Public Sub Click_6cda9717(ByVal e As Foxtable.ControlEventArgs)
         ' If the cheque table has no rows, the form just closes. A modified current row gets a
-        ' prompt: No deletes the whole current row, not just its edits, and Yes keeps the form
+        ' prompt: No discards its unsaved edits (a new row is dropped), and Yes keeps the form
         ' open until the user saves.
         If Tables("支票").Rows.Count > 0 Then
             If Tables("支票").Current.DataRow.RowState <> DataRowState.Unchanged Then
                 If MessageBox.Show("当前单据已经修改过,是否保存当前单据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = DialogResult.No Then
-                    Tables("支票").Current.Delete()
+                    Tables("支票").Current.Reject()
                     e.Form.Close()
                 Else
                     MessageBox.Show("请点击保存按钮保存", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -258,8 +258,8 @@ Partial Public Module UserCode
             ' The counts come from the DataTable, so the 30-day Filter set above does not narrow
             ' the total.
             str = str & "总开具数:" & Tables("进账单修改列表_table1").DataTable.Compute("Count(编号)") & "张           "
-            str = str & "近一个月开票:" & Tables("进账单修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= '#" & day1 & "#'") & "张            "
-            str = str & "近半年开票:" & Tables("进账单修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= '#" & Date.Today.AddDays(-180.0) & "#'") & "张          "
+            str = str & "近一个月开票:" & Tables("进账单修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & day1 & "#") & "张            "
+            str = str & "近半年开票:" & Tables("进账单修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & Date.Today.AddDays(-180.0) & "#") & "张          "
             str = str & "客户数量:" & Tables("客户资料").DataTable.Compute("Count(序号)") & "个"
             e.Form.Controls("Label4").text = str
         End If
@@ -436,7 +436,7 @@ Partial Public Module UserCode
         Else
             ' Wraps the text in * wildcards, so "abc" matches any 单位名称 containing abc. Empty text
             ' clears the filter.
-            str = "'*" & str & "*'"
+            str = "'*" & Replace(str, "'", "''") & "*'"
             t.Filter = "单位名称 Like " & str & " "
         End If
     End Sub
@@ -486,8 +486,8 @@ Partial Public Module UserCode
         Dim str As String
         If Forms("贷记凭证修改列表").Opened Then
             str = "总开具数:" & Tables("贷记凭证修改列表_table1").DataTable.Compute("Count(编号)") & "张          "
-            str = str & "近一个月开票:" & Tables("贷记凭证修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= '#" & day1 & "#'") & "张          "
-            str = str & "近半年开票:" & Tables("贷记凭证修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= '#" & Date.Today.AddDays(-180.0) & "#'") & "张         "
+            str = str & "近一个月开票:" & Tables("贷记凭证修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & day1 & "#") & "张          "
+            str = str & "近半年开票:" & Tables("贷记凭证修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & Date.Today.AddDays(-180.0) & "#") & "张         "
             e.Form.Controls("Label4").text = str & "客户数量:" & Tables("客户资料").DataTable.Compute("Count(序号)") & "个"
         End If
         Tables("贷记凭证修改列表_table1").Sort = "编号 desc"

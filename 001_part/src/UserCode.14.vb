@@ -96,7 +96,7 @@ Partial Public Module UserCode
     End Sub
 
     Sub Click_7ce0322f(ByVal e As Foxtable.ControlEventArgs)
-        If CurrentTable.Rows.Count > 0 Then
+        If Tables("进账单").Rows.Count > 0 Then
             If MessageBox.Show("是否删除当前单据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 Tables("进账单").Current.Delete()
             Else

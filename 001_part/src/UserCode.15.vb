@@ -38,18 +38,18 @@ Partial Module UserCode
             dtb = Foxtable.GlobalProperties.DataTables.Item("系统设置")
 
             drower = dtb.Find("列名 = '默认打印机'", "", 0)
-            ' With no default printer stored, the settings form is opened but printing still goes
-            ' ahead with PrinterName left unset.
+            ' With no default printer stored, the settings form is opened and nothing is printed.
             If drower.Item("列值") = "" Then
                 MessageBox.Show("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", "提示信息")
                 Foxtable.GlobalProperties.Forms("系统设置").Open()
+                Return
             Else
                 pd.PrinterName = drower.Item("列值")
             End If
             pd.PageSetting.LeftMargin = 1
             pd.PageSetting.BottomMargin = 1
             pd.PageSetting.TopMargin = 1
-            pd.PageSetting.LeftMargin = 1
+            pd.PageSetting.RightMargin = 1
             ' The 长度 column becomes the page width and 宽度 becomes the height. Val turns an empty
             ' or non-numeric cell into 0.
             pd.PageSetting.Width = Val(current.Item("长度"))
@@ -71,7 +71,8 @@ Partial Module UserCode
             a.CommandText = "select 列值 FROM [系统设置] WHERE 列名 = '显示零'"
             txt = a.ExecuteScalar
             ' Both branches spell 10 to 12 the same way, with 10 carrying a 零 prefix. In the
-            ' second branch, 3 to 9 are spelled out directly and only 1 and 2 go through CCNumber.
+            ' first branch 1 and 2 get a leading 零; in the second, 3 to 9 are spelled out directly
+            ' and only 1 and 2 go through CCNumber.
             If txt = "是" Then
                 Select Case drE.Item("开票日期").month
                     Case "12"
@@ -80,6 +81,8 @@ Partial Module UserCode
                         Render_MONTH.Text = "壹拾壹"
                     Case "10"
                         Render_MONTH.Text = "零壹拾"
+                    Case "1", "2"
+                        Render_MONTH.Text = "零" & ChineseFunctions.CCNumber(drE.Item("开票日期").month)
                     Case Else
                         Render_MONTH.Text = ChineseFunctions.CCNumber(drE.Item("开票日期").month)
                 End Select
@@ -114,9 +117,9 @@ Partial Module UserCode
             pd.Body.Children.add(Render_MONTH)
 
             Dim Render_DAY = New RenderText()
-            ' The days 10, 20 and 30 get a 零 prefix before the spelled-out number, and all other
-            ' days are converted as they are.
-            If drE.Item("开票日期").day = "10" OrElse drE.Item("开票日期").day = "20" Then
+            ' The days 1 to 10, 20 and 30 get a 零 prefix before the spelled-out number, and all
+            ' other days are converted as they are.
+            If drE.Item("开票日期").day < 10 OrElse drE.Item("开票日期").day = "10" OrElse drE.Item("开票日期").day = "20" Then
                 Render_DAY.Text = "零" & ChineseFunctions.CCNumber(drE.Item("开票日期").day)
             ElseIf drE.Item("开票日期").day = "30" Then
                 Render_DAY.Text = "零" & ChineseFunctions.CCNumber(drE.Item("开票日期").day)

@@ -62,7 +62,7 @@ Partial Module UserCode
                 pd.PageSetting.BottomMargin = 1
                 pd.PageSetting.TopMargin = 1
 
-                pd.PageSetting.LeftMargin = 1
+                pd.PageSetting.RightMargin = 1
                 ' The page width comes from 长度 and the height from 宽度. Val turns a blank or
                 ' non-numeric cell into 0.
                 pd.PageSetting.Width = Val(.Item("长度"))
@@ -71,11 +71,12 @@ Partial Module UserCode
                 rt.Height = "Parent.Height"
 
                 Dim row1 As Foxtable.DataRow = Foxtable.GlobalProperties.DataTables("系统设置").Find("列名 = '默认打印机'")
-                ' When no default printer is stored, the settings form is opened, but this run
-                ' still goes on to print without assigning PrinterName.
+                ' When no default printer is stored, the settings form is opened and nothing is
+                ' printed.
                 If row1("列值") = "" Then '采用手动选择打印机
                     MessageBox.Show("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", "提示信息")
                     Foxtable.GlobalProperties.Forms("系统设置").Open()
+                    Return
                 Else
                     pd.PrinterName = row1("列值")
                 End If

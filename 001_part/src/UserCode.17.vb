@@ -208,7 +208,7 @@ Partial Public Module UserCode '用户代码,请不要改动本行
         ' one other format exists.
         If GlobalProperties.DataTables("电汇_pconf").Select("[内码]<>'88' and [内码]<>'77'").Count > 0 Then
             If MessageBox.Show("确认删除当前格式吗?", "确认?", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                GlobalProperties.CurrentTable.Current.Delete()
+                GlobalProperties.Tables("电汇格式列表_table1").Current.Delete()
             Else
                 e.Cancel = True
             End If
@@ -269,6 +269,7 @@ Partial Public Module UserCode '用户代码,请不要改动本行
             End If
         Else
             e.Form.Close()
+            Exit Sub
         End If
         GlobalProperties.DataTables("进账_pconf").Save()
         ' Reloading after the save refreshes the table from the database.

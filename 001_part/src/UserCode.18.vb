@@ -307,6 +307,7 @@ Partial Public Module UserCode
             End If
         Else
             e.Form.Close()
+            Exit Sub
         End If
         DataTables("电汇_pconf").Save()
         DataTables("电汇_pconf").Load(True)

@@ -348,7 +348,7 @@ Partial Module UserCode
     ''' Shows the month as two digits, so 3 becomes "03".
     ''' </summary>
     Sub DataFormat_947ad493(ByVal e As Foxtable.BindingEventArgs)
-        e.Value = Format(e.Value.month, "00")
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.month, "00")
     End Sub
 
     Sub AfterLoad_94913510(ByVal e As Foxtable.FormEventArgs)
@@ -376,10 +376,10 @@ Partial Module UserCode
     End Sub
 
     Sub Click_9556d132(ByVal e As Foxtable.ControlEventArgs)
-        ' When only the '88' row is left, nothing is deleted.
-        If GlobalProperties.DataTables("进账_pconf").Select("[内码]<>'88'").Count > 0 Then
+        ' When only the '88' and '77' rows are left, nothing is deleted.
+        If GlobalProperties.DataTables("进账_pconf").Select("[内码]<>'88' and [内码]<>'77'").Count > 0 Then
             If MessageBox.Show("确认删除当前格式吗?", "确认?", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
-                GlobalProperties.CurrentTable.Current.Delete()
+                GlobalProperties.Tables("进账格式列表_table1").Current.Delete()
             Else
                 e.Cancel = True
             End If

@@ -242,7 +242,7 @@ Partial Public Module UserCode
 
     ''' <summary>
     ''' Shows the month of 开票日期 in capital numerals and reads the 显示零 setting on every format call.
-    ''' October gives 零壹拾 in both modes. Months 1 and 2 always fall through to CCNumber.
+    ''' October gives 零壹拾 in both modes; months 1 and 2 get a leading 零 with 显示零 = 是.
     ''' </summary>
     Public Sub DataFormat_1df5e2bf(ByVal e As Foxtable.BindingEventArgs)
         Dim R1 As Row = GlobalProperties.Tables("贷记凭证").Current
@@ -251,8 +251,8 @@ Partial Public Module UserCode
         Cmd.ConnectionName = "data"
         Cmd.CommandText = "select 列值 FROM [系统设置] WHERE 列名 = '显示零'"
         显示零 = Cmd.ExecuteScalar()
-        ' With 显示零 = 是, every month from 1 to 9 goes through CCNumber. Otherwise months 3 to 9 are
-        ' spelled out explicitly.
+        ' With 显示零 = 是, months 1 and 2 get a leading 零 and 3 to 9 go through CCNumber. Otherwise
+        ' months 3 to 9 are spelled out explicitly.
         If 显示零 = "是" Then
             Select Case R1.Item("开票日期").month
                 Case "12"
@@ -261,6 +261,8 @@ Partial Public Module UserCode
                     e.Value = "壹拾壹"
                 Case "10"
                     e.Value = "零壹拾"
+                Case "1", "2"
+                    e.Value = "零" & Foxtable.ChineseFunctions.CCNumber(R1.Item("开票日期").month)
                 Case Else
                     e.Value = Foxtable.ChineseFunctions.CCNumber(R1.Item("开票日期").month)
             End Select

@@ -251,7 +251,7 @@ Partial Public Module UserCode
     '汇款日期转换
     Sub DataFormat_9e8dda73(ByVal e As Foxtable.BindingEventArgs)
         ' Only the year of the date is shown.
-        e.Value = e.Value.Year
+        If e.Value IsNot Nothing Then e.Value = e.Value.Year
     End Sub
 
     '收款行名
@@ -286,7 +286,7 @@ Partial Public Module UserCode
             Dim lastdate As Date
             lastdate = Todaydate.AddDays(-180)
             ' Shows only slips dated in the last 180 days.
-            Tables("进账单修改列表_table1").Filter = "[开票日期]>='# " & lastdate & "#'"
+            Tables("进账单修改列表_table1").Filter = "[开票日期]>=#" & lastdate & "#"
             Tables("进账单修改列表_table1").AutoSizeCols(2)
         End If
     End Sub
@@ -362,7 +362,7 @@ Partial Public Module UserCode
         ' confirmation first.
         If DataTables("支票_pconf").Select("[内码]<>'8888'").Count>0 then
             if MessageBox.Show("确认删除当前格式吗?", "确认?", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                CurrentTable.Current.Delete()
+                Tables("格式列表_table1").Current.Delete()
             Else
 
             end if
@@ -395,10 +395,10 @@ Sub Click_a509c4b9(ByVal e As Foxtable.ControlEventArgs)
 
             ' If the setting is neither "是" nor "否", the filter is left unchanged.
             if ty="是" then
-                Tables("支票修改列表_table1").Filter = "[开票日期]>='# " & lastdate & "#'"
+                Tables("支票修改列表_table1").Filter = "[开票日期]>=#" & lastdate & "#"
 
             elseif ty="否" then
-                Tables("支票修改列表_table1").Filter = "[开票日期]>='# " & lastdate & "#'and [作废]=false"
+                Tables("支票修改列表_table1").Filter = "[开票日期]>=#" & lastdate & "# and [作废]=false"
 
             end if
         End If

@@ -79,10 +79,10 @@ Partial Public Module UserCode
     Public Sub Click_a9224bd6(ByVal e As Foxtable.ControlEventArgs)
         If Tables("贷记凭证").Rows.Count > 0 Then
             If Tables("贷记凭证").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then
-                ' Answering No deletes the current slip. Answering Yes keeps the form open so the
-                ' user can save.
+                ' Answering No discards the slip's unsaved edits (a new slip is dropped). Answering
+                ' Yes keeps the form open so the user can save.
                 If MessageBox.Show("当前单据已经修改过,是否保存当前单据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = System.Windows.Forms.DialogResult.No Then
-                    Tables("贷记凭证").Current.Delete()
+                    Tables("贷记凭证").Current.Reject()
                     e.Form.Close()
                 Else
                     MessageBox.Show("请点击<保存>按钮保存", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -118,7 +118,7 @@ Partial Public Module UserCode
         ' An empty name skips the check. A non-empty name must already exist in 客户资料.
         If danweiName <> "" Then '单位名称不能为空
 
-            Dim dr = DataTables("客户资料").Find("单位名称 = '" & danweiName & "'", "", 0)
+            Dim dr = DataTables("客户资料").Find("单位名称 = '" & Replace(danweiName, "'", "''") & "'", "", 0)
             If dr Is Nothing Then
                 MessageBox.Show("您输入的客户名称在系统中不存在,请点击右边的<...>按钮添加单位后再选择此单位!", "提示信息:输入的单位不存在", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 e.Form.Controls("收款人全称").Select()
@@ -136,9 +136,9 @@ Partial Public Module UserCode
         currentRow = Tables("支票").Current
 
 
-        ' On Chinese cheques, days 10, 20 and 30 are written with a leading 零, so day 20 becomes
+        ' On Chinese cheques, days 1 to 10, 20 and 30 are written with a leading 零, so day 20 becomes
         ' "零" followed by the uppercase form of 20. Every other day is converted as it is.
-        If currentRow("开票日期").day = "10" OrElse currentRow("开票日期").day = "20" Then
+        If currentRow("开票日期").day < 10 OrElse currentRow("开票日期").day = "10" OrElse currentRow("开票日期").day = "20" Then
             e.Value = "零" & ChineseFunctions.CCNumber(currentRow("开票日期").day)
         Else
             If currentRow("开票日期").day = "30" Then
@@ -204,7 +204,7 @@ Partial Public Module UserCode
 
     Public Sub DataFormat_b0049cf6(ByVal e As Foxtable.BindingEventArgs)
         ' Day is zero-padded to two digits, so 5 becomes "05".
-        e.Value = Format(e.Value.Day, "00")
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.Day, "00")
     End Sub
 
     Public Sub Click_b06a3c51(ByVal e As Foxtable.ControlEventArgs)
@@ -212,12 +212,12 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub DataFormat_b0ec600d(ByVal e As Foxtable.BindingEventArgs)
-        e.Value = e.Value.year
+        If e.Value IsNot Nothing Then e.Value = e.Value.year
     End Sub
 
     Public Sub DataFormat_b0f0914c(ByVal e As Foxtable.BindingEventArgs)
         ' Month is zero-padded to two digits, so 3 becomes "03".
-        e.Value = Format(e.Value.month, "00")
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.month, "00")
     End Sub
 
     Public Sub Click_b1b390e3(ByVal e As Foxtable.ControlEventArgs)
@@ -343,8 +343,8 @@ Partial Public Module UserCode
             ' Counts cover the whole table, the last 30 days and the last 180 days, plus the total
             ' number of customers.
             e.Form.Controls("Label4").text = "总开具数:" & Tables("电汇单修改列表_table1").DataTable.Compute("Count(编号)") & "张           " & _
-                                                   "近一个月开票:" & Tables("电汇单修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= '#" & Date1 & "#'") & "张     " & _
-                                                    "近半年开票:" & Tables("电汇单修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= '#" & Date.Today.AddDays(-180) & "#'") & "张            " & "客户数量:" & Tables("客户资料").DataTable.Compute("Count(序号)") & "个"
+                                                   "近一个月开票:" & Tables("电汇单修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & Date1 & "#") & "张     " & _
+                                                    "近半年开票:" & Tables("电汇单修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & Date.Today.AddDays(-180) & "#") & "张            " & "客户数量:" & Tables("客户资料").DataTable.Compute("Count(序号)") & "个"
         End If
 
         ' Highest number, that is the newest slip, comes first.
@@ -401,6 +401,8 @@ Partial Public Module UserCode
             Else
                 e.Form.Close()
             End If
+        Else
+            e.Form.Close()
         End If
 
     End Sub

@@ -12,7 +12,7 @@ Partial Public Module UserCode
             Dim enddate As DateTime = dt.AddDays(-30)
             ' Keeps rows dated within the last 30 days, today included. The date is written into
             ' the filter text in the current culture's default format.
-            Tables("电汇单修改列表_table1").Filter = "[开票日期]>='# " & enddate & "#'"
+            Tables("电汇单修改列表_table1").Filter = "[开票日期]>=#" & enddate & "#"
         End If
     End Sub
 
@@ -104,9 +104,8 @@ Partial Public Module UserCode
 
     '开票日期
     Public Sub DataFormat_bbac1e60(ByVal e As Foxtable.BindingEventArgs)
-        ' Gives a two-digit month, so March shows as "03". Unlike the cheque month box, there is
-        ' no null check here.
-        e.Value = Format(e.Value.month, "00")
+        ' Gives a two-digit month, so March shows as "03"; an empty date shows nothing.
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.month, "00")
     End Sub
 
     '进账单打印_单元数_数据格式化
@@ -373,6 +372,8 @@ Partial Public Module UserCode
             Else
                 e.Form.Close()
             End If
+        Else
+            e.Form.Close()
         End If
     End Sub
 
@@ -403,7 +404,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub DataFormat_c1d52fc4(ByVal e As Foxtable.BindingEventArgs)
-        e.Value = e.Value.year
+        If e.Value IsNot Nothing Then e.Value = e.Value.year
     End Sub
 
     '支票_金额_数据格式化

@@ -31,17 +31,18 @@ Partial Public Module UserCode
             doc.PageSetting.LeftMargin = 1
             doc.PageSetting.BottomMargin = 1
             doc.PageSetting.TopMargin = 1
-            doc.PageSetting.LeftMargin = 1
+            doc.PageSetting.RightMargin = 1
             ' 长度 becomes the page width and 宽度 the height. With AutoRotate off, this decides the
             ' printed orientation.
             doc.PageSetting.Width = Val(p_row("长度"))
             doc.PageSetting.Height = Val(p_row("宽度"))
             Dim stRow_Print As Foxtable.DataRow = Foxtable.GlobalProperties.DataTables("系统设置").Find("列名 = '默认打印机'", "", 0)
-            ' When no default printer is stored, the settings form is opened, but the slip below
-            ' is still built and printed with no PrinterName set.
+            ' When no default printer is stored, the settings form is opened and the slip is not
+            ' printed.
             If stRow_Print("列值") = "" Then
                 MessageBox.Show("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", "提示信息")
                 Foxtable.GlobalProperties.Forms("系统设置").Open(Integer.MaxValue, Integer.MaxValue)
+                Return
             Else
                 doc.PrinterName = stRow_Print("列值")
             End If

@@ -251,7 +251,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub DataFormat_e2ca7c4f(ByVal e As Foxtable.BindingEventArgs)
-        e.Value = Format(e.Value.month, "00")
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.month, "00")
     End Sub
 
     Public Sub AfterLoad_e2ffa252(ByVal e As Foxtable.FormEventArgs)
@@ -296,9 +296,9 @@ Partial Public Module UserCode
             zfstate = sqlcmd.ExecuteScalar
 
             If zfstate = "是" Then
-                Tables("支票修改列表_table1").Filter = "[开票日期]>='# " & halfyear & "#'"
+                Tables("支票修改列表_table1").Filter = "[开票日期]>=#" & halfyear & "#"
             Else
-                Tables("支票修改列表_table1").Filter = "[开票日期]>='# " & halfyear & "#'and [作废]=false"
+                Tables("支票修改列表_table1").Filter = "[开票日期]>=#" & halfyear & "# and [作废]=false"
             End If
             Tables("支票修改列表_table1").AutoSizeCols(2)
         End If
@@ -393,7 +393,7 @@ Partial Public Module UserCode
             today = Date.Today
             halfyear = today.AddDays(-180)
 
-            Tables("贷记凭证修改列表_table1").Filter = "[开票日期]>='# " & halfyear & "#'"
+            Tables("贷记凭证修改列表_table1").Filter = "[开票日期]>=#" & halfyear & "#"
             Tables("贷记凭证修改列表_table1").AutoSizeCols(2)
         End If
     End Sub

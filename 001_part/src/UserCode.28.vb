@@ -27,7 +27,7 @@ Partial Public Module UserCode
         printDoc.PageSetting.LeftMargin = 1
         printDoc.PageSetting.BottomMargin = 1
         printDoc.PageSetting.TopMargin = 1
-        printDoc.PageSetting.LeftMargin = 1
+        printDoc.PageSetting.RightMargin = 1
         ' Val yields 0 for blank or non-numeric cells, which would give a zero page size.
         printDoc.PageSetting.Width = Val(row("长度"))
         printDoc.PageSetting.Height = Val(row("宽度"))
@@ -37,11 +37,11 @@ Partial Public Module UserCode
 
         Dim dr As Foxtable.DataRow, d As DataTables = GlobalProperties.DataTables
         dr = d("系统设置").Find("列名 = '默认打印机'", "", 0)
-        ' When no default printer is set, the settings form is opened but printing still goes
-        ' ahead on the printer the document already has.
+        ' When no default printer is set, the settings form is opened and nothing is printed.
         If dr("列值") = "" Then
           MessageBox.Show("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", "提示信息")
           Forms("系统设置").Open(Integer.MaxValue, Integer.MaxValue)
+          Return
         Else
           printDoc.PrinterName = CStr(dr("列值"))
         End If

@@ -23,6 +23,8 @@ Partial Module UserCode
 	             e.Value = "壹拾壹"
 	            Case "10"
 	             e.Value = "零壹拾"
+	           Case "1", "2"
+	          e.Value = "零" & CCNumber(r("开票日期").month.ToString)
 	           Case Else
 	          e.Value = CCNumber(r("开票日期").month.ToString)'转中文大小写
 	         End Select
@@ -161,7 +163,7 @@ End Sub
         Forms("开户行列表").Open() '打开“开户行列表”窗口
     End Sub
     Sub Click_eed0c75d(ByVal e As Foxtable.ControlEventArgs)
-     ' With no 开户行 rows, the handler neither closes the form nor cancels.
+     ' With no 开户行 rows, the form just closes.
      If DataTables("开户行").DataRows.Count > 0 Then
              If Tables("开户行").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then
 				If MessageBox.Show("不保存退出?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes Then
@@ -175,6 +177,8 @@ End Sub
              Else                          
                 e.Form.Close() '关闭当前窗口
              End If
+      Else
+         e.Form.Close()
       End If        
     End Sub
     Sub DataFormat_ef0e30f0(ByVal e As Foxtable.BindingEventArgs)

@@ -51,11 +51,11 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub DataFormat_1eff58a9(ByVal e As Foxtable.BindingEventArgs)
-        e.Value = Format(e.Value.day, "00")
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.day, "00")
     End Sub
 
     Public Sub DataFormat_1f6c6cf7(ByVal e As Foxtable.BindingEventArgs)
-        e.Value = Format(e.Value.day, "00")
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.day, "00")
     End Sub
 
     Public Sub CheckedChanged_1fa2444f(ByVal e As Foxtable.ControlEventArgs)
@@ -154,7 +154,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub DataFormat_2089c258(ByVal e As Foxtable.BindingEventArgs)
-        e.Value = e.Value.year
+        If e.Value IsNot Nothing Then e.Value = e.Value.year
     End Sub
 
     Public Sub Click_20cb646b(ByVal e As Foxtable.ControlEventArgs)
@@ -232,7 +232,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub DataFormat_21c03ee3(ByVal e As Foxtable.BindingEventArgs)
-        e.Value = e.Value.year
+        If e.Value IsNot Nothing Then e.Value = e.Value.year
     End Sub
 
     Public Sub DataFormat_220b7d37(ByVal e As Foxtable.BindingEventArgs)

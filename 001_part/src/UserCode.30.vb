@@ -67,11 +67,12 @@ Partial Public Module UserCode
 
             '============系统默认打印机=============
             Dim datatable As Foxtable.DataRow = GlobalProperties.DataTables("系统设置").Find("列名 = '默认打印机'", "", 0)
-            ' When no default printer is stored, the settings form is opened, but this method does
-            ' not stop. The current print goes out without PrinterName being set.
+            ' When no default printer is stored, the settings form is opened and nothing is
+            ' printed.
             If datatable("列值") = "" Then
                 MessageBox.Show("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", "提示信息")
                 GlobalProperties.Forms("系统设置").Open(Integer.MaxValue, Integer.MaxValue)
+                Return
 
             Else
                 doc.PrinterName = datatable("列值")
@@ -99,8 +100,8 @@ Partial Public Module UserCode
             '============月=============
             If result = "是" Then
                 ' Months 10 to 12 are written out in full, 10 with a leading 零, as capital dates
-                ' on bank slips require. The 显示零 setting only changes how months 3 to 9 are
-                ' produced.
+                ' on bank slips require. With the 显示零 setting, months 1 and 2 get a leading 零
+                ' too.
                 Select Case currentrow("开票日期").month
                     Case "12"
                         RenderText7.Text = "壹拾贰"
@@ -108,6 +109,8 @@ Partial Public Module UserCode
                         RenderText7.Text = "壹拾壹"
                     Case "10"
                         RenderText7.Text = "零壹拾"
+                    Case "1", "2"
+                        RenderText7.Text = "零" & ChineseFunctions.CCNumber(currentrow("开票日期").month)
                     Case Else
                         RenderText7.Text = ChineseFunctions.CCNumber(currentrow("开票日期").month)
                 End Select
@@ -145,9 +148,9 @@ Partial Public Module UserCode
             doc.Body.Children.Add(RenderText7)
             '============日=============
             Dim RenderText2 As New RenderText
-            ' Days 10, 20 and 30 get a leading 零, as capital dates on bank slips require. All
+            ' Days 1 to 10, 20 and 30 get a leading 零, as capital dates on bank slips require. All
             ' other days come straight from CCNumber.
-            If currentrow("开票日期").day = "10" OrElse currentrow("开票日期").day = "20" OrElse currentrow("开票日期").day = "30" Then
+            If currentrow("开票日期").day < 10 OrElse currentrow("开票日期").day = "10" OrElse currentrow("开票日期").day = "20" OrElse currentrow("开票日期").day = "30" Then
                 RenderText2.Text = "零" & ChineseFunctions.CCNumber(currentrow("开票日期").day)
             Else
                 RenderText2.Text = ChineseFunctions.CCNumber(currentrow("开票日期").day)

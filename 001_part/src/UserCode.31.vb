@@ -17,7 +17,7 @@ Partial Public Module UserCode
     Public Sub DataFormat_f891a6ba(ByVal e As Foxtable.BindingEventArgs)
 
         ' This shows only the two-digit day, for example the 5th becomes "05".
-        e.Value = Format(e.Value.day, "00")
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.day, "00")
 
     End Sub
 

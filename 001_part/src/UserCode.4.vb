@@ -59,7 +59,7 @@ Partial Module UserCode
                 printDoc.PageSetting.LeftMargin = 1
                 printDoc.PageSetting.BottomMargin = 1
                 printDoc.PageSetting.TopMargin = 1
-                printDoc.PageSetting.LeftMargin = 1
+                printDoc.PageSetting.RightMargin = 1
                 ' The page width comes from 长度 and the height from 宽度. Val turns non-numeric text
                 ' into 0.
                 printDoc.PageSetting.Width = Val(myrow.Item("长度"))
@@ -82,9 +82,9 @@ Partial Module UserCode
                 ' If the 显示零 row is missing, a is Nothing and compares unequal to "是", so the
                 ' second branch is used.
                 Dim a As String = sql.ExecuteScalar
-                ' Months 10 to 12 are fixed text in both branches. With "是", months 1 to 9 come
-                ' from CCNumber. Otherwise months 3 to 9 are fixed and only 1 and 2 come from
-                ' CCNumber.
+                ' Months 10 to 12 are fixed text in both branches. With "是", months 1 and 2 get a
+                ' leading 零 and 3 to 9 come from CCNumber. Otherwise months 3 to 9 are fixed and
+                ' only 1 and 2 come from CCNumber.
                 If a = "是" Then
                     Select Case r("开票日期").month
                         Case "12"
@@ -93,6 +93,8 @@ Partial Module UserCode
                             rt12.Text = "壹拾壹"
                         Case "10"
                             rt12.Text = "零壹拾"
+                        Case "1", "2"
+                            rt12.Text = "零" & ChineseFunctions.CCNumber(r("开票日期").month)
                         Case Else
                             rt12.Text = ChineseFunctions.CCNumber(r("开票日期").month)
                     End Select
@@ -128,9 +130,9 @@ Partial Module UserCode
                 printDoc.Body.Children.Add(rt12)
 
                 Dim rt14 As New C1.C1Preview.RenderText()
-                ' The days 10, 20 and 30 get a leading 零, as written cheque dates require. All
-                ' other days come straight from CCNumber.
-                If r("开票日期").day = "10" OrElse r("开票日期").day = "20" Then
+                ' The days 1 to 10, 20 and 30 get a leading 零, as written cheque dates require.
+                ' All other days come straight from CCNumber.
+                If r("开票日期").day < 10 OrElse r("开票日期").day = "10" OrElse r("开票日期").day = "20" Then
                     rt14.Text = "零" & ChineseFunctions.CCNumber(r("开票日期").day)
 
                 ElseIf r("开票日期").day = "30" Then

@@ -191,6 +191,7 @@ Partial Public Module UserCode
             Else
                 '提问时选择的是NO，设置参数终止窗体的关闭
                 e.Cancel = True
+                Exit Sub
             End If
         Else
             '没有修改状态的行时,直接关闭窗体
@@ -216,9 +217,9 @@ Partial Public Module UserCode
 
     Public Sub DataFormat_26c3dba3(ByVal e As Foxtable.BindingEventArgs)
         Dim currentRow As Row = Tables("贷记凭证").Current
-        ' Only the whole tens get the "零" prefix. For example, day 20 becomes "零" plus
-        ' CCNumber(20), while day 25 is passed through without it.
-        If currentRow.Item("开票日期").day = "10" OrElse _
+        ' Days 1 to 9 and the whole tens get the "零" prefix. For example, day 20 becomes "零"
+        ' plus CCNumber(20), while day 25 is passed through without it.
+        If currentRow.Item("开票日期").day < 10 OrElse currentRow.Item("开票日期").day = "10" OrElse _
          currentRow.Item("开票日期").day = "20" OrElse _
          currentRow.Item("开票日期").day = "30" Then
             '日期为10的时候显示为零十,20显示为零二十.
@@ -347,6 +348,7 @@ Partial Public Module UserCode
         Else
             '没有修改状态的行时,直接关闭窗体
             e.Form.Close()
+            Exit Sub
         End If
         ' "88" is the key AfterLoad_229ee775 searches for, so this stamp and that search must keep
         ' the same value.

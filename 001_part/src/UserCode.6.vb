@@ -106,7 +106,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub DataFormat_2a2db110(ByVal e As Foxtable.BindingEventArgs) '绑定数据格式化
-        e.Value = Format(e.Value.month, "00") '小于10的月份自动补0
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.month, "00") '小于10的月份自动补0
     End Sub
 
     Public Sub DataFormat_2d28fc8f(ByVal e As Foxtable.BindingEventArgs) '绑定数据格式化
@@ -119,7 +119,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub DataFormat_3860a39d(ByVal e As Foxtable.BindingEventArgs) '绑定数据格式化
-        e.Value = Format(e.Value.day, "00") '小于10的日自动补0
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.day, "00") '小于10的日自动补0
     End Sub
 
     Public Sub CheckedChanged_31371296(ByVal e As Foxtable.ControlEventArgs) '单击改变 已经录入的表 默认电子 的半年
@@ -128,7 +128,7 @@ Partial Public Module UserCode
             Dim datebanyear As Date
             dime1 = DateTime.Today
             datebanyear = dime1.AddDays(-180) '前180天，以后修改时直接改180
-            GlobalProperties.Tables("电汇单修改列表_table1").Filter = "[开票日期]>='# " & datebanyear & "#'"
+            GlobalProperties.Tables("电汇单修改列表_table1").Filter = "[开票日期]>=#" & datebanyear & "#"
             GlobalProperties.Tables("电汇单修改列表_table1").AutoSizeCols(2)
         End If
     End Sub
@@ -145,6 +145,8 @@ Partial Public Module UserCode
             Else
                 e.Form.Close()
             End If
+        Else
+            e.Form.Close()
         End If
 
 
@@ -263,7 +265,7 @@ Partial Public Module UserCode
         If GlobalProperties.Tables("进账单").Rows.Count > 0 Then
             If GlobalProperties.Tables("进账单").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then
                 If MessageBox.Show("当前单据已经修改过,是否保存当前单据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = DialogResult.No Then
-                    GlobalProperties.Tables("进账单").Current.Delete()
+                    GlobalProperties.Tables("进账单").Current.Reject()
                     e.Form.Close()
                 Else
                     MessageBox.Show("请点击<保存>按钮保存", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -362,7 +362,7 @@ Partial Public Module UserCode
 	
 	Public Sub DataFormat_41038dfd(ByVal e As BindingEventArgs)
 		' Only the year part of the bound date is shown.
-		e.Value = e.Value.year
+		If e.Value IsNot Nothing Then e.Value = e.Value.year
 	End Sub
 	
 End Module

@@ -121,7 +121,7 @@ Partial Public Module UserCode
 #Region "TextBox [day] DataFormat"
     Public Sub DataFormat_4569522b(ByVal e As Foxtable.BindingEventArgs)
         ' Shows the day of the date as two digits, e.g. 5 becomes "05".
-        e.Value = Format(e.Value.day, "00")
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.day, "00")
     End Sub
 #End Region
 #End Region
@@ -337,7 +337,7 @@ Partial Public Module UserCode
         ' Otherwise nothing is deleted and Cancel is left alone.
         If DataTables("贷记_pconf").Select("[内码]<>'88'").Count > 0 Then
             If MessageBox.Show("确认删除当前格式吗?", "确认?", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                CurrentTable.Current.Delete()
+                Tables("贷记格式列表_table1").Current.Delete()
             Else
                 e.Cancel = True
             End If

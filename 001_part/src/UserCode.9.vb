@@ -440,10 +440,10 @@ Partial Public Module UserCode
                     Exit Sub
                 End If
             Next
-            ' 内码 must be unique across 进账_pconf. If any row already has this bank's 序号, the save
-            ' is refused.
+            ' 内码 must be unique across 进账_pconf. If any other row already has this bank's 序号, the
+            ' save is refused.
             For Each row As Foxtable.Row In Tables("进账_pconf").Rows
-                If num = row("内码") Then
+                If num = row("内码") AndAlso Not row.DataRow.Equals(r.DataRow) Then
                     MessageBox.Show("当前格式编号已经存在,不能重复添加,请修改!")
                     Exit Sub
                 End If

@@ -279,7 +279,7 @@ Partial Public Module UserCode
             LabelText = LabelText & "作废张数:" & Tables("支票修改列表_table1").DataTable.Compute("Count(编号)", "作废=true") & "张          "
 
             LabelText = LabelText & "近一个月开票:" & Tables("支票修改列表_table1").DataTable.Compute("Count(编号)", _
-                                                                                                                        "[开票日期]>= " & "'#" & (Date.Today).AddDays(-30) & "#'") & "张           "
+                                                                                                                        "[开票日期]>= " & "#" & (Date.Today).AddDays(-30) & "#") & "张           "
 
             LabelText = LabelText & "客户数量:" & Tables("客户资料").DataTable.Compute("Count(序号)") & "个"
 
@@ -455,7 +455,7 @@ Partial Public Module UserCode
 
     Sub DataFormat_0e7f04fc(ByVal e As Foxtable.BindingEventArgs)
         ' The month is padded to two digits, e.g. 3 becomes 03.
-        e.Value = Format(e.Value.month, "00")
+        If e.Value IsNot Nothing Then e.Value = Format(e.Value.month, "00")
     End Sub
 
     Sub DataFormat_0e8ab58c(ByVal e As Foxtable.BindingEventArgs)
