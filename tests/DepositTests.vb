@@ -97,7 +97,7 @@ Public Class DepositEntryTests
             ' A cleared year box empties the date: the date boxes show nothing.
             Messages.Clear()
             Type(F, "年", "")
-            Assert.Equal("|", Said() & "|" & Shown(F, "日"))
+            Assert.Equal({"", ""}, {Said(), Shown(F, "日")})
         End Sub)
     End Sub
 

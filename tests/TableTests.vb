@@ -13,23 +13,12 @@ Public Class TableTests
                     Assert.Equal(Numbered(kind.Item2, 2), second("编号"))
                     second("开票日期") = New Date(2026, 3, 14)
                     Assert.Equal(kind.Item2 & "260314-01", second("编号"))
-                Next
-            End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub ASlipMovedToAnotherDateTakesItsNextNumberAndKeepsItWhenTheDateIsWrittenAgain()
-        Run(Sub()
-                Start()
-                For Each kind In {("支票", "z"), ("电汇单", "d"), ("进账单", "j"), ("贷记凭证", "d")}
-                    Dim t = Tables(kind.Item1)
-                    Dim first = t.AddNew(), moved = t.AddNew()
+                    ' Moved to a day with a numbered slip, a slip takes that day's next number; the same date written
+                    ' again, as a bound box writes it (as text: an equal value raises no event), keeps both numbers.
                     first("开票日期") = New Date(2026, 3, 14)
-                    moved("开票日期") = New Date(2026, 3, 14)
-                    ' The same date again, as a bound box writes it: as text (an equal value raises no event).
                     first("开票日期") = "2026-03-14"
-                    moved("开票日期") = "2026-03-14"
-                    Assert.Equal({kind.Item2 & "260314-01", kind.Item2 & "260314-02"}, {first("编号"), moved("编号")})
+                    second("开票日期") = "2026-03-14"
+                    Assert.Equal({kind.Item2 & "260314-02", kind.Item2 & "260314-01"}, {first("编号"), second("编号")})
                 Next
             End Sub)
     End Sub
