@@ -6,23 +6,23 @@ Partial Public Module UserCode
 
     Sub CheckedChanged_797a97be(ByVal e As Foxtable.ControlEventArgs)
         '此代码目的对全部金额位进行操作
-        Dim Str = "角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
+        Dim columnList = "角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
         Dim r As Row = Tables("进账_pconf").Current
-        Dim Temp As String() = Str.Split(","c)
+        Dim columnNames As String() = columnList.Split(","c)
         Dim i, j As Integer
-        For i = 0 To Temp.Length - 1
+        For i = 0 To columnNames.Length - 1
             ' Every digit field first takes the value of 分位_Y and turns grey, whether or not
             ' CheckBox1 is ticked.
-            r.Item(Temp(i)) = e.Form.Controls("分位_Y").value
-            e.Form.Controls(Temp(i)).BackColor = System.Drawing.Color.Gainsboro
+            r.Item(columnNames(i)) = e.Form.Controls("分位_Y").value
+            e.Form.Controls(columnNames(i)).BackColor = System.Drawing.Color.Gainsboro
         Next
         ' When CheckBox1 is unchecked, this undoes the loop above by clearing each field, storing
         ' 0 and restoring a white background.
         If e.Form.Controls("CheckBox1").checked = False Then
-            For j = 0 To Temp.Length - 1
-                e.Form.Controls(Temp(j)).value = Nothing
-                r.Item(Temp(j)) = 0
-                e.Form.Controls(Temp(j)).BackColor = System.Drawing.Color.White
+            For j = 0 To columnNames.Length - 1
+                e.Form.Controls(columnNames(j)).value = Nothing
+                r.Item(columnNames(j)) = 0
+                e.Form.Controls(columnNames(j)).BackColor = System.Drawing.Color.White
             Next
         End If
     End Sub

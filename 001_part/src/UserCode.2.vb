@@ -144,18 +144,18 @@ Partial Public Module UserCode
         ' the matching boxes.
         Dim field As String = "角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
         Dim i As Integer
-        Dim Rows As Row = GlobalProperties.Tables("电汇_pconf").Current
+        Dim row As Row = GlobalProperties.Tables("电汇_pconf").Current
         Dim columnNames As String() = field.Split(","c)
         ' This always runs first. When CheckBox5 is unchecked, the loop below immediately undoes
         ' it, leaving every column at 0 and every box white and empty.
         For i = 0 To columnNames.Length - 1
-            Rows.Item(columnNames(i)) = e.Form.Controls("分位_Y").value
+            row.Item(columnNames(i)) = e.Form.Controls("分位_Y").value
             e.Form.Controls(columnNames(i)).BackColor = Color.Gainsboro
         Next
         If e.Form.Controls("CheckBox5").checked = False Then
             For i = 0 To columnNames.Length - 1
                 e.Form.Controls(columnNames(i)).value = Nothing
-                Rows.Item(columnNames(i)) = 0
+                row.Item(columnNames(i)) = 0
                 e.Form.Controls(columnNames(i)).BackColor = Color.White
             Next
         End If

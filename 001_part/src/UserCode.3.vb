@@ -37,7 +37,6 @@ Partial Public Module UserCode
         End If
         Dim today As Date = Date.Today
         Dim cnnums As String = "日一二三四五六"
-        Dim cnweek As String = "星期" & cnnums(today.DayOfWeek)
         e.Form.Controls("label4").text = "今天是:[" & Date.Today.Year & "年" & Date.Today.Month & "月" & Date.Today.Day & "日,星期" & cnnums(today.DayOfWeek) & "]"
         e.Form.DisableXButton()
 
@@ -69,23 +68,23 @@ Partial Public Module UserCode
 
         Else
 
-            Dim s As String()
+            Dim columnNames As String()
             Dim t As Integer = 0
-            Dim s1 As String = "百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
+            Dim columnList As String = "百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
             Dim row As Row = Tables("贷记_pconf").Current
-            Dim f As Single = e.Form.Controls("TextBox1").text
-            s = s1.Split(",")
+            Dim gap As Single = e.Form.Controls("TextBox1").text
+            columnNames = columnList.Split(",")
             If e.Form.Controls("CheckBox2").checked = True Then
-                For t = 0 To s.Length - 1
-                    row(s(t)) = row("千万_X") + f * (1 + t)
-                    e.Form.Controls(s(t)).BackColor = Color.Gainsboro
+                For t = 0 To columnNames.Length - 1
+                    row(columnNames(t)) = row("千万_X") + gap * (1 + t)
+                    e.Form.Controls(columnNames(t)).BackColor = Color.Gainsboro
                 Next
             End If
             If e.Form.Controls("CheckBox2").checked = False Then
-                For t = 0 To s.Length - 1
-                    e.Form.Controls(s(t)).value = Nothing
-                    row(s(t)) = 0
-                    e.Form.Controls(s(t)).BackColor = Color.White
+                For t = 0 To columnNames.Length - 1
+                    e.Form.Controls(columnNames(t)).value = Nothing
+                    row(columnNames(t)) = 0
+                    e.Form.Controls(columnNames(t)).BackColor = Color.White
                 Next
             End If
 
@@ -95,10 +94,10 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AfterLoad_20139f8c(ByVal e As Foxtable.FormEventArgs)
-        Dim gh As Integer = Tables("贷记_pconf").Find("88")
-        If gh > -1 Then
+        Dim foundPos As Integer = Tables("贷记_pconf").Find("88")
+        If foundPos > -1 Then
 
-            Tables("贷记_pconf").Position = gh
+            Tables("贷记_pconf").Position = foundPos
         Else
             MessageBox.Show("没有找到默认参数,本次系统将自动增加默认格式,请输入默认值!", "提示信息", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Tables("贷记_pconf").AddNew()
@@ -117,28 +116,28 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_2033ca65(ByVal e As Foxtable.ControlEventArgs)
-        Dim bg As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
-        Dim bg2 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker2")
+        Dim userDate1 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
+        Dim userDate2 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker2")
 
         Dim userText1 As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox1")
         Dim userNumCbo1 As Foxtable.WinForm.NumericComboBox = e.Form.Controls("NumericComboBox1")
         Dim userNumCbo2 As Foxtable.WinForm.NumericComboBox = e.Form.Controls("NumericComboBox2")
-        Dim userCbo3 As Foxtable.WinForm.ComboBox = e.Form.Controls("ComboBox4")
-        bg.Value = Nothing
-        bg2.value = Nothing
+        Dim userCbo4 As Foxtable.WinForm.ComboBox = e.Form.Controls("ComboBox4")
+        userDate1.Value = Nothing
+        userDate2.value = Nothing
         userText1.Value = Nothing
 
         userNumCbo1.Value = Nothing
         userNumCbo2.Value = Nothing
-        userCbo3.Value = Nothing
+        userCbo4.Value = Nothing
     End Sub
 
     Public Sub Click_2038f2ca(ByVal e As Foxtable.ControlEventArgs)
         Dim row As Row = Tables("贷记凭证").Current
-        Dim row1_num As String = row("内码")
+        Dim innerCode As String = row("内码")
         Dim mypos As Integer
         With Tables("贷记_pconf")
-            mypos = .FindRow("[内码]='" & row1_num & "'", .Position + 1, True)
+            mypos = .FindRow("[内码]='" & innerCode & "'", .Position + 1, True)
 
             If mypos >= 0 Then
 
@@ -158,32 +157,32 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_20cb646b(ByVal e As Foxtable.ControlEventArgs)
-        Dim bg As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
+        Dim userDate1 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
 
-        Dim bg2 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker2")
+        Dim userDate2 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker2")
 
         Dim userText1 As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox1")
         Dim userNumCbo1 As Foxtable.WinForm.NumericComboBox = e.Form.Controls("NumericComboBox1")
         Dim userNumCbo2 As Foxtable.WinForm.NumericComboBox = e.Form.Controls("NumericComboBox2")
-        Dim userCbo3 As Foxtable.WinForm.ComboBox = e.Form.Controls("ComboBox4")
-        bg.Value = Nothing
-        bg2.value = Nothing
+        Dim userCbo4 As Foxtable.WinForm.ComboBox = e.Form.Controls("ComboBox4")
+        userDate1.Value = Nothing
+        userDate2.value = Nothing
         userText1.Value = Nothing
 
         userNumCbo1.Value = Nothing
         userNumCbo2.Value = Nothing
-        userCbo3.Value = Nothing
+        userCbo4.Value = Nothing
     End Sub
 
     Public Sub Click_2132a2da(ByVal e As Foxtable.ControlEventArgs)
-        Dim ts As String()
+        Dim fieldNames As String()
         Dim t As Integer = 0
-        Dim s1 As String = "年_X,年_Y,月_X,月_Y,日_X,日_Y,收款人_X,收款人_Y,付款行_X,付款行_Y,账号_X,账号_Y,金额_X,金额_Y,用途_X,用途_Y,密码_X,密码_Y,年副_X,年副_Y,月副_X,月副_Y,日副_X,日副_Y,收款人副_X,收款人副_Y,金额副_X,金额副_Y,用途副_X,用途副_Y,附加信息_X,附加信息_Y,分位_X,分位_Y,角位_X,角位_Y,个位_X,个位_Y,十位_X,十位_Y,百位_X,百位_Y,千位_X,千位_Y,万位_X,万位_Y,十万_X,十万_Y,百万_X,百万_Y,千万_X,千万_Y,亿位_X,亿位_Y"
-        ts = s1.Split(",")
-        For t = 0 To ts.Length - 1
-            If e.Form.Controls(ts(t)).value Is Nothing Then
-                MessageBox.Show(ts(t) & "不能为空,请检查")
-                e.Form.Controls(ts(t)).Select()
+        Dim fieldList As String = "年_X,年_Y,月_X,月_Y,日_X,日_Y,收款人_X,收款人_Y,付款行_X,付款行_Y,账号_X,账号_Y,金额_X,金额_Y,用途_X,用途_Y,密码_X,密码_Y,年副_X,年副_Y,月副_X,月副_Y,日副_X,日副_Y,收款人副_X,收款人副_Y,金额副_X,金额副_Y,用途副_X,用途副_Y,附加信息_X,附加信息_Y,分位_X,分位_Y,角位_X,角位_Y,个位_X,个位_Y,十位_X,十位_Y,百位_X,百位_Y,千位_X,千位_Y,万位_X,万位_Y,十万_X,十万_Y,百万_X,百万_Y,千万_X,千万_Y,亿位_X,亿位_Y"
+        fieldNames = fieldList.Split(",")
+        For t = 0 To fieldNames.Length - 1
+            If e.Form.Controls(fieldNames(t)).value Is Nothing Then
+                MessageBox.Show(fieldNames(t) & "不能为空,请检查")
+                e.Form.Controls(fieldNames(t)).Select()
                 Exit Sub
 
             End If
@@ -210,18 +209,18 @@ Partial Public Module UserCode
 
 #Region "密码管理窗口代码"
     Public Sub Click_21631852(ByVal e As Foxtable.ControlEventArgs)
-        Dim s As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox1")
-        Dim myspc As New SQLCommand
-        myspc.ConnectionName = "data"
-        myspc.CommandText = "select 列值 from {系统设置} WHERE 列名 = '密码'"
-        If s.Value <> "" Then
-            If Foxtable.EncryptFunction.MD5Encrypt(s.Value) <> myspc.ExecuteScalar Then
+        Dim pwdBox As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox1")
+        Dim cmd As New SQLCommand
+        cmd.ConnectionName = "data"
+        cmd.CommandText = "select 列值 from {系统设置} WHERE 列名 = '密码'"
+        If pwdBox.Value <> "" Then
+            If Foxtable.EncryptFunction.MD5Encrypt(pwdBox.Value) <> cmd.ExecuteScalar Then
                 MessageBox.Show("输入的密码不正确,请重新输入")
             Else
-                myspc.CommandText = "update {系统设置}  set 列值='否'  WHERE 列名 = '启用密码'"
-                myspc.ExecuteScalar()
-                myspc.CommandText = "update {系统设置}  set 列值='' WHERE 列名 = '密码'"
-                myspc.ExecuteScalar()
+                cmd.CommandText = "update {系统设置}  set 列值='否'  WHERE 列名 = '启用密码'"
+                cmd.ExecuteScalar()
+                cmd.CommandText = "update {系统设置}  set 列值='' WHERE 列名 = '密码'"
+                cmd.ExecuteScalar()
                 MessageBox.Show("密码已清除")
                 e.Form.Close()
 

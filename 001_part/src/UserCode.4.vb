@@ -22,20 +22,20 @@ Partial Module UserCode
         End If
 
         Dim r = GlobalProperties.Tables("支票").Current
-        Dim 票号 As String = r("内码")
+        Dim 内码 As String = r("内码")
         '定位到要打印的格式表'
         With GlobalProperties.Tables("支票_pconf")
             ' The search starts just after the current layout row and wraps round. If several
             ' layout rows share this 内码, each print therefore picks the next match, and a result
             ' below zero means none exists.
-            Dim 填制 As Integer = .FindRow("[内码]='" & 票号 & "'", .Position + 1, True)
-            If 填制 < 0 Then
+            Dim 位置 As Integer = .FindRow("[内码]='" & 内码 & "'", .Position + 1, True)
+            If 位置 < 0 Then
                 MessageBox.Show("当前单据未定义打印格式,请到格式定义处添加本行票据打印格式!")
                 Return
             Else
                 ' Moving the position is what makes Current below return the matched layout, so it
                 ' must happen before myrow is read.
-                GlobalProperties.Tables("支票_pconf").Position = 填制
+                GlobalProperties.Tables("支票_pconf").Position = 位置
 
                 Dim py As Integer, px As Integer
                 Dim myrow As Foxtable.Row = GlobalProperties.Tables("支票_pconf").Current    '类型变量所在行赋值给myrow变量,再通过myrow变量获取不同列类型值'
@@ -43,7 +43,6 @@ Partial Module UserCode
                 ' once. For example, 正_年_X of 20 with 偏移_左 of 3 places the year at 23.
                 px = myrow.Item("偏移_左") : py = myrow.Item("偏移_上")
                 Dim printDoc As New Foxtable.PrintDoc()
-                Dim rt3 As New C1.C1Preview.RenderText()
                 '获取默认打印机'
                 Dim dr As Foxtable.DataRow
                 dr = GlobalProperties.DataTables("系统设置").Find("列名 = '默认打印机'")
@@ -79,13 +78,13 @@ Partial Module UserCode
                 sql.ConnectionName = "data"
                 sql.CommandText = "select 列值 FROM [系统设置] WHERE 列名 = '显示零'"
 
-                ' If the 显示零 row is missing, a is Nothing and compares unequal to "是", so the
+                ' If the 显示零 row is missing, 显示零 is Nothing and compares unequal to "是", so the
                 ' second branch is used.
-                Dim a As String = sql.ExecuteScalar
+                Dim 显示零 As String = sql.ExecuteScalar
                 ' Months 10 to 12 are fixed text in both branches. With "是", months 1 and 2 get a
                 ' leading 零 and 3 to 9 come from CCNumber. Otherwise months 3 to 9 are fixed and
                 ' only 1 and 2 come from CCNumber.
-                If a = "是" Then
+                If 显示零 = "是" Then
                     Select Case r("开票日期").month
                         Case "12"
                             rt12.Text = "壹拾贰"

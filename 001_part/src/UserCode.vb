@@ -36,12 +36,12 @@ Partial Public Module UserCode
     End Sub
 
     Sub Enter_0e1ec74f(ByVal e As Foxtable.ControlEventArgs)
-        Dim SqlStr As New SQLCommand
-        SqlStr.ConnectionName = "data"
+        Dim cmd As New SQLCommand
+        cmd.ConnectionName = "data"
         ' DISTINCT lists each unit once in the drop-down.
-        SqlStr.CommandText = "SELECT DISTINCT 单位名称 From {客户资料}"
+        cmd.CommandText = "SELECT DISTINCT 单位名称 From {客户资料}"
 
-        Dim DT As DataTable = SqlStr.ExecuteReader
+        Dim DT As DataTable = cmd.ExecuteReader
         e.Sender.ComboList = DT.GetComboListString("单位名称")
     End Sub
 
@@ -209,13 +209,13 @@ Partial Public Module UserCode
 
         If e.Form.Controls("TextBox2").value <> "" AndAlso e.Form.Controls("comboBox4").value <> "" Then
 
-            Dim SqlStr As New SQLCommand
-            SqlStr.ConnectionName = "data"
+            Dim cmd As New SQLCommand
+            cmd.ConnectionName = "data"
             ' Quotes are doubled so an account or type containing ' still gives a valid literal.
             ' Only unused numbers for this account and cheque type are offered.
-            SqlStr.CommandText = "select * from {支票号码} where 开户行账号 = '" & Replace(e.Form.Controls("TextBox2").value, "'", "''") & "' and 使用否 = false and 支票类型 = '" & Replace(e.Form.Controls("ComboBox4").value, "'", "''") & "'"
+            cmd.CommandText = "select * from {支票号码} where 开户行账号 = '" & Replace(e.Form.Controls("TextBox2").value, "'", "''") & "' and 使用否 = false and 支票类型 = '" & Replace(e.Form.Controls("ComboBox4").value, "'", "''") & "'"
 
-            Dim DT As DataTable = SqlStr.ExecuteReader
+            Dim DT As DataTable = cmd.ExecuteReader
             e.Sender.combolist = DT.GetComboListString("支票号码")
 
 
@@ -254,19 +254,19 @@ Partial Public Module UserCode
     Sub AfterLoad_1508723f(ByVal e As Foxtable.FormEventArgs)  '支票修改列表窗体_AfterLoad  '25267d1ffbed4a498b6a1fe213a04e72
         '请在此处编写事件代码
 
-        Dim Rowxtsz As DataRow = DataTables("系统设置").Find("列名 ='显示作废单据'")
+        Dim voidSetting As DataRow = DataTables("系统设置").Find("列名 ='显示作废单据'")
 
         ' Only cheques from the last 30 days are listed, e.g. from the 1st when today is the 31st.
-        Dim nowday As Date = (Date.Today).AddDays(-30)
+        Dim sinceDate As Date = (Date.Today).AddDays(-30)
 
         ' Voided cheques are hidden only when the setting is exactly 否. Any other value shows
         ' them.
-        If Rowxtsz("列值") = "否" Then
+        If voidSetting("列值") = "否" Then
 
-            Tables("支票修改列表_table1").Filter = ("作废=false and 开票日期>=#" & nowday & "#")
+            Tables("支票修改列表_table1").Filter = ("作废=false and 开票日期>=#" & sinceDate & "#")
         Else
 
-            Tables("支票修改列表_table1").Filter = ("开票日期>=#" & nowday & "#")
+            Tables("支票修改列表_table1").Filter = ("开票日期>=#" & sinceDate & "#")
         End If
 
         Dim LabelText As String
@@ -297,15 +297,15 @@ Partial Public Module UserCode
 
     Sub Click_1190c9d6(ByVal e As Foxtable.ControlEventArgs)  '清除支票号命令按扭  '7f2e19d119af4d6c87a960efe424128f
         '请在此处编写事件代码
-        Dim dr As List(Of DataRow)
+        Dim usedRows As List(Of DataRow)
         Dim MyRow As DataRow
         If System.Windows.Forms.MessageBox.Show("此操作将会清除掉已经开具的支票记录,只保存未开具的支票,是否要清除?", "提示信息", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes Then
 
             ' Only used numbers are marked for deletion. Nothing is stored until the save button
             ' is clicked.
-            dr = DataTables("支票号码").Select("[使用否] = true")
+            usedRows = DataTables("支票号码").Select("[使用否] = true")
 
-            For Each MyRow In dr
+            For Each MyRow In usedRows
                 MyRow.Delete
             Next
             System.Windows.Forms.MessageBox.Show("清除完成,如果确认操作正确请点击保存按钮!")
@@ -323,7 +323,7 @@ Partial Public Module UserCode
         Dim TexBox1 As WinForm.TextBox = e.Form.Controls("TextBox1")
         Dim NumComBo1 As WinForm.NumericComboBox = e.Form.Controls("NumericComboBox1")
         Dim NumComBo2 As WinForm.NumericComboBox = e.Form.Controls("NumericComboBox2")
-        Dim ComBo3 As WinForm.ComboBox = e.Form.Controls("ComboBox4")
+        Dim ComBo4 As WinForm.ComboBox = e.Form.Controls("ComboBox4")
 
         ' Only the query inputs are cleared. The table filter is left as it is.
         DaT1.Value = Nothing
@@ -331,7 +331,7 @@ Partial Public Module UserCode
         TexBox1.Value = Nothing
         NumComBo1.Value = Nothing
         NumComBo2.Value = Nothing
-        ComBo3.Value = Nothing
+        ComBo4.Value = Nothing
 
     End Sub
 
@@ -377,7 +377,7 @@ Partial Public Module UserCode
         If Tables("进账单").Rows.Count = 0 Then
             MessageBox.Show("还未增加单据,请点击<增加>按钮", "提示", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
         Else
-            Dim SqlStr As SQLCommand
+            Dim cmd As SQLCommand
             Dim BankName As String
             Dim FieldArray() As String
             Dim Str As String = "开票日期,出票人全称,出票人账号,出票人行名,收款人全称,收款人账号,收款人行名,金额"
@@ -403,14 +403,14 @@ Partial Public Module UserCode
                 End If
             End If
 
-            SqlStr = New SQLCommand
-            SqlStr.ConnectionName = "data"
+            cmd = New SQLCommand
+            cmd.ConnectionName = "data"
             ' The inner code takes two lookups: payee bank name to 所属行 in 开户行, then 行名 to 序号 in
             ' 银行列表. If either finds nothing, InnerCode stays Nothing and the voucher is not saved.
-            SqlStr.CommandText = "select 所属行 from {开户行} where 开户行名='" & Replace(e.Form.Controls("收款人行名").value, "'", "''") & "'"
-            BankName = SqlStr.ExecuteScalar
-            SqlStr.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(BankName, "'", "''") & "'"
-            InnerCode = SqlStr.ExecuteScalar
+            cmd.CommandText = "select 所属行 from {开户行} where 开户行名='" & Replace(e.Form.Controls("收款人行名").value, "'", "''") & "'"
+            BankName = cmd.ExecuteScalar
+            cmd.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(BankName, "'", "''") & "'"
+            InnerCode = cmd.ExecuteScalar
 
             If InnerCode IsNot Nothing Then
                 Tables("进账单").Current("内码") = InnerCode
