@@ -130,9 +130,9 @@ Partial Public Module UserCode
         End If
 
         Dim Moneystr As String = "千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
-        Dim RowTable = Tables("支票_pconf").Current
+        Dim currentRow = Tables("支票_pconf").Current
         ' The text is converted implicitly to Single, so it must hold a number.
-        Dim MoneyBig As Single = e.Form.Controls("TextBox1").text
+        Dim spacing As Single = e.Form.Controls("TextBox1").text
         Dim x_Money() As String = Moneystr.Split(",")
         Dim i As Integer
 
@@ -142,7 +142,7 @@ Partial Public Module UserCode
                 ' order in Moneystr must run from the highest digit to the lowest. For example,
                 ' with 亿位_X = 20 and a spacing of 4, 千万_X = 24, 百万_X = 28, and so on up to 分位_X =
                 ' 20 + 4 × 10 = 60.
-                RowTable.Item(x_Money(i)) = RowTable.Item("亿位_X") + (MoneyBig * (i + 1))
+                currentRow.Item(x_Money(i)) = currentRow.Item("亿位_X") + (spacing * (i + 1))
                 e.Form.Controls(x_Money(i)).BackColor = Color.Gainsboro
             Next
         End If
@@ -155,7 +155,7 @@ Partial Public Module UserCode
 
                 ' Unticking sets all ten positions to 0, including any value the user entered by
                 ' hand.
-                RowTable.Item(x_Money(i)) = 0
+                currentRow.Item(x_Money(i)) = 0
                 e.Form.Controls(x_Money(i)).BackColor = Color.White
             Next
 
@@ -275,8 +275,8 @@ Partial Public Module UserCode
         End If
 
         Dim Moneystr As String = "千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
-        Dim RowTable = Tables("电汇_pconf").Current
-        Dim MoneyBig As Single = e.Form.Controls("TextBox1").text
+        Dim currentRow = Tables("电汇_pconf").Current
+        Dim spacing As Single = e.Form.Controls("TextBox1").text
         Dim x_Money() As String = Moneystr.Split(",")
         Dim i As Integer
 
@@ -284,7 +284,7 @@ Partial Public Module UserCode
             For i = 0 To x_Money.Length - 1
                 ' Same layout rule as the cheque template: with 亿位_X = 20 and a spacing of 4, 分位_X
                 ' is 20 + 4 × 10 = 60.
-                RowTable.Item(x_Money(i)) = RowTable.Item("亿位_X") + (MoneyBig * (i + 1))
+                currentRow.Item(x_Money(i)) = currentRow.Item("亿位_X") + (spacing * (i + 1))
                 e.Form.Controls(x_Money(i)).BackColor = Color.Gainsboro
             Next
         End If
@@ -297,7 +297,7 @@ Partial Public Module UserCode
 
                 ' Unticking sets all ten positions to 0, including any value the user entered by
                 ' hand.
-                RowTable.Item(x_Money(i)) = 0
+                currentRow.Item(x_Money(i)) = 0
                 e.Form.Controls(x_Money(i)).BackColor = Color.White
             Next
 

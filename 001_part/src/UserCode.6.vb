@@ -124,11 +124,11 @@ Partial Public Module UserCode
 
     Public Sub CheckedChanged_31371296(ByVal e As Foxtable.ControlEventArgs) '单击改变 已经录入的表 默认电子 的半年
         If e.Sender.Checked = True Then
-            Dim dime1 As DateTime
-            Dim datebanyear As Date
-            dime1 = DateTime.Today
-            datebanyear = dime1.AddDays(-180) '前180天，以后修改时直接改180
-            GlobalProperties.Tables("电汇单修改列表_table1").Filter = "[开票日期]>=#" & datebanyear & "#"
+            Dim todayDate As DateTime
+            Dim halfYearAgo As Date
+            todayDate = DateTime.Today
+            halfYearAgo = todayDate.AddDays(-180) '前180天，以后修改时直接改180
+            GlobalProperties.Tables("电汇单修改列表_table1").Filter = "[开票日期]>=#" & halfYearAgo & "#"
             GlobalProperties.Tables("电汇单修改列表_table1").AutoSizeCols(2)
         End If
     End Sub
@@ -307,32 +307,32 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_320fd9ab(ByVal e As Foxtable.ControlEventArgs) '单击 修改密码
-        Dim sr1 As Foxtable.WinForm.TextBox
-        Dim sr2 As Foxtable.WinForm.TextBox
-        Dim sr3 As Foxtable.WinForm.TextBox
+        Dim oldPwdBox As Foxtable.WinForm.TextBox
+        Dim newPwdBox As Foxtable.WinForm.TextBox
+        Dim confirmPwdBox As Foxtable.WinForm.TextBox
         Dim sq As Foxtable.SQLCommand
-        Dim ss As String
+        Dim storedHash As String
 
-        sr1 = e.form.Controls("TextBox1")
-        sr2 = e.form.Controls("TextBox2")
-        sr3 = e.form.Controls("TextBox3")
+        oldPwdBox = e.form.Controls("TextBox1")
+        newPwdBox = e.form.Controls("TextBox2")
+        confirmPwdBox = e.form.Controls("TextBox3")
         sq = New Foxtable.SQLCommand
         sq.ConnectionName = "data"
         sq.CommandText = "select 列值 from {系统设置} where 列名='密码'"
-        ss = sq.ExecuteScalar
+        storedHash = sq.ExecuteScalar
 
-        If sr1.Value Is Nothing Then
+        If oldPwdBox.Value Is Nothing Then
             MessageBox.Show("请输入原密码", "提示", MessageBoxButtons.OK, MessageBoxIcon.None)
 
-        ElseIf sr2.Value Is Nothing Then
+        ElseIf newPwdBox.Value Is Nothing Then
             MessageBox.Show("请输入新的密码", "提示", MessageBoxButtons.OK, MessageBoxIcon.None)
 
-        ElseIf sr3.Value Is Nothing Then
+        ElseIf confirmPwdBox.Value Is Nothing Then
             MessageBox.Show("请二次输入新密码", "提示", MessageBoxButtons.OK, MessageBoxIcon.None)
 
-        ElseIf Foxtable.EncryptFunction.MD5Encrypt(sr1.Value) = ss Then
-            If sr2.Value = sr3.Value Then
-                sq.CommandText = "update {系统设置} set 列值='" & Foxtable.EncryptFunction.MD5Encrypt(sr2.Value) & "' where 列名='密码'"
+        ElseIf Foxtable.EncryptFunction.MD5Encrypt(oldPwdBox.Value) = storedHash Then
+            If newPwdBox.Value = confirmPwdBox.Value Then
+                sq.CommandText = "update {系统设置} set 列值='" & Foxtable.EncryptFunction.MD5Encrypt(newPwdBox.Value) & "' where 列名='密码'"
                 sq.ExecuteScalar()
                 MessageBox.Show("密码修改成功!", "恭喜", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 GlobalProperties.Forms("修改密码").close()

@@ -23,9 +23,9 @@ Partial Public Module UserCode
 		dim moneystr as String
 		dim linestr() as string
 		dim i,j as integer
-		dim date1 as Row 
+		dim currentRow as Row 
 		dim textgap as Single 
-		date1= GlobalProperties.Tables("进账_pconf").Current
+		currentRow= GlobalProperties.Tables("进账_pconf").Current
 		textgap=e.Form.Controls("TextBox1").text
 		moneystr="千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
 		linestr=moneystr.Split(",")
@@ -33,7 +33,7 @@ Partial Public Module UserCode
 		for i=0 to linestr.Length -1
 		' Each digit sits one gap further right of 亿位_X, e.g. 亿位_X=20, gap 4 gives 千万_X=24,
 		' 百万_X=28 … 分位_X=60 (ten positions, i from 0 to 9).
-		date1(linestr(i))=date1("亿位_X")+textgap*(i+1)
+		currentRow(linestr(i))=currentRow("亿位_X")+textgap*(i+1)
 		e.Form.Controls(linestr(i)).BackColor = Color.Gainsboro
 		Next
 		End If
@@ -41,7 +41,7 @@ Partial Public Module UserCode
 		if e.Form.Controls("CheckBox2").checked = FALSE then
 		for j=0 to linestr.Length -1
 		e.Form.Controls(linestr(j)).value=Nothing
-		date1(linestr(j))=0
+		currentRow(linestr(j))=0
 		e.Form.Controls(linestr(j)).BackColor = Color.White
 		next
 		End IF
@@ -53,13 +53,13 @@ Partial Public Module UserCode
 		dim moneystr as String
 		dim linestr() as string
 		dim i,j as integer
-		dim date1 as Row 
-		date1= GlobalProperties.Tables("支票_pconf").Current
+		dim currentRow as Row 
+		currentRow= GlobalProperties.Tables("支票_pconf").Current
 		moneystr="角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
 		linestr=moneystr.Split(",")
 		for i=0 to linestr.Length -1
 		' Every digit gets the same vertical position as 分位_Y, so the amount prints on one line.
-		date1(linestr(i))=e.Form.Controls("分位_Y").value
+		currentRow(linestr(i))=e.Form.Controls("分位_Y").value
 		e.Form.Controls(linestr(i)).BackColor = Color.Gainsboro
 		Next
 		' This runs after the copy above, so unticking the box ends with all digit heights cleared
@@ -67,23 +67,21 @@ Partial Public Module UserCode
 		if e.Form.Controls("CheckBox2").checked = FALSE then
 		for j=0 to linestr.Length -1
 		e.Form.Controls(linestr(j)).value=Nothing
-		date1(linestr(j))=0
+		currentRow(linestr(j))=0
 		e.Form.Controls(linestr(j)).BackColor = Color.White
 		next
 		End IF
 	End Sub
 	
 	Public Sub Click_3a9afcfb(ByVal e As ControlEventArgs)
-		Dim batch,name As String
+		Dim textBoxNames As String
 		For Each temp as Control In e.Form.controls
 			If typeof temp is TextBox Then
-				Dim t As TextBox = temp
-				Dim tl as Integer =0
 				' Names are joined with a trailing comma after the last one.
-				batch=batch & temp.Name & ","
+				textBoxNames=textBoxNames & temp.Name & ","
 			End If
 		Next
-		e.Form.Controls("TextBox2").Value = batch
+		e.Form.Controls("TextBox2").Value = textBoxNames
 	End Sub
 	
 	Public Sub DataFormat_3b78491b(ByVal e As BindingEventArgs)
@@ -128,29 +126,29 @@ Partial Public Module UserCode
 		Next
 		
 		
-		Dim txt As ComboBox = e.Form.Controls("ComboBox1")
+		Dim bankCombo As ComboBox = e.Form.Controls("ComboBox1")
 		Dim cmd As New SQLCommand()
 		cmd.ConnectionName = "data"
 		' Single quotes are doubled so a bank name containing an apostrophe still forms a valid
 		' literal.
-		cmd.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(CStr(txt.Value), "'", "''") & "'"
-		dim nn As String = cmd.ExecuteScalar
-		If txt.Value Is Nothing Then
+		cmd.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(CStr(bankCombo.Value), "'", "''") & "'"
+		dim formatCode As String = cmd.ExecuteScalar
+		If bankCombo.Value Is Nothing Then
 		MessageBox.Show("请选择所属行名!","提示")
 		Exit sub
 		End If
 		
-		dim datep as Row = GlobalProperties.Tables("贷记_pconf").Current
+		dim currentRow as Row = GlobalProperties.Tables("贷记_pconf").Current
 		For Each row as Row In GlobalProperties.Tables("贷记_pconf").rows
 		' 内码 must be unique across formats; a duplicate stops here before anything is saved.
-		If nn = row("内码") Then
+		If formatCode = row("内码") Then
 		MessageBox.Show("当前格式编号已经存在,不能重复添加,请修改!")
 		exit sub
 		End If
 		Next
-		datep("内码")=nn
+		currentRow("内码")=formatCode
 		' The format name is the bank name with 贷记凭证 appended.
-		datep("格式名称")=txt.Value & "贷记凭证"
+		currentRow("格式名称")=bankCombo.Value & "贷记凭证"
 		GlobalProperties.DataTables("贷记_pconf").Save()
 		MessageBox.Show("保存成功")
 		e.Form.Close()
@@ -164,8 +162,6 @@ Partial Public Module UserCode
 	
 	Public Sub CheckedChanged_3cb361c2(ByVal e As ControlEventArgs)
 		If e.Sender.Checked = True Then
-			Dim LastDate As DateTime = Date.Today
-			Dim EndDate As DateTime = LastDate.AddDays(-30)
 			'读取系统设置里的INI参数
 			Dim cmd As New SQLCommand()
 			cmd.ConnectionName = "data"
@@ -253,17 +249,17 @@ Partial Public Module UserCode
 	
 	Public Sub Click_3e2a306e(ByVal e As ControlEventArgs)
 		'获取本月日期
-		Dim LastDate As DateTime = Date.Today
+		Dim todayDate As DateTime = Date.Today
 		' RadioButton2 shows the last 30 days, RadioButton1 the last 180 days, otherwise no date
 		' filter.
-		Dim EndDate As DateTime = LastDate.AddDays(-30)
-		Dim StartDate As Datetime = LastDate.AddDays(-180)
+		Dim since30Days As DateTime = todayDate.AddDays(-30)
+		Dim since180Days As Datetime = todayDate.AddDays(-180)
 		If e.Form.Controls("RadioButton1").checked = True Then
 			
-			GlobalProperties.Tables("电汇单修改列表_Table1").filter = "[开票日期]>='" & StartDate & "'"
+			GlobalProperties.Tables("电汇单修改列表_Table1").filter = "[开票日期]>='" & since180Days & "'"
 		ElseIf e.Form.Controls("RadioButton2").checked = True Then
 			
-			GlobalProperties.Tables("电汇单修改列表_Table1").filter = "[开票日期]>='" & EndDate & "'"
+			GlobalProperties.Tables("电汇单修改列表_Table1").filter = "[开票日期]>='" & since30Days & "'"
 		Else
 			GlobalProperties.Tables("电汇单修改列表_Table1").filter = ""
 		End If
@@ -286,9 +282,9 @@ Partial Public Module UserCode
 		dim moneystr as String
 		dim linestr() as string
 		dim i,j as integer
-		dim date1 as Row 
+		dim currentRow as Row 
 		dim textgap as Single 
-		date1= GlobalProperties.Tables("贷记_pconf").Current
+		currentRow= GlobalProperties.Tables("贷记_pconf").Current
 		textgap=e.Form.Controls("TextBox1").text
 		moneystr="百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
 		linestr=moneystr.Split(",")
@@ -296,14 +292,14 @@ Partial Public Module UserCode
 		for i=0 to linestr.Length -1
 		' Here 千万_X is the base and nine positions follow, e.g. 千万_X=20, gap 5 gives 百万_X=25 …
 		' 分位_X=65.
-		date1(linestr(i))=date1("千万_X")+textgap*(i+1)  
+		currentRow(linestr(i))=currentRow("千万_X")+textgap*(i+1)  
 		e.Form.Controls(linestr(i)).BackColor = Color.Gainsboro
 		Next
 		End If
 		if e.Form.Controls("CheckBox2").checked = FALSE then
 		for j=0 to linestr.Length -1
 		e.Form.Controls(linestr(j)).value=Nothing
-		date1(linestr(j))=0
+		currentRow(linestr(j))=0
 		e.Form.Controls(linestr(j)).BackColor = Color.White
 		next
 		End IF	
@@ -325,12 +321,12 @@ Partial Public Module UserCode
 		dim moneystr as String
 		dim linestr() as string
 		dim i,j as integer
-		dim date1 as Row 
-		date1= GlobalProperties.Tables("电汇_pconf").Current
+		dim currentRow as Row 
+		currentRow= GlobalProperties.Tables("电汇_pconf").Current
 		moneystr="角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
 		linestr=moneystr.Split(",")
 		for i=0 to linestr.Length -1
-		date1(linestr(i))=e.Form.Controls("分位_Y").value
+		currentRow(linestr(i))=e.Form.Controls("分位_Y").value
 		e.Form.Controls(linestr(i)).BackColor = Color.Gainsboro
 		Next
 		' This runs after the copy above, so unticking CheckBox5 ends with all digit heights
@@ -338,7 +334,7 @@ Partial Public Module UserCode
 		if e.Form.Controls("CheckBox5").checked = FALSE then
 		for j=0 to linestr.Length -1
 		e.Form.Controls(linestr(j)).value=Nothing
-		date1(linestr(j))=0
+		currentRow(linestr(j))=0
 		e.Form.Controls(linestr(j)).BackColor = Color.White
 		next
 		End IF

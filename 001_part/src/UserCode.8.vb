@@ -36,9 +36,9 @@ Partial Public Module UserCode
     Public Sub Click_41e181bb(ByVal e As Foxtable.ControlEventArgs)
 
         If Tables("银行列表").Rows.Count > 0 Then
-            ' 2 is DataRowState.Unchanged, so exit is blocked while the current row is new or
-            ' edited. Only the current row is checked; edits to other rows do not block closing.
-            If Tables("银行列表").Current.DataRow.RowState <> 2 Then
+            ' Exit is blocked while the current row is new or edited. Only the current row is
+            ' checked; edits to other rows do not block closing.
+            If Tables("银行列表").Current.DataRow.RowState <> DataRowState.Unchanged Then
                 MessageBox.Show("请先保存修改数据后再退出!")
                 Return
             End If
@@ -209,9 +209,9 @@ Partial Public Module UserCode
 
     Public Sub Click_4679b59a(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim t1 As Date = Date.Today
-        Dim tm1 As Date = t1.AddDays(-30)
-        Dim tm6 As Date = t1.AddDays(-180)
+        Dim todayDate As Date = Date.Today
+        Dim since30Days As Date = todayDate.AddDays(-30)
+        Dim since180Days As Date = todayDate.AddDays(-180)
         Dim sqlzp As New SQLCommand
         Dim shown As String
         sqlzp.ConnectionName = "data"
@@ -225,17 +225,17 @@ Partial Public Module UserCode
             ' RadioButton1 keeps the last 180 days, RadioButton2 the last 30. With neither checked
             ' there is no date limit.
             If e.Form.Controls("RadioButton1").checked = True Then
-                Tables("支票修改列表_Table1").Filter = "[开票日期]>='" & tm6 & "'"
+                Tables("支票修改列表_Table1").Filter = "[开票日期]>='" & since180Days & "'"
             ElseIf e.Form.Controls("RadioButton2").checked = True Then
-                Tables("支票修改列表_Table1").Filter = "[开票日期]>='" & tm1 & "'"
+                Tables("支票修改列表_Table1").Filter = "[开票日期]>='" & since30Days & "'"
             Else
                 Tables("支票修改列表_Table1").Filter = ""
             End If
         Else
             If e.Form.Controls("RadioButton1").checked = True Then
-                Tables("支票修改列表_Table1").Filter = "[开票日期]>='" & tm6 & "'" & "and [作废]=false"
+                Tables("支票修改列表_Table1").Filter = "[开票日期]>='" & since180Days & "'" & "and [作废]=false"
             ElseIf e.Form.Controls("RadioButton2").checked = True Then
-                Tables("支票修改列表_Table1").Filter = "[开票日期]>='" & tm1 & "'" & "and [作废]=false"
+                Tables("支票修改列表_Table1").Filter = "[开票日期]>='" & since30Days & "'" & "and [作废]=false"
             Else
                 Tables("支票修改列表_Table1").Filter = " [作废]=false"
             End If
@@ -285,31 +285,31 @@ Partial Public Module UserCode
             Return
         End If
 
-        Dim zp As WinForm.ComboBox
+        Dim payBankCombo As WinForm.ComboBox
         DataTables("支票").Save()
         MessageBox.Show("数据保存成功", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
-        zp = e.Form.Controls("ComboBox1")
+        payBankCombo = e.Form.Controls("ComboBox1")
         Dim sql As New SQLCommand
         sql.ConnectionName = "data"
-        sql.CommandText = "Select 所属行 from {开户行} where 开户行名='" & Replace(zp.Value, "'", "''") & "'"
-        Dim tkh As String, fkh As String, idcard As String
-        tkh = sql.ExecuteScalar()
-        ' If 开户行名 has no match, tkh is Nothing and this lookup finds no 序号.
-        sql.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(tkh, "'", "''") & "'"
-        fkh = sql.ExecuteScalar()
-        Dim zp1 As WinForm.ComboBox
-        zp1 = e.Form.Controls("ComboBox4")
-        If zp1.Value = "现金支票" Then
-            idcard = "01"
-        ElseIf zp1.Value = "转账支票" Then
-            idcard = "02"
+        sql.CommandText = "Select 所属行 from {开户行} where 开户行名='" & Replace(payBankCombo.Value, "'", "''") & "'"
+        Dim bankName As String, bankNo As String, typeCode As String
+        bankName = sql.ExecuteScalar()
+        ' If 开户行名 has no match, bankName is Nothing and this lookup finds no 序号.
+        sql.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(bankName, "'", "''") & "'"
+        bankNo = sql.ExecuteScalar()
+        Dim chequeTypeCombo As WinForm.ComboBox
+        chequeTypeCombo = e.Form.Controls("ComboBox4")
+        If chequeTypeCombo.Value = "现金支票" Then
+            typeCode = "01"
+        ElseIf chequeTypeCombo.Value = "转账支票" Then
+            typeCode = "02"
         End If
 
         ' 内码 is the bank's 序号 from 银行列表 followed by the cheque-type code, e.g. 序号 "3" with 转账支票
-        ' gives "302". For any other type idcard stays Nothing and only the 序号 is stored. If no
+        ' gives "302". For any other type typeCode stays Nothing and only the 序号 is stored. If no
         ' bank matches, only the type code is stored.
-        Tables("支票").Current("内码") = fkh & idcard
+        Tables("支票").Current("内码") = bankNo & typeCode
         ' 内码 is set after the first save, so a second save is needed to persist it.
         DataTables("支票").Save()
 
