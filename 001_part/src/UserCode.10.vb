@@ -37,17 +37,17 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Enter_50ab6c33(ByVal e As Foxtable.ControlEventArgs)
-        Dim val As String = e.Form.Controls("ComboBox1").value
+        Dim province As String = e.Form.Controls("ComboBox1").value
         ' The city list depends on the chosen province, so it cannot be filled until one is
         ' picked.
-        If val = "" Then
+        If province = "" Then
             MessageBox.Show("请先选择所在的省再选择市!", "友情提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
         End If
         Dim cmd As New SQLCommand
         cmd.ConnectionName = "data"
         ' Doubling single quotes keeps a province name containing ' inside the SQL string literal.
-        cmd.CommandText = "SELECT DISTINCT 县市 From {行政区划} where 省= '" & val.Replace("'", "''") & "'"
+        cmd.CommandText = "SELECT DISTINCT 县市 From {行政区划} where 省= '" & province.Replace("'", "''") & "'"
         Dim dt As DataTable = cmd.ExecuteReader
         e.Sender.ComboList = dt.GetComboListString("县市")
     End Sub
@@ -260,7 +260,6 @@ Partial Public Module UserCode
                 t.AddNew()
                 Forms("贷记格式添加").Open(Integer.MaxValue, Integer.MaxValue)
             End If
-            t = Nothing
         End If
     End Sub
 
@@ -332,12 +331,12 @@ Partial Public Module UserCode
     Public Sub Click_59177c19(ByVal e As Foxtable.ControlEventArgs)
         ' Every listed position field must hold a value; the first empty one is reported and
         ' focused, and nothing is saved.
-        Dim Array_str() = Split("收款人行名_X,汇款人_Y,分位_Y,万位_Y,年_Y,十位_X,十位_Y,年_X,票据种类_X,个位_X,收款账号_Y,收款人_Y,十万_X,金额大写_Y,千万_X,万位_X,百位_X,十万_Y,日_Y,角位_X,日_X,月_Y,千位_X,付款账号_X,千位_Y,汇出行名_Y,月_X,收款账号_X,付款行名_X,分位_X,金额大写_X,收款人行名_Y,百万_Y,百万_X,票据种类_Y,汇款账号_Y,收款人_X,个位_Y,付款人_X,角位_Y,千万_Y,百位_Y,L付款人开户行_X,L年_X,L月_X,L日_X,L付款人_X,L付款人账号_X,L年_Y,L月_Y,L日_Y,L付款人_Y,L付款人账号_Y,L付款人开户行_Y,L金额_X,L收款人_X,L收款人账号_X,L收款人开户行_X,L用途_X,L金额_Y,L收款人_Y,L收款人账号_Y,L收款人开户行_Y,L用途_Y", ",")
+        Dim fieldNames() = Split("收款人行名_X,汇款人_Y,分位_Y,万位_Y,年_Y,十位_X,十位_Y,年_X,票据种类_X,个位_X,收款账号_Y,收款人_Y,十万_X,金额大写_Y,千万_X,万位_X,百位_X,十万_Y,日_Y,角位_X,日_X,月_Y,千位_X,付款账号_X,千位_Y,汇出行名_Y,月_X,收款账号_X,付款行名_X,分位_X,金额大写_X,收款人行名_Y,百万_Y,百万_X,票据种类_Y,汇款账号_Y,收款人_X,个位_Y,付款人_X,角位_Y,千万_Y,百位_Y,L付款人开户行_X,L年_X,L月_X,L日_X,L付款人_X,L付款人账号_X,L年_Y,L月_Y,L日_Y,L付款人_Y,L付款人账号_Y,L付款人开户行_Y,L金额_X,L收款人_X,L收款人账号_X,L收款人开户行_X,L用途_X,L金额_Y,L收款人_Y,L收款人账号_Y,L收款人开户行_Y,L用途_Y", ",")
         Dim i As Integer
-        For i = 0 To Array_str.Length - 1
-            If e.Form.Controls(Array_str(i)).value Is Nothing Then
-                MessageBox.Show(Array_str(i) & "不能为空,请检查")
-                e.Form.Controls(Array_str(i)).Select
+        For i = 0 To fieldNames.Length - 1
+            If e.Form.Controls(fieldNames(i)).value Is Nothing Then
+                MessageBox.Show(fieldNames(i) & "不能为空,请检查")
+                e.Form.Controls(fieldNames(i)).Select
                 Return
             End If
         Next i

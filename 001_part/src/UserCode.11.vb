@@ -52,15 +52,15 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_61f52069(ByVal e As Foxtable.ControlEventArgs)
-        Dim sClamite As String = "收款人行名_Y,收款账号_X,收款账号_Y,汇出行名_X,汇出行名_Y,收款人行名_X,收款人行名_Y,汇款人_X,汇款人_Y,汇款账号_X,汇款账号_Y,百万_X,百万_X,百万_Y,百万_Y,百位_X,百位_Y,分位_X,分位_Y,个位_X,个位_Y,角位_X,角位_Y,千万_X,千万_X,千万_Y,千万_Y,千位_X,千位_Y,十万_X,十万_Y,十万_Y,十位_X,十位_Y,万位_X,万位_Y,亿位_X,亿位_X,亿位_Y,亿位_Y,金额大写_X,金额大写_Y,票据号码_X,票据号码_Y,票据张数_X,票据张数_Y,票据种类_X,票据种类_Y,年_X,年_Y,月_X,月_Y,日_X,日_Y,收款人_X,收款人_Y"
-        Dim aCliams() As String = sClamite.Split(","c)
+        Dim fieldList As String = "收款人行名_Y,收款账号_X,收款账号_Y,汇出行名_X,汇出行名_Y,收款人行名_X,收款人行名_Y,汇款人_X,汇款人_Y,汇款账号_X,汇款账号_Y,百万_X,百万_X,百万_Y,百万_Y,百位_X,百位_Y,分位_X,分位_Y,个位_X,个位_Y,角位_X,角位_Y,千万_X,千万_X,千万_Y,千万_Y,千位_X,千位_Y,十万_X,十万_Y,十万_Y,十位_X,十位_Y,万位_X,万位_Y,亿位_X,亿位_X,亿位_Y,亿位_Y,金额大写_X,金额大写_Y,票据号码_X,票据号码_Y,票据张数_X,票据张数_Y,票据种类_X,票据种类_Y,年_X,年_Y,月_X,月_Y,日_X,日_Y,收款人_X,收款人_Y"
+        Dim fieldNames() As String = fieldList.Split(","c)
         Dim i As Integer
-        For i = 0 To aCliams.Length - 1
+        For i = 0 To fieldNames.Length - 1
             ' The first empty position field stops the save and takes focus; names listed twice
             ' are simply checked again.
-            If e.Form.Controls(aCliams(i)).value Is Nothing Then
-                MessageBox.Show(aCliams(i) & "不能为空,请检查")
-                e.Form.Controls(aCliams(i)).Select()
+            If e.Form.Controls(fieldNames(i)).value Is Nothing Then
+                MessageBox.Show(fieldNames(i) & "不能为空,请检查")
+                e.Form.Controls(fieldNames(i)).Select()
                 Exit Sub
             End If
         Next
@@ -91,15 +91,15 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_6256c63e(ByVal e As Foxtable.ControlEventArgs)
-        Dim sClamite As String = "开票日期,出票人全称,出票人账号,出票人行名,收款人全称,收款人账号,收款人行名,金额"
-        Dim aCliams() As String = sClamite.Split(","c)
+        Dim fieldList As String = "开票日期,出票人全称,出票人账号,出票人行名,收款人全称,收款人账号,收款人行名,金额"
+        Dim fieldNames() As String = fieldList.Split(","c)
         Dim i As Integer
-        For i = 0 To aCliams.Length - 1
+        For i = 0 To fieldNames.Length - 1
             ' Each listed name is a form control; the first empty one stops the save and receives
             ' focus.
-            If e.Form.Controls(aCliams(i)).value Is Nothing Then
-                MessageBox.Show(aCliams(i) & "不能为空,请检查")
-                e.Form.Controls(aCliams(i)).Select()
+            If e.Form.Controls(fieldNames(i)).value Is Nothing Then
+                MessageBox.Show(fieldNames(i) & "不能为空,请检查")
+                e.Form.Controls(fieldNames(i)).Select()
                 Exit Sub
             End If
         Next
@@ -117,8 +117,8 @@ Partial Public Module UserCode
         ' slip's 内码. Single quotes are doubled so names containing them stay inside the SQL
         ' literal.
         sql.CommandText = "select 所属行 from {开户行} where 开户行名='" & Replace(e.Form.Controls("收款人行名").value, "'", "''") & "'" '根据所选开户行找到所属行
-        Dim blh As String = sql.ExecuteScalar()
-        sql.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(blh, "'", "''") & "'" '根据所属行找到序号
+        Dim parentBank As String = sql.ExecuteScalar()
+        sql.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(parentBank, "'", "''") & "'" '根据所属行找到序号
         Dim nmVal As String = sql.ExecuteScalar()
         ' The 内码 is written and the row saved only when a 序号 was found; otherwise the user is told
         ' to check the bank details and nothing here is saved.
@@ -149,8 +149,8 @@ Partial Public Module UserCode
             Dim dresult As DialogResult = MessageBox.Show("您确认要删除吗?", "~温馨提示~", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             If dresult = Windows.Forms.DialogResult.Yes Then
                 ' Only checked rows are deleted, and only after the user confirms.
-                For Each abc As Row In Tables("电汇单修改列表_table1").GetCheckedRows
-                    abc.Delete()
+                For Each r As Row In Tables("电汇单修改列表_table1").GetCheckedRows
+                    r.Delete()
                 Next
             Else
                 Exit Sub
@@ -186,11 +186,11 @@ Partial Public Module UserCode
         '保存
         book.Save(path)
         '打开文件
-        Dim F2 As New Foxtable.Process
+        Dim proc As New Foxtable.Process
         ' The report is always written to the same path under Reports, then opened with the
         ' program registered for .xls files.
-        F2.File = path
-        F2.Start()
+        proc.File = path
+        proc.Start()
 
     End Sub
 

@@ -36,9 +36,9 @@ Partial Module UserCode
 
 		Dim t As C1.C1Preview.RenderText = Nothing
 		Dim rl As C1.C1Preview.RenderText = Nothing
-		Dim rw As C1.C1Preview.RenderText = Nothing
+		Dim payeeBankTxt As C1.C1Preview.RenderText = Nothing
 		Dim tz As C1.C1Preview.RenderText = Nothing
-		Dim qz As C1.C1Preview.RenderText = Nothing
+		Dim extraInfoTxt As C1.C1Preview.RenderText = Nothing
 		Dim ytxt As C1.C1Preview.RenderText = Nothing
 		Dim mtxt As C1.C1Preview.RenderText = Nothing
 		Dim dtxt As C1.C1Preview.RenderText = Nothing
@@ -47,14 +47,13 @@ Partial Module UserCode
 		Dim yh1ProvinceTxt As C1.C1Preview.RenderText = Nothing
 		Dim yh1CityTxt As C1.C1Preview.RenderText = Nothing
 		Dim yh1hm As C1.C1Preview.RenderText = Nothing
-		Dim GSM1 As C1.C1Preview.RenderText = Nothing
+		Dim payeeNameTxt As C1.C1Preview.RenderText = Nothing
 
-		Dim syh As C1.C1Preview.RenderText = Nothing
-		Dim xykyh As C1.C1Preview.RenderText = Nothing
-		Dim xykpz As C1.C1Preview.RenderText = Nothing
+		Dim payeeAccountTxt As C1.C1Preview.RenderText = Nothing
+		Dim payeeProvinceTxt As C1.C1Preview.RenderText = Nothing
+		Dim payeeCityTxt As C1.C1Preview.RenderText = Nothing
 
 		Dim Amount As C1.C1Preview.RenderText = Nothing
-		Dim AmountDx As C1.C1Preview.RenderText = Nothing
 		Dim paystr As C1.C1Preview.RenderText = Nothing
 		Dim Fill As C1.C1Preview.RenderText = Nothing
 
@@ -88,7 +87,6 @@ Partial Module UserCode
 		PDValueY = pr("整体偏移_上")
 
 		Dim pd As New PrintDoc()
-		tz = New C1.C1Preview.RenderText()
 
 		REM 自定义边距
 		pd.PageSetting.LeftMargin = 1
@@ -199,45 +197,45 @@ Partial Module UserCode
 		pd.Body.Children.Add(yh1hm)
 
 		REM 收款人全称
-		GSM1 = New C1.C1Preview.RenderText()
-		GSM1.Text = r("收款人_全称")
-		GSM1.X = Val(pr("收款人_全称_X")) + PDValueX
-		GSM1.Y = Val(pr("收款人_全称_Y")) + PDValueY
-		pd.Body.Children.Add(GSM1)
+		payeeNameTxt = New C1.C1Preview.RenderText()
+		payeeNameTxt.Text = r("收款人_全称")
+		payeeNameTxt.X = Val(pr("收款人_全称_X")) + PDValueX
+		payeeNameTxt.Y = Val(pr("收款人_全称_Y")) + PDValueY
+		pd.Body.Children.Add(payeeNameTxt)
 
 
 		REM 收款人账号
-		syh = New C1.C1Preview.RenderText()
-		syh.Text = r("收款人_账号")
-		syh.X = Val(pr("收款人_账号_X")) + PDValueX
-		syh.Y = Val(pr("收款人_账号_Y")) + PDValueY
-		pd.Body.Children.Add(syh)
+		payeeAccountTxt = New C1.C1Preview.RenderText()
+		payeeAccountTxt.Text = r("收款人_账号")
+		payeeAccountTxt.X = Val(pr("收款人_账号_X")) + PDValueX
+		payeeAccountTxt.Y = Val(pr("收款人_账号_Y")) + PDValueY
+		pd.Body.Children.Add(payeeAccountTxt)
 
 
 		REM 收款人省
 		If pr("收款人_省_显示") = True Then
-			xykyh = New C1.C1Preview.RenderText()
-			xykyh.Text = r("收款人_省")
-			xykyh.X = Val(pr("收款人_省_X")) + PDValueX
-			xykyh.Y = Val(pr("收款人_省_Y")) + PDValueY
-			pd.Body.Children.Add(xykyh)
+			payeeProvinceTxt = New C1.C1Preview.RenderText()
+			payeeProvinceTxt.Text = r("收款人_省")
+			payeeProvinceTxt.X = Val(pr("收款人_省_X")) + PDValueX
+			payeeProvinceTxt.Y = Val(pr("收款人_省_Y")) + PDValueY
+			pd.Body.Children.Add(payeeProvinceTxt)
 		End If
 
 		REM 收款人市
 		If pr("收款人_市_显示") = True Then
-			xykpz = New C1.C1Preview.RenderText()
-			xykpz.Text = r("收款人_市")
-			xykpz.X = Val(pr("收款人_市_X")) + PDValueX
-			xykpz.Y = Val(pr("收款人_市_Y")) + PDValueY
-			pd.Body.Children.Add(xykpz)
+			payeeCityTxt = New C1.C1Preview.RenderText()
+			payeeCityTxt.Text = r("收款人_市")
+			payeeCityTxt.X = Val(pr("收款人_市_X")) + PDValueX
+			payeeCityTxt.Y = Val(pr("收款人_市_Y")) + PDValueY
+			pd.Body.Children.Add(payeeCityTxt)
 		End If
 
 		REM 收款人行名
-		rw = New C1.C1Preview.RenderText()
-		rw.Text = r("收款人_行名")
-		rw.X = Val(pr("汇入行名称_X")) + PDValueX
-		rw.Y = Val(pr("汇入行名称_Y")) + PDValueY
-		pd.Body.Children.Add(rw)
+		payeeBankTxt = New C1.C1Preview.RenderText()
+		payeeBankTxt.Text = r("收款人_行名")
+		payeeBankTxt.X = Val(pr("汇入行名称_X")) + PDValueX
+		payeeBankTxt.Y = Val(pr("汇入行名称_Y")) + PDValueY
+		pd.Body.Children.Add(payeeBankTxt)
 
 		REM 加载用户模板所定义的预设项(结束)
 
@@ -280,11 +278,11 @@ Partial Module UserCode
 
 		REM 附加信息
 
-		qz = New C1.C1Preview.RenderText()
-		qz.Text = r("附加信息")
-		qz.X = Val(pr("附加信息_X")) + PDValueX
-		qz.Y = Val(pr("附加信息_Y")) + PDValueY
-		pd.Body.Children.Add(qz)
+		extraInfoTxt = New C1.C1Preview.RenderText()
+		extraInfoTxt.Text = r("附加信息")
+		extraInfoTxt.X = Val(pr("附加信息_X")) + PDValueX
+		extraInfoTxt.Y = Val(pr("附加信息_Y")) + PDValueY
+		pd.Body.Children.Add(extraInfoTxt)
 
 		REM 金额数字
 		'**********亿位处理******

@@ -32,19 +32,16 @@ Partial Public Module UserCode
                 ' text.
                 filter &= "开票日期 >= #" & f.Value & "#"
             End If
-            f = Nothing
             f = fd2
             If f.Value IsNot Nothing Then
                 If filter > "" Then filter &= " And "
                 filter &= "开票日期 <= #" & f.Value & "#"
             End If
-            f = Nothing
             Dim e3 As Foxtable.WinForm.TextBox = fd3
             If e3.Value IsNot Nothing Then
                 If filter > "" Then filter &= " And "
                 filter &= "付款行账号 = '" & e3.Value & "'"
             End If
-            e3 = Nothing
             Dim e4 As Foxtable.WinForm.NumericComboBox = fd4
             If e4.Value IsNot Nothing Then
                 If filter > "" Then filter &= " And "
@@ -52,32 +49,27 @@ Partial Public Module UserCode
                 ' as 付款行账号 are quoted.
                 filter &= "金额 >= " & e4.Value
             End If
-            e4 = Nothing
             Dim e5 As Foxtable.WinForm.NumericComboBox = fd5
             If e5.Value IsNot Nothing Then
                 If filter > "" Then filter &= " And "
                 filter &= "金额 <= " & e5.Value
             End If
-            e5 = Nothing
 
             Dim e6 As Foxtable.WinForm.ComboBox = fd6
             If e6.Value IsNot Nothing Then
                 If filter > "" Then filter &= " And "
                 filter &= "用途 = '" & e6.Value & "'"
             End If
-            e6 = Nothing
             Dim e7 As Foxtable.WinForm.ComboBox = fd7
             If e7.Value IsNot Nothing Then
                 If filter > "" Then filter &= " And "
                 filter &= "类别 = '" & e7.Value & "'"
             End If
-            e7 = Nothing
             Dim e8 As Foxtable.WinForm.ComboBox = fd8
             If e8.Value IsNot Nothing Then
                 If filter > "" Then filter &= " And "
                 filter &= "收款人 = '" & e8.Value & "'"
             End If
-            e8 = Nothing
             t.Filter = filter
         Else
             ' This branch starts with the 作废 condition, so every condition after it is joined with
@@ -88,52 +80,44 @@ Partial Public Module UserCode
                 If filterstr1 > "" Then filterstr1 &= " And "
                 filterstr1 &= "开票日期 >= #" & f.Value & "#"
             End If
-            f = Nothing
             f = fd2
             If f.Value IsNot Nothing Then
                 If filterstr1 > "" Then filterstr1 &= " And "
                 filterstr1 &= "开票日期 <= #" & f.Value & "#"
             End If
-            f = Nothing
             Dim e3 As Foxtable.WinForm.TextBox = fd3
             If e3.Value IsNot Nothing Then
                 If filterstr1 > "" Then filterstr1 &= " And "
                 filterstr1 &= "付款行账号 = '" & e3.Value & "'"
             End If
-            e3 = Nothing
             Dim e4 As Foxtable.WinForm.NumericComboBox = fd4
             If e4.Value IsNot Nothing Then
                 If filterstr1 > "" Then filterstr1 &= " And "
                 filterstr1 &= "金额 >= " & e4.Value
             End If
-            e4 = Nothing
             Dim e5 As Foxtable.WinForm.NumericComboBox = fd5
             If e5.Value IsNot Nothing Then
                 If filterstr1 > "" Then filterstr1 &= " And "
                 filterstr1 &= "金额 <= " & e5.Value
             End If
-            e5 = Nothing
 
             Dim e6 As Foxtable.WinForm.ComboBox = fd6
             If e6.Value IsNot Nothing Then
                 If filterstr1 > "" Then filterstr1 &= " And "
                 filterstr1 &= "用途 = '" & e6.Value & "'"
             End If
-            e6 = Nothing
             Dim e7 As Foxtable.WinForm.ComboBox = fd7
             If e7.Value IsNot Nothing Then
 
                 If filterstr1 > "" Then filterstr1 &= " And "
                 filterstr1 &= "类别 = '" & e7.Value & "'"
             End If
-            e7 = Nothing
             Dim e8 As Foxtable.WinForm.ComboBox = fd8
             If e8.Value IsNot Nothing Then
 
                 If filterstr1 > "" Then filterstr1 &= " And "
                 filterstr1 &= "收款人 = '" & e8.Value & "'"
             End If
-            e8 = Nothing
             t.Filter = filterstr1
         End If
 
@@ -417,14 +401,14 @@ Partial Public Module UserCode
     ''' <param name="e">ControlEventArgs</param>
     ''' </summary>
     Public Sub Click_4df7ecff(ByVal e As ControlEventArgs)
-        Dim combox1 As Foxtable.WinForm.ComboBox = e.Form.Controls("ComboBox2")
+        Dim bankCombo As Foxtable.WinForm.ComboBox = e.Form.Controls("ComboBox2")
         Dim cmd As New SQLCommand
         cmd.ConnectionName = "data"
         ' Single quotes in the bank name are doubled so the SQL string literal stays intact.
-        cmd.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(CStr(combox1.Value), "'", "''") & "'"
+        cmd.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(CStr(bankCombo.Value), "'", "''") & "'"
         ' The bank's 序号 becomes this layout's 内码.
         Dim num As String = cmd.ExecuteScalar
-        If combox1.Value Is Nothing Then
+        If bankCombo.Value Is Nothing Then
             MessageBox.Show("请选择所属行名!", "提示")
         Else
             Dim r As Foxtable.Row = Tables("进账_pconf").Current
@@ -450,7 +434,7 @@ Partial Public Module UserCode
             Next
             r("内码") = num
             ' The format name is the bank name followed by "-进账单".
-            r("格式名称") = combox1.Value & "-进账单"
+            r("格式名称") = bankCombo.Value & "-进账单"
             ' This saves the whole 进账_pconf table, not just the current row.
             DataTables("进账_pconf").Save()
             MessageBox.Show("保存成功")
