@@ -42,7 +42,6 @@ Partial Public Module UserCode
         Else
             e.Cancel = True
         End If
-        r = Nothing
     End Sub
 #End Region
 
@@ -115,7 +114,7 @@ Partial Public Module UserCode
     Public Sub Click_69f254d0(ByVal e As Foxtable.ControlEventArgs)
         ' Stays 1 only when no row is checked. Any checked row clears it, even one whose prompt
         ' was declined.
-        Dim tag As Integer = 1
+        Dim noneChecked As Integer = 1
         For Each r As Row In Tables("支票修改列表_table1").Rows
             If r.Checked = True Then
                 ' Declining to restore only cancels the event and carries on with the next checked
@@ -137,10 +136,10 @@ Partial Public Module UserCode
                         Return
                     End If
                 End If
-                tag = 0
+                noneChecked = 0
             End If
         Next
-        If tag = 1 Then MessageBox.Show("请选择要作废的票据行", "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        If noneChecked = 1 Then MessageBox.Show("请选择要作废的票据行", "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
     End Sub
 
 #End Region
@@ -251,14 +250,14 @@ Partial Public Module UserCode
 #Region "加载进账单修改时"
     Public Sub AfterLoad_6d27a4cb(ByVal e As Foxtable.FormEventArgs)
 
-        Dim day1 As Date = Date.Today.AddDays(-30.0)
-        Tables("进账单修改列表_table1").Filter = "开票日期>=#" & day1 & "#"
+        Dim day30 As Date = Date.Today.AddDays(-30.0)
+        Tables("进账单修改列表_table1").Filter = "开票日期>=#" & day30 & "#"
         Dim str As String
         If Forms("进账单修改列表").Opened Then
             ' The counts come from the DataTable, so the 30-day Filter set above does not narrow
             ' the total.
             str = str & "总开具数:" & Tables("进账单修改列表_table1").DataTable.Compute("Count(编号)") & "张           "
-            str = str & "近一个月开票:" & Tables("进账单修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & day1 & "#") & "张            "
+            str = str & "近一个月开票:" & Tables("进账单修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & day30 & "#") & "张            "
             str = str & "近半年开票:" & Tables("进账单修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & Date.Today.AddDays(-180.0) & "#") & "张          "
             str = str & "客户数量:" & Tables("客户资料").DataTable.Compute("Count(序号)") & "个"
             e.Form.Controls("Label4").text = str
@@ -390,8 +389,8 @@ Partial Public Module UserCode
         sql.ConnectionName = "data"
         ' Single quotes are doubled so a bank name containing ' stays inside the SQL literal.
         sql.CommandText = "Select 所属行 from {开户行} where 开户行名='" & Replace(CStr(comb.Value), "'", "''") & "'"
-        Dim s As String = CStr(sql.ExecuteScalar())
-        sql.CommandText = "select 行名 from {银行列表} where 行名='" & Replace(s, "'", "''") & "'"
+        Dim ownerBank As String = CStr(sql.ExecuteScalar())
+        sql.CommandText = "select 行名 from {银行列表} where 行名='" & Replace(ownerBank, "'", "''") & "'"
         ' The same query runs twice, so Label11 and Label08 always show the same bank name.
         e.Form.Controls("Label11").text = sql.ExecuteScalar()
         e.Form.Controls("Label08").text = sql.ExecuteScalar()
@@ -446,13 +445,10 @@ Partial Public Module UserCode
     Public Sub Click_76388c81(ByVal e As Foxtable.ControlEventArgs)
         Dim str As String
         Dim ctl As WinForm.Control
-        Dim tag As Integer
         ' Collects the name of every TextBox on the form, each followed by a comma, e.g.
         ' "TextBox1,TextBox2,".
         For Each ctl In e.Form.Controls
             If TypeOf ctl Is WinForm.TextBox Then
-                Dim tempbox As WinForm.TextBox = CType(ctl, WinForm.TextBox)
-                tag = 0
                 str = str & ctl.Name & ","
             End If
         Next
@@ -480,13 +476,13 @@ Partial Public Module UserCode
 
 #Region "加载贷记凭证修改时"
     Public Sub AfterLoad_78b0c88c(ByVal e As Foxtable.FormEventArgs)
-        Dim day1 As Date = Date.Today.AddDays(-30.0)
-        Tables("贷记凭证修改列表_table1").Filter = "开票日期>=#" & day1 & "#"
+        Dim day30 As Date = Date.Today.AddDays(-30.0)
+        Tables("贷记凭证修改列表_table1").Filter = "开票日期>=#" & day30 & "#"
 
         Dim str As String
         If Forms("贷记凭证修改列表").Opened Then
             str = "总开具数:" & Tables("贷记凭证修改列表_table1").DataTable.Compute("Count(编号)") & "张          "
-            str = str & "近一个月开票:" & Tables("贷记凭证修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & day1 & "#") & "张          "
+            str = str & "近一个月开票:" & Tables("贷记凭证修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & day30 & "#") & "张          "
             str = str & "近半年开票:" & Tables("贷记凭证修改列表_table1").DataTable.Compute("Count(编号)", "[开票日期]>= #" & Date.Today.AddDays(-180.0) & "#") & "张         "
             e.Form.Controls("Label4").text = str & "客户数量:" & Tables("客户资料").DataTable.Compute("Count(序号)") & "个"
         End If

@@ -19,9 +19,9 @@ Partial Module UserCode
         ' Searches for the layout row whose 内码 matches the cheque, starting one row past the
         ' current layout position. Single quotes are doubled so the key stays a valid string
         ' literal inside the filter.
-        Dim r As Integer = dtC.FindRow("[内码]='" & Replace(strNM, "'", "''") & "'", dtC.Position + 1, True)
-        If r >= 0 Then
-            Foxtable.GlobalProperties.Tables.Item("支票_pconf").Position = r
+        Dim idx As Integer = dtC.FindRow("[内码]='" & Replace(strNM, "'", "''") & "'", dtC.Position + 1, True)
+        If idx >= 0 Then
+            Foxtable.GlobalProperties.Tables.Item("支票_pconf").Position = idx
             Dim current As Foxtable.Row = Foxtable.GlobalProperties.Tables.Item("支票_pconf").Current
             ' Every X/Y below adds these offsets, so the whole layout shifts as a block. For
             ' example, a configured X of 20 with an offset of 3 prints at 23.
@@ -29,22 +29,22 @@ Partial Module UserCode
             Dim y As Integer = current.Item("偏移_上")
             Dim pd As New Foxtable.PrintDoc
 
-            Dim a As Foxtable.SQLCommand
+            Dim cmd As Foxtable.SQLCommand
             Dim dtb As Foxtable.DataTable
-            Dim drower As Foxtable.DataRow
-            Dim txt As String
+            Dim printerRow As Foxtable.DataRow
+            Dim showZero As String
 
             '得到默认打印机名
             dtb = Foxtable.GlobalProperties.DataTables.Item("系统设置")
 
-            drower = dtb.Find("列名 = '默认打印机'", "", 0)
+            printerRow = dtb.Find("列名 = '默认打印机'", "", 0)
             ' With no default printer stored, the settings form is opened and nothing is printed.
-            If drower.Item("列值") = "" Then
+            If printerRow.Item("列值") = "" Then
                 MessageBox.Show("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", "提示信息")
                 Foxtable.GlobalProperties.Forms("系统设置").Open()
                 Return
             Else
-                pd.PrinterName = drower.Item("列值")
+                pd.PrinterName = printerRow.Item("列值")
             End If
             pd.PageSetting.LeftMargin = 1
             pd.PageSetting.BottomMargin = 1
@@ -66,14 +66,14 @@ Partial Module UserCode
             Dim Render_MONTH = New RenderText()
             ' The 显示零 flag is read by SQL on the "data" connection, not from the loaded 系统设置 table
             ' used above. Only the exact value 是 selects the first branch.
-            a = New Foxtable.SQLCommand()
-            a.ConnectionName = "data"
-            a.CommandText = "select 列值 FROM [系统设置] WHERE 列名 = '显示零'"
-            txt = a.ExecuteScalar
+            cmd = New Foxtable.SQLCommand()
+            cmd.ConnectionName = "data"
+            cmd.CommandText = "select 列值 FROM [系统设置] WHERE 列名 = '显示零'"
+            showZero = cmd.ExecuteScalar
             ' Both branches spell 10 to 12 the same way, with 10 carrying a 零 prefix. In the
             ' first branch 1 and 2 get a leading 零; in the second, 3 to 9 are spelled out directly
             ' and only 1 and 2 go through CCNumber.
-            If txt = "是" Then
+            If showZero = "是" Then
                 Select Case drE.Item("开票日期").month
                     Case "12"
                         Render_MONTH.Text = "壹拾贰"
@@ -186,7 +186,7 @@ Partial Module UserCode
 
             ' Amount digit cells run from index 8 (亿位) down to 0 (个位), matching the layout column
             ' names. A cell is skipped when GetDigit returns an empty string for that position.
-            Select Case CStr(ChineseFunctions.GetDigit(drE.Item("金额"), 8))
+            Select Case ChineseFunctions.GetDigit(drE.Item("金额"), 8)
                 Case ""
                 Case Else
                     Dim Render_YW = New RenderText()
@@ -196,7 +196,7 @@ Partial Module UserCode
                     pd.Body.Children.add(Render_YW)
 
             End Select
-            Select Case CStr(ChineseFunctions.GetDigit(drE.Item("金额"), 7))
+            Select Case ChineseFunctions.GetDigit(drE.Item("金额"), 7)
                 Case ""
                 Case Else
                     Dim Render_QW = New RenderText()
@@ -206,7 +206,7 @@ Partial Module UserCode
                     pd.Body.Children.add(Render_QW)
 
             End Select
-            Select Case CStr(ChineseFunctions.GetDigit(drE.Item("金额"), 6))
+            Select Case ChineseFunctions.GetDigit(drE.Item("金额"), 6)
                 Case ""
                 Case Else
                     Dim Render_BW = New RenderText()
@@ -216,7 +216,7 @@ Partial Module UserCode
                     pd.Body.Children.add(Render_BW)
 
             End Select
-            Select Case CStr(ChineseFunctions.GetDigit(drE.Item("金额"), 5))
+            Select Case ChineseFunctions.GetDigit(drE.Item("金额"), 5)
                 Case ""
                 Case Else
                     Dim Render_SHW = New RenderText()
@@ -226,7 +226,7 @@ Partial Module UserCode
                     pd.Body.Children.add(Render_SHW)
 
             End Select
-            Select Case CStr(ChineseFunctions.GetDigit(drE.Item("金额"), 4))
+            Select Case ChineseFunctions.GetDigit(drE.Item("金额"), 4)
                 Case ""
                 Case Else
                     Dim Render_WW = New RenderText()
@@ -236,7 +236,7 @@ Partial Module UserCode
                     pd.Body.Children.add(Render_WW)
 
             End Select
-            Select Case CStr(ChineseFunctions.GetDigit(drE.Item("金额"), 3))
+            Select Case ChineseFunctions.GetDigit(drE.Item("金额"), 3)
                 Case ""
                 Case Else
                     Dim Render_QIW = New RenderText()
@@ -246,7 +246,7 @@ Partial Module UserCode
                     pd.Body.Children.add(Render_QIW)
 
             End Select
-            Select Case CStr(ChineseFunctions.GetDigit(drE.Item("金额"), 2))
+            Select Case ChineseFunctions.GetDigit(drE.Item("金额"), 2)
                 Case ""
                 Case Else
                     Dim Render_BAIW = New RenderText()
@@ -256,7 +256,7 @@ Partial Module UserCode
                     pd.Body.Children.Add(Render_BAIW)
 
             End Select
-            Select Case CStr(ChineseFunctions.GetDigit(drE.Item("金额"), 1))
+            Select Case ChineseFunctions.GetDigit(drE.Item("金额"), 1)
                 Case ""
                 Case Else
                     Dim Render_SHIW = New RenderText()
@@ -266,7 +266,7 @@ Partial Module UserCode
                     pd.Body.Children.Add(Render_SHIW)
 
             End Select
-            Select Case CStr(ChineseFunctions.GetDigit(drE.Item("金额"), 0))
+            Select Case ChineseFunctions.GetDigit(drE.Item("金额"), 0)
                 Case ""
                 Case Else
                     Dim Render_GEW = New RenderText()
@@ -350,9 +350,6 @@ Partial Module UserCode
             MessageBox.Show("当前单据未定义打印格式,请到格式定义处添加本行票据打印格式!")
             Exit Sub
         End If
-        ' This line is reached only after a successful print, because the no-layout branch exits
-        ' first.
-        dtC = Nothing
     End Sub
 
 End Module

@@ -57,7 +57,6 @@ Partial Module UserCode
                 Dim pd As New PrintDoc
 
 
-                Dim rt As New C1.C1Preview.RenderText
                 pd.PageSetting.LeftMargin = 1
                 pd.PageSetting.BottomMargin = 1
                 pd.PageSetting.TopMargin = 1
@@ -67,18 +66,16 @@ Partial Module UserCode
                 ' non-numeric cell into 0.
                 pd.PageSetting.Width = Val(.Item("长度"))
                 pd.PageSetting.Height = Val(.Item("宽度"))
-                rt.Width = "Parent.Width"
-                rt.Height = "Parent.Height"
 
-                Dim row1 As Foxtable.DataRow = Foxtable.GlobalProperties.DataTables("系统设置").Find("列名 = '默认打印机'")
+                Dim printerRow As Foxtable.DataRow = Foxtable.GlobalProperties.DataTables("系统设置").Find("列名 = '默认打印机'")
                 ' When no default printer is stored, the settings form is opened and nothing is
                 ' printed.
-                If row1("列值") = "" Then '采用手动选择打印机
+                If printerRow("列值") = "" Then '采用手动选择打印机
                     MessageBox.Show("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", "提示信息")
                     Foxtable.GlobalProperties.Forms("系统设置").Open()
                     Return
                 Else
-                    pd.PrinterName = row1("列值")
+                    pd.PrinterName = printerRow("列值")
                 End If
 
                 Dim txt1 As New C1.C1Preview.RenderText '画文字

@@ -248,7 +248,6 @@ Partial Public Module UserCode '用户代码,请不要改动本行
     Public Sub Click_8319e6bc(ByVal e As ControlEventArgs)
         Dim names As String()
         Dim fieldList As String
-        Dim currentRow As Row = GlobalProperties.Tables("进账_pconf").Current
         fieldList = "收款人行名_Y,收款账号_X,长度,宽度,收款账号_Y,汇出行名_X,汇出行名_Y,收款人行名_X,收款人行名_Y,汇款人_X,汇款人_Y,汇款账号_X,汇款账号_Y,百万_X,百万_X,百万_Y,百万_Y,百位_X,百位_Y,分位_X,分位_Y,个位_X,个位_Y,角位_X,角位_Y,千万_X,千万_X,千万_Y,千万_Y,千位_X,千位_Y,十万_X,十万_Y,十万_Y,十位_X,十位_Y,万位_X,万位_Y,亿位_X,亿位_X,亿位_Y,亿位_Y,金额大写_X,金额大写_Y,票据号码_X,票据号码_Y,票据张数_X,票据张数_Y,票据种类_X,票据种类_Y,年_X,年_Y,月_X,月_Y,日_X,日_Y,收款人_X,收款人_Y"
         Dim i As Integer
         names = fieldList.Split(","c)
