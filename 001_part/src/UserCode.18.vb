@@ -17,71 +17,71 @@ Partial Public Module UserCode
         If MessageBox.Show("确认要恢复默认位置参数吗?,当前参数将会被清除?", "请确认", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
             Dim Rowindex As Integer
 
-            Dim Teo1000 As Foxtable.Row = Tables("支票_pconf").Current
+            Dim curRow As Foxtable.Row = Tables("支票_pconf").Current
             ' The current row is put into edit mode before the copy. Nothing is saved here.
-            Teo1000.BeginEdit()
+            curRow.BeginEdit()
             Rowindex = Tables("支票_pconf").Find("8888")
             ' Find returns -1 when no row matches, and then the current row keeps its values.
             If Rowindex > -1 Then
-                Dim Teo1 As Foxtable.Row = Tables("支票_pconf").Rows(Rowindex)
-                Teo1000.Item("正_年_X") = Teo1.Item("正_年_X")
-                Teo1000.Item("正_年_Y") = Teo1.Item("正_年_Y")
-                Teo1000.Item("正_月_X") = Teo1.Item("正_月_X")
-                Teo1000.Item("正_月_Y") = Teo1.Item("正_月_Y")
-                Teo1000.Item("正_日_X") = Teo1.Item("正_日_X")
-                Teo1000.Item("正_日_Y") = Teo1.Item("正_日_Y")
+                Dim defaultRow As Foxtable.Row = Tables("支票_pconf").Rows(Rowindex)
+                curRow.Item("正_年_X") = defaultRow.Item("正_年_X")
+                curRow.Item("正_年_Y") = defaultRow.Item("正_年_Y")
+                curRow.Item("正_月_X") = defaultRow.Item("正_月_X")
+                curRow.Item("正_月_Y") = defaultRow.Item("正_月_Y")
+                curRow.Item("正_日_X") = defaultRow.Item("正_日_X")
+                curRow.Item("正_日_Y") = defaultRow.Item("正_日_Y")
 
-                Teo1000.Item("正_收款人_X") = Teo1.Item("正_收款人_X")
-                Teo1000.Item("正_收款人_Y") = Teo1.Item("正_收款人_Y")
-                Teo1000.Item("正_付款行_X") = Teo1.Item("正_付款行_X")
-                Teo1000.Item("正_付款行_Y") = Teo1.Item("正_付款行_Y")
-                Teo1000.Item("正_付款账号_X") = Teo1.Item("正_付款账号_X")
-                Teo1000.Item("正_付款账号_Y") = Teo1.Item("正_付款账号_Y")
-                Teo1000.Item("正_金额_X") = Teo1.Item("正_金额_X")
-                Teo1000.Item("正_金额_Y") = Teo1.Item("正_金额_Y")
-                Teo1000.Item("正_用途_X") = Teo1.Item("正_用途_X")
-                Teo1000.Item("正_用途_Y") = Teo1.Item("正_用途_Y")
-                Teo1000.Item("正_密码_X") = Teo1.Item("正_密码_X")
-                Teo1000.Item("正_密码_Y") = Teo1.Item("正_密码_Y")
+                curRow.Item("正_收款人_X") = defaultRow.Item("正_收款人_X")
+                curRow.Item("正_收款人_Y") = defaultRow.Item("正_收款人_Y")
+                curRow.Item("正_付款行_X") = defaultRow.Item("正_付款行_X")
+                curRow.Item("正_付款行_Y") = defaultRow.Item("正_付款行_Y")
+                curRow.Item("正_付款账号_X") = defaultRow.Item("正_付款账号_X")
+                curRow.Item("正_付款账号_Y") = defaultRow.Item("正_付款账号_Y")
+                curRow.Item("正_金额_X") = defaultRow.Item("正_金额_X")
+                curRow.Item("正_金额_Y") = defaultRow.Item("正_金额_Y")
+                curRow.Item("正_用途_X") = defaultRow.Item("正_用途_X")
+                curRow.Item("正_用途_Y") = defaultRow.Item("正_用途_Y")
+                curRow.Item("正_密码_X") = defaultRow.Item("正_密码_X")
+                curRow.Item("正_密码_Y") = defaultRow.Item("正_密码_Y")
 
-                Teo1000.Item("副_附加信息_X") = Teo1.Item("副_附加信息_X")
-                Teo1000.Item("副_附加信息_Y") = Teo1.Item("副_附加信息_Y")
-                Teo1000.Item("副_年_X") = Teo1.Item("副_年_X")
-                Teo1000.Item("副_年_Y") = Teo1.Item("副_年_Y")
-                Teo1000.Item("副_月_X") = Teo1.Item("副_月_X")
-                Teo1000.Item("副_月_Y") = Teo1.Item("副_月_Y")
-                Teo1000.Item("副_日_X") = Teo1.Item("副_日_X")
-                Teo1000.Item("副_日_Y") = Teo1.Item("副_日_Y")
+                curRow.Item("副_附加信息_X") = defaultRow.Item("副_附加信息_X")
+                curRow.Item("副_附加信息_Y") = defaultRow.Item("副_附加信息_Y")
+                curRow.Item("副_年_X") = defaultRow.Item("副_年_X")
+                curRow.Item("副_年_Y") = defaultRow.Item("副_年_Y")
+                curRow.Item("副_月_X") = defaultRow.Item("副_月_X")
+                curRow.Item("副_月_Y") = defaultRow.Item("副_月_Y")
+                curRow.Item("副_日_X") = defaultRow.Item("副_日_X")
+                curRow.Item("副_日_Y") = defaultRow.Item("副_日_Y")
 
-                Teo1000.Item("副_收款人_X") = Teo1.Item("副_收款人_X")
-                Teo1000.Item("副_收款人_Y") = Teo1.Item("副_收款人_Y")
-                Teo1000.Item("副_金额_X") = Teo1.Item("副_金额_X")
-                Teo1000.Item("副_金额_Y") = Teo1.Item("副_金额_Y")
-                Teo1000.Item("副_用途_X") = Teo1.Item("副_用途_X")
-                Teo1000.Item("副_用途_Y") = Teo1.Item("副_用途_Y")
+                curRow.Item("副_收款人_X") = defaultRow.Item("副_收款人_X")
+                curRow.Item("副_收款人_Y") = defaultRow.Item("副_收款人_Y")
+                curRow.Item("副_金额_X") = defaultRow.Item("副_金额_X")
+                curRow.Item("副_金额_Y") = defaultRow.Item("副_金额_Y")
+                curRow.Item("副_用途_X") = defaultRow.Item("副_用途_X")
+                curRow.Item("副_用途_Y") = defaultRow.Item("副_用途_Y")
 
-                Teo1000.Item("分位_X") = Teo1.Item("分位_X")
-                Teo1000.Item("分位_Y") = Teo1.Item("分位_Y")
-                Teo1000.Item("角位_X") = Teo1.Item("角位_X")
-                Teo1000.Item("角位_Y") = Teo1.Item("角位_Y")
-                Teo1000.Item("个位_X") = Teo1.Item("个位_X")
-                Teo1000.Item("个位_Y") = Teo1.Item("个位_Y")
-                Teo1000.Item("十位_X") = Teo1.Item("十位_X")
-                Teo1000.Item("十位_Y") = Teo1.Item("十位_Y")
-                Teo1000.Item("百位_X") = Teo1.Item("百位_X")
-                Teo1000.Item("百位_Y") = Teo1.Item("百位_Y")
-                Teo1000.Item("千位_X") = Teo1.Item("千位_X")
-                Teo1000.Item("千位_Y") = Teo1.Item("千位_Y")
-                Teo1000.Item("万位_X") = Teo1.Item("万位_X")
-                Teo1000.Item("万位_Y") = Teo1.Item("万位_Y")
-                Teo1000.Item("十万_X") = Teo1.Item("十万_X")
-                Teo1000.Item("十万_Y") = Teo1.Item("十万_Y")
-                Teo1000.Item("百万_X") = Teo1.Item("百万_X")
-                Teo1000.Item("百万_Y") = Teo1.Item("百万_Y")
-                Teo1000.Item("千万_X") = Teo1.Item("千万_X")
-                Teo1000.Item("千万_Y") = Teo1.Item("千万_Y")
-                Teo1000.Item("亿位_X") = Teo1.Item("亿位_X")
-                Teo1000.Item("亿位_Y") = Teo1.Item("亿位_Y")
+                curRow.Item("分位_X") = defaultRow.Item("分位_X")
+                curRow.Item("分位_Y") = defaultRow.Item("分位_Y")
+                curRow.Item("角位_X") = defaultRow.Item("角位_X")
+                curRow.Item("角位_Y") = defaultRow.Item("角位_Y")
+                curRow.Item("个位_X") = defaultRow.Item("个位_X")
+                curRow.Item("个位_Y") = defaultRow.Item("个位_Y")
+                curRow.Item("十位_X") = defaultRow.Item("十位_X")
+                curRow.Item("十位_Y") = defaultRow.Item("十位_Y")
+                curRow.Item("百位_X") = defaultRow.Item("百位_X")
+                curRow.Item("百位_Y") = defaultRow.Item("百位_Y")
+                curRow.Item("千位_X") = defaultRow.Item("千位_X")
+                curRow.Item("千位_Y") = defaultRow.Item("千位_Y")
+                curRow.Item("万位_X") = defaultRow.Item("万位_X")
+                curRow.Item("万位_Y") = defaultRow.Item("万位_Y")
+                curRow.Item("十万_X") = defaultRow.Item("十万_X")
+                curRow.Item("十万_Y") = defaultRow.Item("十万_Y")
+                curRow.Item("百万_X") = defaultRow.Item("百万_X")
+                curRow.Item("百万_Y") = defaultRow.Item("百万_Y")
+                curRow.Item("千万_X") = defaultRow.Item("千万_X")
+                curRow.Item("千万_Y") = defaultRow.Item("千万_Y")
+                curRow.Item("亿位_X") = defaultRow.Item("亿位_X")
+                curRow.Item("亿位_Y") = defaultRow.Item("亿位_Y")
             Else
 
                 MessageBox.Show("没有找到默认数据,请确认", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -104,13 +104,13 @@ Partial Public Module UserCode
         Else
             ' This needs a 系统设置 row whose 列名 is 单位名称. The printer lookup below needs one for 默认打印机
             ' in the same way.
-            Dim MyDrd9 As Foxtable.DataRow = DataTables("系统设置").Find("列名='单位名称'")
+            Dim nameRow As Foxtable.DataRow = DataTables("系统设置").Find("列名='单位名称'")
             ' Option Compare Text makes this comparison case-insensitive, so a change only in
             ' letter case does not ask for confirmation.
-            If MyDrd9("列值") <> e.Form.Controls("TextBox1").text Then
+            If nameRow("列值") <> e.Form.Controls("TextBox1").text Then
 
                 If MessageBox.Show("您的单位名称是:" & vbCrLf & e.Form.Controls("TextBox1").text, "单位信息确认", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then
-                    MyDrd9("列值") = e.Form.Controls("TextBox1").text
+                    nameRow("列值") = e.Form.Controls("TextBox1").text
                 Else
                     Exit Sub
                 End If
@@ -141,8 +141,8 @@ Partial Public Module UserCode
                 MessageBox.Show("未指定默认打印机,请指定!")
                 Exit Sub
             End If
-            Dim MyDrd4 As Foxtable.DataRow = DataTables("系统设置").Find("列名='默认打印机'")
-            MyDrd4("列值") = e.Form.Controls("ComboBox1").value
+            Dim printerRow As Foxtable.DataRow = DataTables("系统设置").Find("列名='默认打印机'")
+            printerRow("列值") = e.Form.Controls("ComboBox1").value
             MessageBox.Show("设置已保存", "提示")
             Forms("系统设置").Close()
             ' Saving writes the in-memory name and printer edits. Reloading then brings in the
@@ -158,8 +158,8 @@ Partial Public Module UserCode
     ''' </summary>
     Sub SelectedIndexChanged_863b1d68(ByVal e As Foxtable.ControlEventArgs)  'Handles CB_省_客户.SelectedIndexChanged
 
-        Dim Tb1 As Foxtable.Row = Tables("客户资料").Current
-        Tb1.Item("市") = Nothing
+        Dim custRow As Foxtable.Row = Tables("客户资料").Current
+        custRow.Item("市") = Nothing
     End Sub
 
 
@@ -280,7 +280,6 @@ Partial Public Module UserCode
 
     Sub Click_8bd96db5(ByVal e As Foxtable.ControlEventArgs)  'Handles 电汇参数保存.Click
 
-        Dim Dianhui As Foxtable.Row = Tables("电汇_pconf").Current
         Dim str As String
         Dim Strs() As String
 
@@ -333,7 +332,7 @@ Partial Public Module UserCode
         Dim Str As String
         Dim index As Integer
         Dim index1 As Integer
-        Dim zhicUIo As Foxtable.Row = Tables("进账_pconf").Current
+        Dim layoutRow As Foxtable.Row = Tables("进账_pconf").Current
         ' Both checks run before either branch, so unticking also needs a spacing and 亿位_X.
         If e.Form.Controls("TextBox1").value = Nothing Then
             MessageBox.Show("请输入各金额位的间隔值一般为4或者5毫米")
@@ -354,7 +353,7 @@ Partial Public Module UserCode
         strs = Str.Split(","c)
         If e.Form.Controls("CheckBox2").checked = True Then
             For index = 0 To strs.Length - 1
-                zhicUIo.Item(strs(index)) = zhicUIo.Item("亿位_X") + fl * (index + 1)
+                layoutRow.Item(strs(index)) = layoutRow.Item("亿位_X") + fl * (index + 1)
                 ' The grey background marks the positions that were computed rather than typed.
                 e.Form.Controls(strs(index)).BackColor = Drawing.Color.Gainsboro
             Next
@@ -365,7 +364,7 @@ Partial Public Module UserCode
         If e.Form.Controls("CheckBox2").checked = False Then
             For index1 = 0 To strs.Length - 1
                 e.Form.Controls(strs(index1)).value = Nothing
-                zhicUIo.Item(strs(index1)) = 0
+                layoutRow.Item(strs(index1)) = 0
                 e.Form.Controls(strs(index1)).BackColor = Drawing.Color.White
             Next
 

@@ -389,10 +389,10 @@ Partial Module UserCode
     Sub AfterLoad_95ce182b(ByVal e As Foxtable.FormEventArgs)
         ' The row matched by "88" becomes current. If it is missing, a new blank row is added for
         ' the user to fill in.
-        Dim R As Integer = GlobalProperties.Tables("进账_pconf").Find("88")
+        Dim rowIndex As Integer = GlobalProperties.Tables("进账_pconf").Find("88")
 
-        If R > -1 Then
-            GlobalProperties.Tables("进账_pconf").Position = R
+        If rowIndex > -1 Then
+            GlobalProperties.Tables("进账_pconf").Position = rowIndex
         Else
             MessageBox.Show("没有找到默认参数,本次系统将自动增加默认格式,请输入默认值!", "提示信息", MessageBoxButtons.OK, MessageBoxIcon.Error)
             GlobalProperties.Tables("进账_pconf").AddNew()

@@ -83,8 +83,7 @@ Partial Public Module UserCode
         ' end "0102" give res = 4 and five rows, 0098 through 0102. If the end number is below the
         ' start, res is negative and no rows are added.
         res=val(txte.value)-val(txts.value)
-        dim i as integer=Tables("支票号码维护_table1").rows.count
-        dim cnt as String = CStr((txts.value))
+        dim chequeNo as String = CStr((txts.value))
         for j as integer=1 to res+1
             tables("支票号码维护_table1").addnew
             dim cr as Row=Tables("支票号码维护_table1").Current
@@ -94,10 +93,10 @@ Partial Public Module UserCode
             cr.Item("添加时间")=Date.Today
             ' Padding to the length of the start number keeps leading zeros. A number that grows
             ' longer than the start, such as 999 to 1000, is written in full rather than cut.
-            cr.Item("支票号码")=cnt.padleft(len(txts.value),"0")
+            cr.Item("支票号码")=chequeNo.padleft(len(txts.value),"0")
             ' The count goes through CDbl, so a start number with non-digit characters fails here,
             ' after the earlier rows have already been added.
-            cnt=cstr(cdbl(cnt)+1)
+            chequeNo=cstr(cdbl(chequeNo)+1)
         next
         ' The new rows are only added in memory. Nothing is saved until the user saves.
         MessageBox.Show("批量增加完成,稍后请保存数据!")
@@ -221,11 +220,11 @@ Partial Public Module UserCode
         sq.CommandText = "select 序号 from {银行列表} where 行名=?"
         sq.Parameters.Add("@行名", kehang)
         dim code As String=sq.ExecuteScalar
-        dim cbo2 as WinForm.ComboBox=e.Form.controls("ComboBox4")
+        dim cboType as WinForm.ComboBox=e.Form.controls("ComboBox4")
         Dim codejihe As String
-        if cbo2.Value="现金支票" then
+        if cboType.Value="现金支票" then
             codejihe = "01"
-        Elseif cbo2.value="转账支票"
+        Elseif cboType.value="转账支票"
             codejihe="02"
         End If
         ' The internal code is the bank's 序号 followed by the cheque type code. For example, 序号
@@ -322,8 +321,7 @@ Partial Public Module UserCode
         dim cr as Row=Tables("电汇单").current
             sq.CommandText = "SELECT 银行账号  From {开户行} where 开户行名 =?"
             sq.Parameters.Add("@开户行名", cbo.Value)
-         Dim dt As object  = sq.ExecuteScalar()
-        cr.Item("汇款人_账号")=dt
+        cr.Item("汇款人_账号")=sq.ExecuteScalar()
     End Sub
 
     '开户行名

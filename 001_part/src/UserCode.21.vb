@@ -278,10 +278,10 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub SelectedIndexChanged_b683096c(ByVal e As Foxtable.ControlEventArgs)
-        Dim tb As Foxtable.Row
-        tb = Tables("客户资料").Current
+        Dim custRow As Foxtable.Row
+        custRow = Tables("客户资料").Current
         ' Changing the province clears the city, so no city from the previous province is kept.
-        tb("市") = Nothing
+        custRow("市") = Nothing
     End Sub
 
     Public Sub Enter_b683096c(ByVal e As Foxtable.ControlEventArgs)
@@ -410,15 +410,15 @@ Partial Public Module UserCode
     Public Sub Click_b7f03a14(ByVal e As Foxtable.ControlEventArgs)
         Dim tx As String = Tables("进账单").Current("内码")
 
-        Dim vtblindex As Integer
+        Dim rowIndex As Integer
 
         Dim tbl As Foxtable.Table = Tables("进账_pconf")
 
         ' Search starts just after the current layout row and matches on the slip's 内码.
-        vtblindex = tbl.FindRow("[内码]='" & tx & "'", tbl.Position + 1, True)
+        rowIndex = tbl.FindRow("[内码]='" & tx & "'", tbl.Position + 1, True)
 
-        If vtblindex >= 0 Then
-            Tables("进账_pconf").Position = vtblindex
+        If rowIndex >= 0 Then
+            Tables("进账_pconf").Position = rowIndex
             Forms("进账格式修改").Open(Integer.MaxValue, Integer.MaxValue)
         Else
             MessageBox.Show("未找到对应格式,请在接下来的弹出的窗口定义本行进账单打印格式!")
