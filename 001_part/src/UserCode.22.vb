@@ -8,11 +8,10 @@ Partial Public Module UserCode
 
         ' Only checking applies a filter; unchecking leaves whatever filter the table already has.
         If e.Sender.Checked = True Then
-            Dim dt As DateTime = DateTime.Today
-            Dim enddate As DateTime = dt.AddDays(-30)
+            Dim fromDate As DateTime = DateTime.Today.AddDays(-30)
             ' Keeps rows dated within the last 30 days, today included. The date is written into
             ' the filter text in the current culture's default format.
-            Tables("电汇单修改列表_table1").Filter = "[开票日期]>=#" & enddate & "#"
+            Tables("电汇单修改列表_table1").Filter = "[开票日期]>=#" & fromDate & "#"
         End If
     End Sub
 
@@ -39,16 +38,16 @@ Partial Public Module UserCode
 
         If Tables("支票").Rows.Count > 0 Then    '如果该列表中有行才能删除
             If (MessageBox.Show("确认是否真的要删除?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes) Then
-                Dim zt As Row
-                zt = Tables("支票").Current
-                Dim drft As Foxtable.DataRow
+                Dim chequeRow As Row
+                chequeRow = Tables("支票").Current
+                Dim stockRow As Foxtable.DataRow
                 ' Before the cheque is deleted, its number in the stock table goes back to unused
                 ' and its issue time and payee are cleared, so the number can be issued again.
-                drft = DataTables("支票号码").Find("[支票号码]='" & zt("支票号码") & "'")
-                If Not drft Is Nothing Then
-                    drft("开具时间") = Nothing
-                    drft("开具单位") = Nothing
-                    drft("使用否") = False
+                stockRow = DataTables("支票号码").Find("[支票号码]='" & chequeRow("支票号码") & "'")
+                If Not stockRow Is Nothing Then
+                    stockRow("开具时间") = Nothing
+                    stockRow("开具单位") = Nothing
+                    stockRow("使用否") = False
                 End If
                 ' The delete comes after the stock row is reset, because the cheque number is read
                 ' from this row.
@@ -156,19 +155,16 @@ Partial Public Module UserCode
 
     '贷记默认参数_清空_单击
     Public Sub Click_bd63e77c(ByVal e As Foxtable.ControlEventArgs)
-        Dim str As String
+        Dim boxNames As String
         For Each ctrl As Foxtable.WinForm.Control In Forms("贷记默认参数").Controls
             If TypeOf ctrl Is Foxtable.WinForm.TextBox Then
-                Dim tb As Foxtable.WinForm.TextBox = DirectCast(ctrl, Foxtable.WinForm.TextBox)
-
-                Dim i As Integer = 0
                 ' Collects the names of all text boxes on the 贷记默认参数 form, each followed by a
-                ' comma, as in "TextBox1,TextBox2,". str starts as Nothing, which concatenation
+                ' comma, as in "TextBox1,TextBox2,". boxNames starts as Nothing, which concatenation
                 ' treats as an empty string.
-                str = str & ctrl.Name & ","
+                boxNames = boxNames & ctrl.Name & ","
             End If
         Next
-        e.Form.Controls("TextBox2").value = str
+        e.Form.Controls("TextBox2").value = boxNames
 
 
     End Sub
@@ -259,14 +255,14 @@ Partial Public Module UserCode
         Dim Tb As Table = Tables("进账单修改列表_table1")
         ' Counts unchecked rows. When that equals the row count, nothing is checked. This also
         ' holds for an empty list, so the "not selected" message appears then too.
-        Dim z As Integer = 0
+        Dim uncheckedCount As Integer = 0
         For Each r As Row In Tb.Rows
             If r.Checked = False Then
-                z = z + 1
+                uncheckedCount = uncheckedCount + 1
             End If
         Next
 
-        If z <> Tb.Rows.Count Then
+        If uncheckedCount <> Tb.Rows.Count Then
             Dim result As DialogResult
             result = MessageBox.Show("您确认要删除吗?", "~温馨提示~", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             If result = DialogResult.Yes Then
@@ -303,11 +299,11 @@ Partial Public Module UserCode
 
     '支票打印_月_数据格式化
     Public Sub DataFormat_bfb5db43(ByVal e As Foxtable.BindingEventArgs)
-        Dim zt As Row
-        zt = Tables("支票").Current
+        Dim chequeRow As Row
+        chequeRow = Tables("支票").Current
         ' The current cheque row's date is tested rather than e.Value, so a cheque without a date
         ' leaves the month box blank.
-        If zt.IsNull("开票日期") Then
+        If chequeRow.IsNull("开票日期") Then
             e.Value = Nothing
         Else
             e.Value = Format(e.Value.Month, "00")
@@ -325,12 +321,12 @@ Partial Public Module UserCode
             Exit Sub
         End If
         ' These names serve both as control names and as the field names shown in the message.
-        Dim str1 As String = "开票日期,付款人行名,收款人全称,金额,用途"
-        Dim sa As String() = str1.Split(",")
-        For i As Integer = 0 To sa.Length - 1
-            If e.Form.Controls(sa(i)).Value Is Nothing Then
-                MessageBox.Show(sa(i) & "不能为空,请检查")
-                e.Form.Controls(sa(i)).Select()
+        Dim fieldList As String = "开票日期,付款人行名,收款人全称,金额,用途"
+        Dim fieldNames As String() = fieldList.Split(",")
+        For i As Integer = 0 To fieldNames.Length - 1
+            If e.Form.Controls(fieldNames(i)).Value Is Nothing Then
+                MessageBox.Show(fieldNames(i) & "不能为空,请检查")
+                e.Form.Controls(fieldNames(i)).Select()
                 Exit Sub
             End If
         Next
@@ -340,19 +336,19 @@ Partial Public Module UserCode
         ' Two lookups: the payer's branch gives its bank, and that bank's 序号 is stored as the
         ' slip's 内码.
         sql2.CommandText = "select 所属行 from {开户行} where 开户行名='" & Replace(CStr(e.Form.Controls("付款人行名").Value), "'", "''") & "'"
-        Dim exr As String
-        exr = sql2.ExecuteScalar
-        sql2.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(exr, "'", "''") & "'"
-        Dim ls As String
-        ls = sql2.ExecuteScalar
-        If Not ls Is Nothing Then
-            Tables("贷记凭证").Current("内码") = ls
+        Dim bankName As String
+        bankName = sql2.ExecuteScalar
+        sql2.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(bankName, "'", "''") & "'"
+        Dim bankSerial As String
+        bankSerial = sql2.ExecuteScalar
+        If Not bankSerial Is Nothing Then
+            Tables("贷记凭证").Current("内码") = bankSerial
             DataTables("贷记凭证").Save()
         Else
             MessageBox.Show("取内码出错,请检查单位开户行信息是否正确!", "提示信息", MessageBoxButtons.OK, MessageBoxIcon.Question)
             Exit Sub
         End If
-        Tables("贷记凭证").Current("内码") = ls
+        Tables("贷记凭证").Current("内码") = bankSerial
         DataTables("贷记凭证").Save()
         MessageBox.Show("当前单据保存成功", "恭喜", MessageBoxButtons.OK)
 

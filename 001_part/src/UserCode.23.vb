@@ -27,7 +27,6 @@ Partial Public Module UserCode
             vhj_left = p_row("整体偏移_左")
             vhj_top = p_row("整体偏移_上")
             Dim doc As New PrintDoc()
-            Dim txt As New C1.C1Preview.RenderText()
             doc.PageSetting.LeftMargin = 1
             doc.PageSetting.BottomMargin = 1
             doc.PageSetting.TopMargin = 1
@@ -262,6 +261,5 @@ Partial Public Module UserCode
             MessageBox.Show("当前单据未定义打印格式,请到格式定义处添加本行电汇打印格式!")
             Exit Sub
         End If
-        Tb = Nothing
     End Sub
 End Module

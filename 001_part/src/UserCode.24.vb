@@ -48,21 +48,21 @@ End Sub
     Public Sub CheckedChanged_cb86f0a2(ByVal e As Foxtable.ControlEventArgs)
         Dim sText As String = "角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
         Dim oRow As Row = Tables("进账_pconf").Current
-        Dim str() As String = sText.Split(",")
-        For i As Integer = 0 To str.Length - 1
+        Dim colNames() As String = sText.Split(",")
+        For i As Integer = 0 To colNames.Length - 1
             ' Every digit's vertical position is set to the 分位 value, so the whole amount prints
             ' on one baseline.
-            oRow(str(i)) = e.Form.Controls("分位_Y").value
-            e.Form.Controls(str(i)).BackColor = Color.Gainsboro
+            oRow(colNames(i)) = e.Form.Controls("分位_Y").value
+            e.Form.Controls(colNames(i)).BackColor = Color.Gainsboro
         Next
 
         ' The copy above always runs first. When the box is unticked it is overwritten with 0 and
         ' the fields are cleared.
         If e.Form.Controls("CheckBox1").checked = False Then
-            For i As Integer = 0 To str.Length - 1
-                e.Form.Controls(str(i)).value = Nothing
-                oRow(str(i)) = 0
-                e.Form.Controls(str(i)).BackColor = Color.White
+            For i As Integer = 0 To colNames.Length - 1
+                e.Form.Controls(colNames(i)).value = Nothing
+                oRow(colNames(i)) = 0
+                e.Form.Controls(colNames(i)).BackColor = Color.White
             Next
         End If
 End Sub
@@ -274,28 +274,28 @@ End Sub
             Return
         End If
 
-        Dim Name As String = "千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
+        Dim colList As String = "千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
         Dim oRow As Row = Tables("支票_pconf").Current
-        Dim LX As Single = e.Form.Controls("TextBox1").text
-        Dim str() As String = Name.Split(",")
+        Dim spacing As Single = e.Form.Controls("TextBox1").text
+        Dim colNames() As String = colList.Split(",")
 
         If e.Form.Controls("CheckBox3").checked = True Then
-            For i As Integer = 0 To str.Length - 1
+            For i As Integer = 0 To colNames.Length - 1
                 ' Each digit is offset one more spacing step from 亿位_X, so the list must stay in
                 ' left-to-right order. With 亿位_X = 20 and a spacing of 4: 千万_X = 24, 百万_X = 28,
                 ' and so on up to 分位_X = 60.
-                oRow.Item(str(i)) = e.Form.Controls("亿位_X").value + LX * (i + 1)
-                e.Form.Controls(str(i)).BackColor = Color.Gainsboro
+                oRow.Item(colNames(i)) = e.Form.Controls("亿位_X").value + spacing * (i + 1)
+                e.Form.Controls(colNames(i)).BackColor = Color.Gainsboro
             Next
         End If
 
         ' Unticking wipes every derived column to 0 and clears the inputs, so the positions have
         ' to be re-entered or re-derived.
         If e.Form.Controls("CheckBox3").Checked = False Then
-            For i As Integer = 0 To str.Length - 1
-                e.Form.Controls(str(i)).value = Nothing
-                oRow.Item(str(i)) = 0
-                e.Form.Controls(str(i)).BackColor = Color.White
+            For i As Integer = 0 To colNames.Length - 1
+                e.Form.Controls(colNames(i)).value = Nothing
+                oRow.Item(colNames(i)) = 0
+                e.Form.Controls(colNames(i)).BackColor = Color.White
             Next
         End If
 End Sub

@@ -9,14 +9,14 @@ Partial Public Module UserCode
     Public Sub Click_d3d51c96(ByVal e As Foxtable.ControlEventArgs)
 
         '人员信息栏位不能为空
-        Dim a = "dt_rq,汇款人全称,汇款人账号,汇款人_省,汇款人_市,汇款人行名,金额,收款人全称,收款人账号,收款人省,收款人市,收款人行名"
-        Dim b = "票据日期,汇款人全称,汇款人账号,汇出地点(省),汇出地点(市),汇出行名称,金额大写,收款人全称,收款人账号,收款人(省),收款人(市),收款人行名"
-        Dim ary = a.Split(",")
-        Dim bry = b.Split(",")
-        For index = 0 To ary.Length - 1
-            If IsNothing(e.Form.Controls(ary(index)).value) Then
-                MessageBox.Show(bry(index) & "不能为空,请检查")
-                e.Form.Controls(ary(index)).Select()
+        Dim fieldList = "dt_rq,汇款人全称,汇款人账号,汇款人_省,汇款人_市,汇款人行名,金额,收款人全称,收款人账号,收款人省,收款人市,收款人行名"
+        Dim captionList = "票据日期,汇款人全称,汇款人账号,汇出地点(省),汇出地点(市),汇出行名称,金额大写,收款人全称,收款人账号,收款人(省),收款人(市),收款人行名"
+        Dim fields = fieldList.Split(",")
+        Dim captions = captionList.Split(",")
+        For index = 0 To fields.Length - 1
+            If IsNothing(e.Form.Controls(fields(index)).value) Then
+                MessageBox.Show(captions(index) & "不能为空,请检查")
+                e.Form.Controls(fields(index)).Select()
                 Exit Sub
             End If
         Next
@@ -25,7 +25,7 @@ Partial Public Module UserCode
         Dim ck1 As Foxtable.WinForm.CheckBox = e.Form.Controls("CheckBox1")
         Dim ck2 As Foxtable.WinForm.CheckBox = e.Form.Controls("CheckBox2")
         If ck1.Checked = False AndAlso ck2.Checked = False Then
-            Dim bu As DialogResult = MessageBox.Show("请选择票据类型是普通还是加急!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Question)
+            MessageBox.Show("请选择票据类型是普通还是加急!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Question)
             Exit Sub
         End If
         If ck1.Checked = True AndAlso ck2.Checked = True Then
@@ -133,19 +133,19 @@ Partial Public Module UserCode
 
     Public Sub Click_d77dc491(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim PSW As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox1")
+        Dim passwordBox As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox1")
 
         Dim cmd As New SQLCommand
         cmd.ConnectionName = "data"
         cmd.CommandText = "select 列值 from {系统设置} where 列名='密码'"
-        Dim ps As String
-        ps = CType(cmd.ExecuteScalar, String)
+        Dim storedHash As String
+        storedHash = CType(cmd.ExecuteScalar, String)
 
-        If PSW.Value Is Nothing Then
+        If passwordBox.Value Is Nothing Then
             MessageBox.Show("请输入密码", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Sub
         End If
-        If EncryptFunction.MD5Encrypt(PSW.Value) = ps Then
+        If EncryptFunction.MD5Encrypt(passwordBox.Value) = storedHash Then
             Forms("登陆密码").Close()
             Functions.Execute("init")
             Forms("背景").Open(Integer.MaxValue, Integer.MaxValue)
@@ -287,8 +287,7 @@ Partial Public Module UserCode
 
         Dim r As Row
         If Tables("支票").Rows.Count > 0 Then
-            Dim b = Tables("支票")
-            r = b.Current
+            r = Tables("支票").Current
             If r.IsNull("开票日期") Then
                 e.Value = Nothing
             Else
@@ -323,21 +322,21 @@ Partial Public Module UserCode
             Exit Sub
         End If
         Dim row As Foxtable.Row = Tables("贷记_pconf").Current
-        Dim y As Single = CType(e.Form.Controls("TextBox1").text, Single)
-        Dim e1 As String = "百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
-        Dim ary = e1.Split(",")
+        Dim spacing As Single = CType(e.Form.Controls("TextBox1").text, Single)
+        Dim colList As String = "百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
+        Dim colNames = colList.Split(",")
         Dim i As Int32
         If e.Form.Controls("CheckBox2").checked = True Then
-            For i = 0 To ary.Length - 1
-                row(ary(i)) = row("千万_X") + y * (i + 1)
-                e.Form.Controls(ary(i)).BackColor = Color.Gainsboro
+            For i = 0 To colNames.Length - 1
+                row(colNames(i)) = row("千万_X") + spacing * (i + 1)
+                e.Form.Controls(colNames(i)).BackColor = Color.Gainsboro
             Next
         End If
         If e.Form.Controls("CheckBox2").checked = False Then
-            For i = 0 To ary.Length - 1
-                e.Form.Controls(ary(i)).value = Nothing
-                row(ary(i)) = 0
-                e.Form.Controls(ary(i)).BackColor = Color.White
+            For i = 0 To colNames.Length - 1
+                e.Form.Controls(colNames(i)).value = Nothing
+                row(colNames(i)) = 0
+                e.Form.Controls(colNames(i)).BackColor = Color.White
             Next
         End If
     End Sub
