@@ -10,24 +10,24 @@ Partial Public Module UserCode
 
     Public Sub Click_e110037d(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim mcdwm As Foxtable.WinForm.ComboBox
+        Dim bankCombo As Foxtable.WinForm.ComboBox
 
-        mcdwm = e.Form.Controls("ComboBox2")
+        bankCombo = e.Form.Controls("ComboBox2")
 
-        Dim jzxlx As Foxtable.WinForm.ComboBox
-        jzxlx = e.Form.Controls("ComboBox1")
+        Dim slipTypeCombo As Foxtable.WinForm.ComboBox
+        slipTypeCombo = e.Form.Controls("ComboBox1")
 
-        Dim khx As String
-        Dim jzxlxmc As String
+        Dim slipTypeCode As String
+        Dim slipTypeName As String
 
-        If jzxlx.Value IsNot Nothing AndAlso mcdwm.Value IsNot Nothing Then
+        If slipTypeCombo.Value IsNot Nothing AndAlso bankCombo.Value IsNot Nothing Then
 
-            If jzxlx.Value = "现金支票" Then
-                khx = Format(1, "00")
-                jzxlxmc = "现金支票"
+            If slipTypeCombo.Value = "现金支票" Then
+                slipTypeCode = Format(1, "00")
+                slipTypeName = "现金支票"
             Else
-                khx = Format(2, "00")
-                jzxlxmc = "转账支票"
+                slipTypeCode = Format(2, "00")
+                slipTypeName = "转账支票"
             End If
         Else
             MessageBox.Show("请选择开户行和票据类型")
@@ -38,10 +38,10 @@ Partial Public Module UserCode
         Dim SQLCMD As New SQLCommand
 
         SQLCMD.ConnectionName = "data"
-        SQLCMD.CommandText = "select 序号 from {银行列表} where 行名='" & CStr(mcdwm.Value).Replace("'", "''") & "'"
+        SQLCMD.CommandText = "select 序号 from {银行列表} where 行名='" & CStr(bankCombo.Value).Replace("'", "''") & "'"
 
-        Dim yhx As String
-        yhx = SQLCMD.ExecuteScalar
+        Dim bankNo As String
+        bankNo = SQLCMD.ExecuteScalar
 
 
         Dim Row1 As Foxtable.Row
@@ -49,25 +49,25 @@ Partial Public Module UserCode
 
         Dim Row2 As Foxtable.Row
         For Each Row2 In Tables("支票_pconf").Rows
-            If yhx & khx = Row2("内码") AndAlso Not Row2.DataRow.Equals(Row1.DataRow) Then
+            If bankNo & slipTypeCode = Row2("内码") AndAlso Not Row2.DataRow.Equals(Row1.DataRow) Then
                 MessageBox.Show("当前格式编号已经存在,不能重复添加,请修改!")
                 Exit Sub
             End If
         Next
-        Row1("内码") = yhx & khx
+        Row1("内码") = bankNo & slipTypeCode
 
-        Row1("格式名称") = mcdwm.Value & "-" & jzxlxmc '格式名称=银行行名+-+票据格式内容
+        Row1("格式名称") = bankCombo.Value & "-" & slipTypeName '格式名称=银行行名+-+票据格式内容
 
         '--------以上是判断必输值,第一个值是内码,第二值是格式名称,这段代码不能动,下面是要输入的项目---------
 
-        Dim mbz As String
+        Dim requiredFields As String
         Dim items() As String
         Dim i As Integer
 
-        mbz = "长度,宽度,年_X,年_Y,月_X,月_Y,日_X,日_Y,收款人_X,收款人_Y,付款行_X,付款行_Y,账号_X,账号_Y,金额_X,金额_Y,用途_X,用途_Y,密码_X,密码_Y,年副_X,年副_Y,月副_X,月副_Y,日副_X,日副_Y,收款人副_X,收款人副_Y,金额副_X,金额副_Y,用途副_X,用途副_Y,附加信息_X,附加信息_Y,分位_X,分位_Y,角位_X,角位_Y,个位_X,个位_Y,十位_X,十位_Y,百位_X,百位_Y,千位_X,千位_Y,万位_X,万位_Y,十万_X,十万_Y,百万_X,百万_Y,千万_X,千万_Y,亿位_X,亿位_Y"
+        requiredFields = "长度,宽度,年_X,年_Y,月_X,月_Y,日_X,日_Y,收款人_X,收款人_Y,付款行_X,付款行_Y,账号_X,账号_Y,金额_X,金额_Y,用途_X,用途_Y,密码_X,密码_Y,年副_X,年副_Y,月副_X,月副_Y,日副_X,日副_Y,收款人副_X,收款人副_Y,金额副_X,金额副_Y,用途副_X,用途副_Y,附加信息_X,附加信息_Y,分位_X,分位_Y,角位_X,角位_Y,个位_X,个位_Y,十位_X,十位_Y,百位_X,百位_Y,千位_X,千位_Y,万位_X,万位_Y,十万_X,十万_Y,百万_X,百万_Y,千万_X,千万_Y,亿位_X,亿位_Y"
 
 
-        items = mbz.Split(",")
+        items = requiredFields.Split(",")
 
         For i = 0 To items.Length - 1
             If e.Form.Controls(items(i)).value Is Nothing Then
@@ -94,16 +94,16 @@ Partial Public Module UserCode
     End Sub
     Public Sub Click_e1871580(ByVal e As Foxtable.ControlEventArgs)
         Dim today As Date
-        Dim month As Date
+        Dim monthAgo As Date
         Dim halfyear As Date
         today = Date.Today
-        month = today.AddDays(-30)
+        monthAgo = today.AddDays(-30)
         halfyear = today.AddDays(-180)
 
         If e.Form.Controls("RadioButton1").checked = True Then
             Tables("贷记凭证修改列表_Table1").Filter = "[开票日期]>='" & halfyear & "'"
         ElseIf e.Form.Controls("RadioButton2").checked = True Then
-            Tables("贷记凭证修改列表_Table1").Filter = "[开票日期]>='" & month & "'"
+            Tables("贷记凭证修改列表_Table1").Filter = "[开票日期]>='" & monthAgo & "'"
         Else
             Tables("贷记凭证修改列表_Table1").Filter = ""
         End If
@@ -322,23 +322,23 @@ Partial Public Module UserCode
             Exit Sub
         End If
 
-        Dim jewl As Single
-        Dim jexx As String
+        Dim digitSpacing As Single
+        Dim fieldList As String
         Dim fields() As String
         Dim i As Integer
         Dim j As Integer
 
-        jexx = "千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
+        fieldList = "千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
 
         Dim row1 As Foxtable.Row
         row1 = Tables("电汇_pconf").Current
 
-        jewl = e.Form.Controls("TextBox3").text
-        fields = jexx.Split(",")
+        digitSpacing = e.Form.Controls("TextBox3").text
+        fields = fieldList.Split(",")
 
         If e.Form.Controls("CheckBox6").checked = True Then
             For i = 0 To fields.Length - 1
-                row1(fields(i)) = row1("亿位_X") + (jewl * (i + 1))
+                row1(fields(i)) = row1("亿位_X") + (digitSpacing * (i + 1))
                 '标色
                 e.Form.Controls(fields(i)).BackColor = Color.Gainsboro
             Next
@@ -358,16 +358,16 @@ Partial Public Module UserCode
     Public Sub CheckedChanged_e5e62a6f(ByVal e As Foxtable.ControlEventArgs)
 
         Dim fields() As String
-        Dim jexx As String
+        Dim fieldList As String
         Dim i As Integer
         Dim j As Integer
 
         Dim row1 As Foxtable.Row
         row1 = Tables("进账_pconf").Current
 
-        jexx = "角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
+        fieldList = "角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
         '先给所有位赋差示后的Y值
-        fields = jexx.Split(",")
+        fields = fieldList.Split(",")
         For i = 0 To fields.Length - 1
             row1(fields(i)) = e.Form.Controls("分位_Y").value
             '标色

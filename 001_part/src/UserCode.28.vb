@@ -22,7 +22,6 @@ Partial Public Module UserCode
 
 
         Dim printDoc As New PrintDoc
-        Dim one As New C1.C1Preview.RenderText
 
         printDoc.PageSetting.LeftMargin = 1
         printDoc.PageSetting.BottomMargin = 1
@@ -32,8 +31,6 @@ Partial Public Module UserCode
         printDoc.PageSetting.Width = Val(row("长度"))
         printDoc.PageSetting.Height = Val(row("宽度"))
 
-        one.Width = "Parent.Width"
-        one.Height = "Parent.Height"
 
         Dim dr As Foxtable.DataRow, d As DataTables = GlobalProperties.DataTables
         dr = d("系统设置").Find("列名 = '默认打印机'", "", 0)
@@ -275,7 +272,6 @@ Partial Public Module UserCode
         Exit Sub
       End If
 
-      t = Nothing
     End Sub
 
     Public Sub Click_e81ccc8e(ByVal e As Foxtable.ControlEventArgs)

@@ -189,7 +189,6 @@ End Sub
   	End Sub
     
 	Sub AfterLoad_f0f6277b(ByVal e As Foxtable.FormEventArgs)
-        Dim r As Foxtable.Row = Tables("贷记_pconf").Current
 		
 	End Sub
    
@@ -204,9 +203,9 @@ End Sub
         Dim dtp As WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
         Dim dtp1 As WinForm.DateTimePicker = e.Form.Controls("DateTimePicker2")
         Dim tb1 As WinForm.TextBox = e.Form.Controls("TextBox1")
-        Dim tb2 As WinForm.NumericComboBox = e.Form.Controls("NumericComboBox1")
-        Dim tb3 As WinForm.NumericComboBox = e.Form.Controls("NumericComboBox2")
-        Dim tb4 As WinForm.ComboBox = e.Form.Controls("ComboBox4")
+        Dim ncb1 As WinForm.NumericComboBox = e.Form.Controls("NumericComboBox1")
+        Dim ncb2 As WinForm.NumericComboBox = e.Form.Controls("NumericComboBox2")
+        Dim cb4 As WinForm.ComboBox = e.Form.Controls("ComboBox4")
         '相对定义变量来说，直接使用控件的优势是可以实时输入智能提示，加快编辑速度，劣势是无法识别单引号等敏感字符，所以在代码中必须自己添加单引号或将单引号改写入其它字符。
         '实际上在平时教学的时候，不用新的方法也是可以的，而在工作中，推荐代码工程化，各个条目可以逐一增加无须重新再编辑。
         With dtp
@@ -228,7 +227,7 @@ End Sub
                 f &= "付款人账号" & " = '" & Replace(CStr(.Value), "'", "''") & "'" '如果不用上述定义变量方法则无法添加单引号
             End If
         End With
-		With tb2
+		With ncb1
             If .Value IsNot Nothing Then
                 If f > "" Then f &= " And "
                 ' Amounts go in unquoted because the column is numeric; only the text fields need
@@ -236,13 +235,13 @@ End Sub
                 f &= "金额" & " >= " & .Value
             End If
         End With
-		With tb3
+		With ncb2
             If .Value IsNot Nothing Then
                 If f > "" Then f &= " And "
                 f &= "金额" & " <= " & .Value
             End If
         End With
-		With tb4
+		With cb4
             If .Value IsNot Nothing Then
                 If f > "" Then f &= " And "
                 f &= "收款人全称" & " = '" & Replace(CStr(.Value), "'", "''") & "'" '如果不用上述定义变量方法则无法添加单引号
@@ -259,21 +258,21 @@ End Sub
 	Sub CheckedChanged_f247c24d(ByVal e As Foxtable.ControlEventArgs)
         ' These ten box names, split on commas, must match both the control names and the 电汇_pconf
         ' column names.
-        Dim str$ = "角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
+        Dim fieldList$ = "角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
         Dim r As Foxtable.Row = Tables("电汇_pconf").Current
-        Dim cts$() = str.Split(chr(44))
-        For i As Integer = 0 To cts.Length - 1
+        Dim fields$() = fieldList.Split(chr(44))
+        For i As Integer = 0 To fields.Length - 1
             ' Every box takes the value of 分位_Y and is greyed out. If the checkbox is unchecked,
             ' the next loop undoes this.
-            r(cts(i)) = e.Form.Controls("分位_Y").Value
-            e.Form.Controls(cts(i)).BackColor = Color.Gainsboro
+            r(fields(i)) = e.Form.Controls("分位_Y").Value
+            e.Form.Controls(fields(i)).BackColor = Color.Gainsboro
         Next
         If e.Form.Controls("CheckBox1").checked = False Then
-            For a As Integer = 0 To cts.Length - 1
-                e.Form.Controls(cts(a)).Value = Nothing
+            For a As Integer = 0 To fields.Length - 1
+                e.Form.Controls(fields(a)).Value = Nothing
                 ' Unchecking stores 0 in each column, while the control itself is left empty.
-                r(cts(a)) = 0
-                e.Form.Controls(cts(a)).BackColor = Color.White
+                r(fields(a)) = 0
+                e.Form.Controls(fields(a)).BackColor = Color.White
             Next
         End If
     End Sub
@@ -315,10 +314,10 @@ End Sub
 	Sub CheckedChanged_f45f48b9(ByVal e As Foxtable.ControlEventArgs)
          If e.Sender.Checked=true Then
             Dim tt As Date = date.Today
-            Dim Yestoday As Date = tt.AddDays(-30)
+            Dim monthAgo As Date = tt.AddDays(-30)
            ' Only checking the box applies the 30-day filter; unchecking it leaves the filter in
            ' place.
-           Tables("贷记凭证修改列表_table1").Filter = "[开票日期]>=#" & Yestoday & "#"
+           Tables("贷记凭证修改列表_table1").Filter = "[开票日期]>=#" & monthAgo & "#"
         End If
 	End Sub
 	Sub SelectedIndexChanged_f4f44c74(ByVal e As Foxtable.ControlEventArgs)
@@ -327,16 +326,16 @@ End Sub
         Dim rb2 As WinForm.RadioButton = e.Form.Controls("RadioButton2")
         Dim rb3 As WinForm.RadioButton = e.Form.Controls("RadioButton3")
         Dim tt As Date = Date.Today
-        Dim Yestoday As Date = tt.AddDays(-30)
-        Dim Yestodayone As Date = tt.AddDays(-180)
+        Dim monthAgo As Date = tt.AddDays(-30)
+        Dim halfYearAgo As Date = tt.AddDays(-180)
         Dim t As Foxtable.Table = Tables("贷记凭证修改列表_Table1")'动态获取表格变量Table
         Dim cb As Foxtable.WinForm.ComboBox = e.Form.Controls("ComboBox1")
         ' RadioButton1 keeps 180 days and RadioButton2 keeps 30 days. When no button is checked,
         ' the existing filter is left unchanged.
         If rb1.Checked Then
-            t.Filter = "[收款人开户行]='" & Replace(CStr(cb.Value), "'", "''") & "'" & " and [开票日期]>='" & Yestodayone & "'"
+            t.Filter = "[收款人开户行]='" & Replace(CStr(cb.Value), "'", "''") & "'" & " and [开票日期]>='" & halfYearAgo & "'"
         ElseIf rb2.Checked Then
-            t.Filter = "[收款人开户行]='" & Replace(CStr(cb.Value), "'", "''") & "'" & " and [开票日期]>='" & Yestoday & "'"
+            t.Filter = "[收款人开户行]='" & Replace(CStr(cb.Value), "'", "''") & "'" & " and [开票日期]>='" & monthAgo & "'"
         ElseIf rb3.Checked Then
             t.Filter = "[收款人开户行]='" & Replace(CStr(cb.Value), "'", "''") & "'"
         End If
@@ -363,20 +362,20 @@ End Sub
         Dim dtp As WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
         Dim dtp1 As WinForm.DateTimePicker = e.Form.Controls("DateTimePicker2")
         Dim tb1 As WinForm.TextBox = e.Form.Controls("TextBox1")
-        Dim tb2 As WinForm.NumericComboBox = e.Form.Controls("NumericComboBox1")
-        Dim tb3 As WinForm.NumericComboBox = e.Form.Controls("NumericComboBox2")
-        Dim tb4 As WinForm.ComboBox = e.Form.Controls("ComboBox2")
-        Dim tb5 As WinForm.ComboBox = e.Form.Controls("ComboBox1")
-        Dim tb6 As WinForm.ComboBox = e.Form.Controls("ComboBox4")
+        Dim ncb1 As WinForm.NumericComboBox = e.Form.Controls("NumericComboBox1")
+        Dim ncb2 As WinForm.NumericComboBox = e.Form.Controls("NumericComboBox2")
+        Dim cb2 As WinForm.ComboBox = e.Form.Controls("ComboBox2")
+        Dim cb1 As WinForm.ComboBox = e.Form.Controls("ComboBox1")
+        Dim cb4 As WinForm.ComboBox = e.Form.Controls("ComboBox4")
         
         ' This clears only the inputs. The table filter stays until the query runs again.
         dtp.Value = nothing
 		dtp1.Value = nothing
 		tb1.Value = nothing
-		tb2.Value = nothing
-		tb3.Value = nothing
-		tb4.Value = nothing
-		tb5.Value = nothing
-		tb6.Value = nothing
+		ncb1.Value = nothing
+		ncb2.Value = nothing
+		cb2.Value = nothing
+		cb1.Value = nothing
+		cb4.Value = nothing
 	End Sub   
 End Module

@@ -20,7 +20,7 @@ Partial Public Module UserCode
         End If
 
         Dim currentrow As Row = Tables("贷记凭证").Current
-        Dim nanae As String = currentrow("内码")
+        Dim code As String = currentrow("内码")
 
         '=============通过单据名称找到对应的打印格式设置表格=============
 
@@ -28,7 +28,7 @@ Partial Public Module UserCode
         ' Single quotes in the key are doubled so a 内码 containing an apostrophe still forms a
         ' valid filter. The search starts at the row after the layout table's current position,
         ' and a negative result means no layout exists for this voucher.
-        Dim rowindex As Integer = tb.FindRow("[内码]='" & Replace(nanae, "'", "''") & "'", tb.Position + 1, True)
+        Dim rowindex As Integer = tb.FindRow("[内码]='" & Replace(code, "'", "''") & "'", tb.Position + 1, True)
 
         If rowindex >= 0 Then '找到对应的打印格式设置,则初始化打印参数
 
@@ -56,26 +56,21 @@ Partial Public Module UserCode
             doc.PageSetting.Height = Val(row("高度"))
             doc.PageSetting.Width = Val(row("宽度"))
 
-            '=============图章章文=============
-
-            Dim textbody As New C1.C1Preview.RenderText
-            textbody.Width = "Parent.Width"  '设置支票控件宽度为父宽度，此代码相当于透明
-            textbody.Height = "Parent.Height" '设置支票控件高度为父高度，此代码相当于透明
 
 
             '=============可变内容放置于此============= 
 
             '============系统默认打印机=============
-            Dim datatable As Foxtable.DataRow = GlobalProperties.DataTables("系统设置").Find("列名 = '默认打印机'", "", 0)
+            Dim printerRow As Foxtable.DataRow = GlobalProperties.DataTables("系统设置").Find("列名 = '默认打印机'", "", 0)
             ' When no default printer is stored, the settings form is opened and nothing is
             ' printed.
-            If datatable("列值") = "" Then
+            If printerRow("列值") = "" Then
                 MessageBox.Show("未设置默认打印,请在稍后弹出的窗口中选择默认打印机", "提示信息")
                 GlobalProperties.Forms("系统设置").Open(Integer.MaxValue, Integer.MaxValue)
                 Return
 
             Else
-                doc.PrinterName = datatable("列值")
+                doc.PrinterName = printerRow("列值")
 
             End If
 
@@ -429,11 +424,9 @@ Partial Public Module UserCode
         Else
             MessageBox.Show("当前单据未定义打印格式,请在稍后弹出的窗口完善打印参数!")
             tb.AddNew()
-            ' Exit Sub leaves before tb is cleared, so that assignment runs only after a print.
             GlobalProperties.Forms("贷记格式添加").Open(Integer.MaxValue, Integer.MaxValue)
             Exit Sub
         End If
-        tb = Nothing
     End Sub
 
 End Module

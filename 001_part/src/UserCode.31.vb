@@ -58,7 +58,6 @@ Partial Public Module UserCode
                 theTable.AddNew()
                 GlobalProperties.Forms("贷记格式添加").Open(Int32.MaxValue, Int32.MaxValue)
             End If
-            theTable = Nothing
         End If
     End Sub
 
@@ -168,11 +167,11 @@ Partial Public Module UserCode
 
         If GlobalProperties.Tables("电汇单").Rows.Count>0 Then
             If GlobalProperties.Tables("电汇单").Current.DataRow.RowState <> DataRowState.Unchanged Then
-                Dim eve As DialogResult
-                eve = MessageBox.Show("当前单据已经修改过,是否保存当前单据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
+                Dim answer As DialogResult
+                answer = MessageBox.Show("当前单据已经修改过,是否保存当前单据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
                 ' Only "No" closes the form, after the edits are thrown away. "Yes" leaves the
                 ' form open so the user can save with the Save button.
-                If eve = DialogResult.No Then
+                If answer = DialogResult.No Then
                     ' Reject reverts the current row's unsaved edits before the form closes.
                     GlobalProperties.Tables("电汇单").Current.Reject
                     e.Form.Close()
@@ -210,9 +209,9 @@ Partial Public Module UserCode
         If GlobalProperties.Tables("贷记凭证").Rows.Count>0 Then
             ' The same close guard as the wire-transfer form.
             If GlobalProperties.Tables("贷记凭证").Current.DataRow.RowState <> DataRowState.Unchanged Then
-                Dim eve As DialogResult
-                eve = MessageBox.Show("当前单据已经修改过,是否保存当前单据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
-                If eve = DialogResult.No Then
+                Dim answer As DialogResult
+                answer = MessageBox.Show("当前单据已经修改过,是否保存当前单据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
+                If answer = DialogResult.No Then
                     GlobalProperties.Tables("贷记凭证").Current.Reject
                     e.Form.Close()
                 Else
