@@ -1,9 +1,6 @@
 Imports System.Math
 Imports Microsoft.VisualBasic
-Imports C1.C1Excel
 Imports Foxtable
-Imports Foxtable.Util
-Imports Foxtable.Interface
 
 Partial Public Module UserCode
 

@@ -1,13 +1,7 @@
 Option Compare Text
 Imports Foxtable
-Imports Foxtable.Extension
-Imports Microsoft.Office.Interop.Excel
-Imports Document
 Imports System.Reflection
-Imports System.Windows.Forms.DataVisualization.Charting
 Imports System.Math
-Imports C1.C1Report
-Imports C1.C1Excel
 
 Partial Public Module UserCode
 

@@ -1,9 +1,6 @@
 Option Compare Text
-Imports FState = Foxtable.FormState
 Imports System.Windows.Forms
 Imports Foxtable
-Imports Foxtable.Web
-Imports Foxtable.Entities
 Imports System.Threading.Thread
 Imports System.Data.Odbc
 Imports System.Drawing
@@ -11,10 +8,7 @@ Imports System.Drawing.Printing
 Imports System.Drawing.Drawing2D
 Imports System.Data.SqlClient
 Imports System.Math
-Imports C1.C1PrintDocument
 Imports C1.C1Preview
-Imports Foxtable.Util
-Imports Foxtable.Print
 
 Partial Module UserCode
 	Public Sub Click_6616fec1(ByVal e As Foxtable.ControlEventArgs)

@@ -1,7 +1,6 @@
 Option Compare Text
 
 Imports Foxtable
-Imports C1.C1Report
 
 Partial Public Module UserCode
 

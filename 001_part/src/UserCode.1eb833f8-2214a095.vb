@@ -1,14 +1,6 @@
 Option Compare Text
 Imports Foxtable
-Imports Foxtable.Town
-Imports Foxtable.UserTaskManagement
-Imports C1.C1Report
-Imports Foxtable.CDateTime
-Imports Foxtable.Reprise
 Imports System.Security.Cryptography
-Imports Foxtable.Win32API
-Imports Foxtable.Web
-Imports Foxtable.Web.Controls
 
 Partial Public Module UserCode
 

@@ -2,7 +2,6 @@ Option Compare Text
 
 Imports System.Drawing.Printing
 Imports C1.C1Preview
-Imports C1.C1Excel
 Imports Foxtable
 
 Partial Module UserCode

@@ -1,7 +1,5 @@
 Option Compare Text
 Imports Foxtable
-Imports Foxtable.Event
-Imports C1.C1Excel
 
 Partial Public Module UserCode
     ''' <summary>

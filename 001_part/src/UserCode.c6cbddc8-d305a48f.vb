@@ -1,14 +1,8 @@
 Option Compare Text
 Imports Foxtable
-Imports Foxtable.Controls
 Imports Foxtable.WinForm
-Imports Foxtable.Web
-Imports Foxtable.Plugin
-Imports Infragistics.Documents.Excel
 Imports System.Drawing
 Imports System.Math
-Imports C1.C1Report
-Imports Foxtable.Sql.SqlClient
 Imports System.Runtime.InteropServices
 
 Partial Public Module UserCode

@@ -3,7 +3,6 @@ Option Compare Text
 Imports System.Windows.Forms
 Imports Foxtable
 Imports System.Drawing
-Imports C1.C1Report
 
 
 Partial Public Module UserCode
