@@ -9,12 +9,12 @@ Public Module UserCode
     If currentRow IsNot Nothing Then
       ' Appending "" makes a null 内码 empty; doubling single quotes keeps it a valid quoted filter
       ' literal.
-      Dim dtCurrentRow As Foxtable.DataRow = GlobalProperties.DataTables("电汇_pconf").Find("[内码] = '" & Replace(e.Table.Current("内码") & "", "'", "''") & "'", "", 0)
-      If dtCurrentRow IsNot Nothing Then
-        Dim lngRowId As Integer = GlobalProperties.Tables("电汇_pconf").FindRow(dtCurrentRow)
+      Dim dr As Foxtable.DataRow = GlobalProperties.DataTables("电汇_pconf").Find("[内码] = '" & Replace(e.Table.Current("内码") & "", "'", "''") & "'", "", 0)
+      If dr IsNot Nothing Then
+        Dim rowIndex As Integer = GlobalProperties.Tables("电汇_pconf").FindRow(dr)
         ' Negative means no matching row is shown, so the position stays unchanged.
-        If lngRowId >= 0 Then
-          GlobalProperties.Tables("电汇_pconf").Position = lngRowId
+        If rowIndex >= 0 Then
+          GlobalProperties.Tables("电汇_pconf").Position = rowIndex
         End If
       End If
     End If
