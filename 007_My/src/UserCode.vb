@@ -1,7 +1,6 @@
 Option Compare Text
 Imports System
 Imports Foxtable
-Imports Foxtable.Interface
 Imports System.Windows.Forms
 
 Public Module UserCode
@@ -43,33 +42,33 @@ Public Module UserCode
             If e.DataRow.IsNull("开票日期") Then
                 e.DataRow.Item("编号") = Nothing
             Else
-                Dim s3 As String = Format(e.DataRow.Item("开票日期"), "yyMMdd")
-                If e.DataRow.Item("编号").startswith("d" & s3) = False Then
+                Dim dateText As String = Format(e.DataRow.Item("开票日期"), "yyMMdd")
+                If e.DataRow.Item("编号").startswith("d" & dateText) = False Then
                     ' Max runs on the serial text, and two-digit zero padding keeps text order
                     ' equal to numeric order.
-                    Dim s As String = e.DataTable.Compute("Max(编号)", "开票日期 = #" & e.DataRow.Item("开票日期") & "# And 编号 <> '" & e.DataRow.Item("编号") & "'")
+                    Dim maxNumber As String = e.DataTable.Compute("Max(编号)", "开票日期 = #" & e.DataRow.Item("开票日期") & "# And 编号 <> '" & e.DataRow.Item("编号") & "'")
                     Dim n As Integer
                     ' An empty max means no slip exists yet for this date, so numbering starts at
                     ' 01.
-                    If s > "" Then
+                    If maxNumber > "" Then
                         ' The serial is "d", six date digits, "-" and two digits, so Substring(8,
                         ' 2) is the running count. For example, a max of "d" + date + "-07" gives
                         ' n = 8, written as "-08".
-                        n = CInt(s.Substring(8, 2)) + 1
+                        n = CInt(maxNumber.Substring(8, 2)) + 1
                     Else
                         n = 1
                     End If
-                    e.DataRow.Item("编号") = "d" & s3 & "-" & Format(n, "00")
+                    e.DataRow.Item("编号") = "d" & dateText & "-" & Format(n, "00")
                 End If
             End If
         End If
     End Sub
     Public Sub CurrentChanged(ByVal e As TableEventArgs)
         If GlobalProperties.Forms("电汇单修改").Opened = True And GlobalProperties.Tables("电汇单").Rows.Count > 0 Then
-            Dim sa As String
-            sa = e.Table.Current.Item("汇款方式")
+            Dim remitMethod As String
+            remitMethod = e.Table.Current.Item("汇款方式")
             ' Any value other than 普通 ticks CheckBox2, and the two boxes are always set opposite.
-            If sa = "普通" Then
+            If remitMethod = "普通" Then
                 GlobalProperties.Forms("电汇单修改").Controls("CheckBox1").checked = True
                 GlobalProperties.Forms("电汇单修改").Controls("CheckBox2").checked = False
             Else
@@ -79,9 +78,9 @@ Public Module UserCode
         End If
 
         If GlobalProperties.Forms("电汇录入").Opened = True And GlobalProperties.Tables("电汇单").Rows.Count > 0 Then
-            Dim sa As String
-            sa = e.Table.Current.Item("汇款方式")
-            If sa = "普通" Then
+            Dim remitMethod As String
+            remitMethod = e.Table.Current.Item("汇款方式")
+            If remitMethod = "普通" Then
                 GlobalProperties.Forms("电汇录入").Controls("CheckBox1").checked = True
                 GlobalProperties.Forms("电汇录入").Controls("CheckBox2").checked = False
             Else
