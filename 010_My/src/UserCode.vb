@@ -1,7 +1,6 @@
 Option Compare Text
 Imports System.Math
 Imports Foxtable
-Imports Foxtable.Util
 
 
 Public Module UserCode
@@ -16,33 +15,33 @@ Public Module UserCode
         ' The checks run in this order and the first open form wins, so only one document gets the
         ' name.
         If Forms("票据录入").Opened OrElse Forms("票据修改").Opened Then
-            Dim r1 As Row = Tables("客户列表_table1").Current
-            Dim er As Row = Tables("支票").Current
-            er("收款人") = r1("单位名称")
+            Dim customer As Row = Tables("客户列表_table1").Current
+            Dim slip As Row = Tables("支票").Current
+            slip("收款人") = customer("单位名称")
             Forms("客户列表").Close()
             Exit Sub
         End If
         If Forms("电汇录入").Opened OrElse Forms("电汇单修改").Opened Then
-            Dim er As Row
-            Dim r1 As Row = Tables("客户列表_table1").Current
-            er = Tables("电汇单").Current
-            er("收款人_全称") = r1("单位名称")
+            Dim slip As Row
+            Dim customer As Row = Tables("客户列表_table1").Current
+            slip = Tables("电汇单").Current
+            slip("收款人_全称") = customer("单位名称")
             Forms("客户列表").Close()
             Exit Sub
         End If
         If Forms("进账单录入").Opened OrElse Forms("进账单修改").Opened Then
-            Dim Er As Row
-            Dim r1 As Row = Tables("客户列表_table1").Current
-            Er = Tables("进账单").Current
-            Er("出票人_全称") = r1("单位名称")
+            Dim slip As Row
+            Dim customer As Row = Tables("客户列表_table1").Current
+            slip = Tables("进账单").Current
+            slip("出票人_全称") = customer("单位名称")
             Forms("客户列表").Close()
             Exit Sub
         End If
         If Forms("贷记凭证录入").Opened OrElse Forms("贷记凭证修改").Opened Then
-            Dim Er As Row
-            Dim r1 As Row = Tables("客户列表_table1").Current
-            Er = Tables("贷记凭证").Current
-            Er("收款人全称") = r1("单位名称")
+            Dim slip As Row
+            Dim customer As Row = Tables("客户列表_table1").Current
+            slip = Tables("贷记凭证").Current
+            slip("收款人全称") = customer("单位名称")
             Forms("客户列表").Close()
             Exit Sub
         End If
