@@ -4,8 +4,6 @@ Imports System
 Imports System.Data
 Imports System.Windows.Forms
 Imports Foxtable
-Imports Foxtable.Enums
-Imports Foxtable.Print
 
 Public Module UserCode
 
@@ -50,9 +48,6 @@ Public Module UserCode
         If e.DataCol.Name = "类别" OrElse e.DataCol.Name = "付款行账号" Then
             e.DataRow("支票号码") = Nothing
         End If
-        Dim dt As Foxtable.Row
-
-        dt = GlobalProperties.Tables("支票").Current
         If e.DataCol.Name = "支票号码" Then
             If e.OldValue & "" <> "" Then
                 ' Looks up the replaced (old) number so it can be released: its issue time and
