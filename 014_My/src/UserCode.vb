@@ -3,7 +3,6 @@ Option Compare Text
 Imports System.Windows.Forms
 Imports System
 Imports Foxtable
-Imports Foxtable.Library
 
 Public Module UserCode
 
