@@ -3,7 +3,6 @@ Imports System.Net.Mail
 Imports System.Math
 Imports System.Data
 Imports Foxtable
-Imports Foxtable.Entity
 
 Public Module UserCode
 	
