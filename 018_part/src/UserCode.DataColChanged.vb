@@ -3,7 +3,6 @@ Imports System
 Imports System.Data
 Imports System.Windows.Forms
 Imports Foxtable
-Imports Foxtable.Font
 
 Partial Module UserCode
 
@@ -34,19 +33,19 @@ Partial Module UserCode
                 ' Clearing the date also clears the serial number.
                 e.DataRow("编号")=Nothing
             Else            
-                Dim fdp As String=Format(e.DataRow("开票日期"),"yyMMdd")
-                If e.DataRow("编号").StartsWith("d"&fdp)=False Then
-                    Dim dn As Integer
+                Dim dateText As String=Format(e.DataRow("开票日期"),"yyMMdd")
+                If e.DataRow("编号").StartsWith("d"&dateText)=False Then
+                    Dim n As Integer
                     ' Highest existing number among the other rows with the same date.
-                    Dim ordhh As String = e.DataTable.Compute("Max(编号)","开票日期 = #" & e.DataRow("开票日期") & "# And 编号 <> '" & e.DataRow("编号") & "'")
-                    If ordhh>"" Then
+                    Dim maxNumber As String = e.DataTable.Compute("Max(编号)","开票日期 = #" & e.DataRow("开票日期") & "# And 编号 <> '" & e.DataRow("编号") & "'")
+                    If maxNumber>"" Then
                         ' The counter is the two digits after the 8-character prefix "d", yyMMdd,
                         ' "-", so "-07" gives 8.
-                        dn =CInt(ordhh.Substring(8,2))+1
+                        n =CInt(maxNumber.Substring(8,2))+1
                     Else
-                        dn =1
+                        n =1
                     End If
-                    e.DataRow("编号")="d"&fdp & "-"&Format(dn,"00")
+                    e.DataRow("编号")="d"&dateText & "-"&Format(n,"00")
                 End If
             End If
          End If

@@ -3,7 +3,6 @@ Imports System
 Imports System.Data
 Imports System.Windows.Forms
 Imports Foxtable
-Imports Foxtable.Font
 
 Partial Module UserCode
      '数据行添加后，将在此过程中编写业务代码
