@@ -1,7 +1,6 @@
 Option Compare Text
 Imports System
 Imports Foxtable
-Imports Foxtable.Script
 Imports System.Reflection.Assembly
 Imports System.Reflection
 Imports System.Runtime.CompilerServices
@@ -23,11 +22,11 @@ Public Sub PositionChanged(e As TableEventArgs)
             If Not cr Is Nothing Then
                 Dim dr As Foxtable.DataRow = GlobalProperties.DataTables("贷记凭证").Find("[编号] = '" & e.Table.Current("编号") & "'", "", 0)
                 If Not dr Is Nothing Then
-                    Dim row As Integer = GlobalProperties.Tables("贷记凭证").FindRow(dr)
+                    Dim index As Integer = GlobalProperties.Tables("贷记凭证").FindRow(dr)
                     ' A negative FindRow result means the matching voucher is not among this
                     ' table's rows, so the selection stays as it was.
-                    If row >= 0 Then
-                        GlobalProperties.Tables("贷记凭证").Position = row
+                    If index >= 0 Then
+                        GlobalProperties.Tables("贷记凭证").Position = index
                     End If
                 End If
             End If
