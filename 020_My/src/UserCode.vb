@@ -1,7 +1,7 @@
 Option Compare Text
 Imports Foxtable
 Public Module UserCode
-#Region " PositionChanged 事件 请将““支票_pconf””改为需要的表名称 "
+#Region " PositionChanged 事件 "
 	Public Sub PositionChanged(ByVal e As TableEventArgs)
 		If e.Table.Rows.Count>0 Then
 			If Not e.Table.Current Is Nothing Then
