@@ -169,7 +169,7 @@ Partial Public Module UserCode
         Dim Dif As Single '定义间隔值
 
         Dim row As Row = Tables("进账_pconf").Current
-        Dim Str As String '内容
+        Dim controlList As String '内容
         Dim I As Integer '内容数组下标
         Dim J As Integer '控件循环下标
         Dim ControlArray() As String '控件数组
@@ -177,15 +177,15 @@ Partial Public Module UserCode
 
         Dif = e.Form.Controls("TextBox3").text
 
-        Str = "千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
+        controlList = "千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
 
-        ControlArray = Str.Split(",".ToCharArray)
+        ControlArray = controlList.Split(",".ToCharArray)
 
 
         If e.Form.Controls("CheckBox2").checked = True Then
 
             For I = 0 To ControlArray.Length - 1
-                ' Boxes are spaced evenly to the right of 亿位_X, in the order listed in Str. For
+                ' Boxes are spaced evenly to the right of 亿位_X, in the order listed in controlList. For
                 ' example, with 亿位_X = 20 and a gap of 5, 千万_X becomes 25 and 分位_X (I = 9) becomes
                 ' 70.
                 row.Item(ControlArray(I)) = row.Item("亿位_X") + Dif * (I + 1)
@@ -380,11 +380,11 @@ Partial Public Module UserCode
             Dim cmd As SQLCommand
             Dim BankName As String
             Dim FieldArray() As String
-            Dim Str As String = "开票日期,出票人全称,出票人账号,出票人行名,收款人全称,收款人账号,收款人行名,金额"
+            Dim fieldList As String = "开票日期,出票人全称,出票人账号,出票人行名,收款人全称,收款人账号,收款人行名,金额"
             Dim InnerCode As String
             Dim I As Integer
 
-            FieldArray = Str.Split(","c)
+            FieldArray = fieldList.Split(","c)
 
             ' Control names match field names. The first empty one gets focus and the save is
             ' abandoned.

@@ -50,8 +50,8 @@ Partial Public Module UserCode
             ' Single quotes are doubled so that a quote in the account or type cannot end the SQL
             ' literal. Only cheques with 使用否 = false for this account and type are offered.
             Cmd.CommandText = "select * from {支票号码} where 开户行账号 = '" & Replace(Convert.ToString(e.Form.Controls("TextBox2").value), "'", "''") & "' and 使用否 = false and 支票类型 = '" & Replace(Convert.ToString(e.Form.Controls("ComboBox4").value), "'", "''") & "'"
-            Dim Table As Foxtable.DataTable = Cmd.ExecuteReader()
-            e.Sender.combolist = Table.GetComboListString("支票号码")
+            Dim dt As Foxtable.DataTable = Cmd.ExecuteReader()
+            e.Sender.combolist = dt.GetComboListString("支票号码")
         Else
             ' Both the account and the cheque type must be filled before any list is loaded, and
             ' focus is sent back to ComboBox1.
@@ -92,8 +92,8 @@ Partial Public Module UserCode
         Cmd.ConnectionName = "data"
         ' DISTINCT lists each purpose once even if it is stored more than once.
         Cmd.CommandText = "SELECT DISTINCT 用途 From {用途}"
-        Dim Table As Foxtable.DataTable = Cmd.ExecuteReader()
-        e.Sender.ComboList = Table.GetComboListString("用途")
+        Dim dt As Foxtable.DataTable = Cmd.ExecuteReader()
+        e.Sender.ComboList = dt.GetComboListString("用途")
     End Sub
 
     Public Sub DataFormat_1a9d138c(ByVal e As Foxtable.BindingEventArgs)
@@ -217,8 +217,8 @@ Partial Public Module UserCode
         Dim Cmd As New SQLCommand()
         Cmd.ConnectionName = "data"
         Cmd.CommandText = "SELECT 开户行名 From {开户行}"
-        Dim Table As Foxtable.DataTable = Cmd.ExecuteReader()
-        e.Sender.ComboList = Table.GetComboListString("开户行名")
+        Dim dt As Foxtable.DataTable = Cmd.ExecuteReader()
+        e.Sender.ComboList = dt.GetComboListString("开户行名")
     End Sub
 
     Public Sub TextChanged_1cbcd62a(ByVal e As Foxtable.ControlEventArgs)
