@@ -149,24 +149,24 @@ Partial Public Module UserCode
 
 
     Public Sub Click_32c4c757(ByVal e As Foxtable.ControlEventArgs) '单击 恢复默认值
-        Dim r1 As Row
-        Dim r2 As Row
+        Dim currentRow As Row
+        Dim defaultRow As Row
         Dim i As Integer
-        Dim ss() As String
-        Dim sss As String
+        Dim columnNames() As String
+        Dim columnList As String
 
 
-        r1 = GlobalProperties.Tables("贷记_pconf").Current
+        currentRow = GlobalProperties.Tables("贷记_pconf").Current
 
 
         i = GlobalProperties.Tables("贷记_pconf").Find("88") '查找记录
 
         If i > -1 Then '已经存在参数则开始恢复
-            r2 = GlobalProperties.Tables("贷记_pconf").Rows(i)
-            sss = "高度,宽度,年_X,年_Y,月_X,月_Y,日_X,日_Y,付款人_全称_X,付款人_全称_Y,付款人_账号_X,付款人_账号_Y,付款人_开户行名_X,付款人_开户行名_Y,收款人_全称_X,收款人_全称_Y,收款人_账号_X,收款人_账号_Y,收款人_开户行名_X,收款人_开户行名_Y,金额_X,金额_Y,千万_X,千万_Y,百万_X,百万_Y,十万_X,十万_Y,万位_X,万位_Y,千位_X,千位_Y,百位_X,百位_Y,十位_X,十位_Y,个位_X,个位_Y,角位_X,角位_Y,分位_X,分位_Y,L年_X,L年_Y,L月_X,L月_Y,L日_X,L日_Y,偏移_左,偏移_上,L付款人_X,L付款人_Y,L付款人账号_X,L付款人账号_Y,L付款人开户行_X,L付款人开户行_Y,L金额_X,L金额_Y,L收款人账号_X,L收款人账号_Y,L收款人_X,L收款人_Y,L收款人开户行_X,L收款人开户行_Y,L用途_X,L用途_Y,用途_X,用途_Y,密码_X,密码_Y"
-            ss = sss.Split(",") '将定义的自符串变成数组
-            For i = 0 To ss.Length - 1 '将定义的数组循环判断
-                r1(ss(i)) = r2(ss(i))
+            defaultRow = GlobalProperties.Tables("贷记_pconf").Rows(i)
+            columnList = "高度,宽度,年_X,年_Y,月_X,月_Y,日_X,日_Y,付款人_全称_X,付款人_全称_Y,付款人_账号_X,付款人_账号_Y,付款人_开户行名_X,付款人_开户行名_Y,收款人_全称_X,收款人_全称_Y,收款人_账号_X,收款人_账号_Y,收款人_开户行名_X,收款人_开户行名_Y,金额_X,金额_Y,千万_X,千万_Y,百万_X,百万_Y,十万_X,十万_Y,万位_X,万位_Y,千位_X,千位_Y,百位_X,百位_Y,十位_X,十位_Y,个位_X,个位_Y,角位_X,角位_Y,分位_X,分位_Y,L年_X,L年_Y,L月_X,L月_Y,L日_X,L日_Y,偏移_左,偏移_上,L付款人_X,L付款人_Y,L付款人账号_X,L付款人账号_Y,L付款人开户行_X,L付款人开户行_Y,L金额_X,L金额_Y,L收款人账号_X,L收款人账号_Y,L收款人_X,L收款人_Y,L收款人开户行_X,L收款人开户行_Y,L用途_X,L用途_Y,用途_X,用途_Y,密码_X,密码_Y"
+            columnNames = columnList.Split(",") '将定义的自符串变成数组
+            For i = 0 To columnNames.Length - 1 '将定义的数组循环判断
+                currentRow(columnNames(i)) = defaultRow(columnNames(i))
             Next
             MessageBox.Show("已经将当前的格式恢复成默认值")
         Else
@@ -181,15 +181,15 @@ Partial Public Module UserCode
         Else
             Dim sql As Foxtable.SQLCommand
             Dim bankName As String
-            Dim ss() As String
-            Dim sss As String = "开票日期,付款人行名,收款人全称,金额,用途"
+            Dim fieldNames() As String
+            Dim fieldList As String = "开票日期,付款人行名,收款人全称,金额,用途"
             Dim code As String
             Dim i As Integer
-            ss = sss.Split(",") '将定义的自符串变成数组
-            For i = 0 To ss.Length - 1 '逐个做非空判断
-                If e.Form.Controls(ss(i)).value Is Nothing Then
-                    MessageBox.Show(ss(i) & "不能为空,请检查")
-                    e.Form.Controls(ss(i)).Select()
+            fieldNames = fieldList.Split(",") '将定义的自符串变成数组
+            For i = 0 To fieldNames.Length - 1 '逐个做非空判断
+                If e.Form.Controls(fieldNames(i)).value Is Nothing Then
+                    MessageBox.Show(fieldNames(i) & "不能为空,请检查")
+                    e.Form.Controls(fieldNames(i)).Select()
                     Exit Sub
                 End If
             Next
@@ -346,8 +346,8 @@ Partial Public Module UserCode
     Public Sub CheckedChanged_3975399c(ByVal e As Foxtable.ControlEventArgs) '单击改变 阳向.1mm
         Dim r As Row
         Dim f As Single
-        Dim ss() As String
-        Dim sss As String
+        Dim columnNames() As String
+        Dim columnList As String
         Dim i, j As Integer
 
 
@@ -361,25 +361,25 @@ Partial Public Module UserCode
         Else
 
 
-            sss = "千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
+            columnList = "千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X"
             r = GlobalProperties.Tables("支票_pconf").Current
             f = e.Form.Controls("TextBox3").text
 
-            ss = sss.Split(",") '将定义的自符串变成数组
+            columnNames = columnList.Split(",") '将定义的自符串变成数组
             If e.Form.Controls("CheckBox3").checked = True Then
 
-                For i = 0 To ss.Length - 1 '将定义的数组循环判断
+                For i = 0 To columnNames.Length - 1 '将定义的数组循环判断
 
-                    r(ss(i)) = r.Item("亿位_X") + f * (i + 1)
-                    e.Form.Controls(ss(i)).BackColor = Color.Gainsboro
+                    r(columnNames(i)) = r.Item("亿位_X") + f * (i + 1)
+                    e.Form.Controls(columnNames(i)).BackColor = Color.Gainsboro
 
                 Next
             End If
             If e.Form.Controls("CheckBox3").checked = False Then
-                For j = 0 To ss.Length - 1 '将定义的数组循环判断
-                    e.Form.Controls(ss(j)).value = Nothing
-                    r(ss(j)) = 0
-                    e.Form.Controls(ss(j)).BackColor = Color.White
+                For j = 0 To columnNames.Length - 1 '将定义的数组循环判断
+                    e.Form.Controls(columnNames(j)).value = Nothing
+                    r(columnNames(j)) = 0
+                    e.Form.Controls(columnNames(j)).BackColor = Color.White
                 Next
             End If
 

@@ -110,17 +110,17 @@ Partial Public Module UserCode
 	End Sub
 	
 	Public Sub Click_3befdb42(ByVal e As ControlEventArgs)
-		Dim batchstr as string 
-		Dim batch() as string 
+		Dim fieldList as string 
+		Dim fieldNames() as string 
 		Dim i as Integer
-		batchstr="收款人行名_X,汇款人_Y,分位_Y,万位_Y,年_Y,十位_X,十位_Y,年_X,用途_X,个位_X,收款账号_Y,收款人_Y,十万_X,金额大写_Y,千万_X,万位_X,百位_X,十万_Y,日_Y,角位_X,日_X,月_Y,千位_X,付款账号_X,千位_Y,汇出行名_Y,月_X,收款账号_X,付款行名_X,分位_X,金额大写_X,收款人行名_Y,百万_Y,百万_X,用途_Y,汇款账号_Y,收款人_X,个位_Y,付款人_X,角位_Y,千万_Y,百位_Y,L付款人开户行_X,L年_X,L月_X,L日_X,L付款人_X,L付款人账号_X,L年_Y,L月_Y,L日_Y,L付款人_Y,L付款人账号_Y,L付款人开户行_Y,L金额_X,L收款人_X,L收款人账号_X,L收款人开户行_X,L用途_X,L金额_Y,L收款人_Y,L收款人账号_Y,L收款人开户行_Y,L用途_Y,密码_X,密码_Y"
-		batch=batchstr.Split (",")
-		for i=0 to batch.Length-1
+		fieldList="收款人行名_X,汇款人_Y,分位_Y,万位_Y,年_Y,十位_X,十位_Y,年_X,用途_X,个位_X,收款账号_Y,收款人_Y,十万_X,金额大写_Y,千万_X,万位_X,百位_X,十万_Y,日_Y,角位_X,日_X,月_Y,千位_X,付款账号_X,千位_Y,汇出行名_Y,月_X,收款账号_X,付款行名_X,分位_X,金额大写_X,收款人行名_Y,百万_Y,百万_X,用途_Y,汇款账号_Y,收款人_X,个位_Y,付款人_X,角位_Y,千万_Y,百位_Y,L付款人开户行_X,L年_X,L月_X,L日_X,L付款人_X,L付款人账号_X,L年_Y,L月_Y,L日_Y,L付款人_Y,L付款人账号_Y,L付款人开户行_Y,L金额_X,L收款人_X,L收款人账号_X,L收款人开户行_X,L用途_X,L金额_Y,L收款人_Y,L收款人账号_Y,L收款人开户行_Y,L用途_Y,密码_X,密码_Y"
+		fieldNames=fieldList.Split (",")
+		for i=0 to fieldNames.Length-1
 			' Every layout coordinate must be filled; the first empty one stops the save and gets
 			' focus.
-			if e.Form.Controls(batch(i)).value Is nothing then
-				messagebox.Show(batch(i) & "不能为空,请检查")
-				e.Form.Controls(batch(i)).Select
+			if e.Form.Controls(fieldNames(i)).value Is nothing then
+				messagebox.Show(fieldNames(i) & "不能为空,请检查")
+				e.Form.Controls(fieldNames(i)).Select
 				exit sub
 			End If
 		Next

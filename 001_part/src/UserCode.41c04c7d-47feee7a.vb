@@ -212,13 +212,13 @@ Partial Public Module UserCode
         Dim todayDate As Date = Date.Today
         Dim since30Days As Date = todayDate.AddDays(-30)
         Dim since180Days As Date = todayDate.AddDays(-180)
-        Dim sqlzp As New SQLCommand
+        Dim cmd As New SQLCommand
         Dim shown As String
-        sqlzp.ConnectionName = "data"
-        sqlzp.CommandText = "select 列值 from [系统设置] where 列名='显示作废单据'"
+        cmd.ConnectionName = "data"
+        cmd.CommandText = "select 列值 from [系统设置] where 列名='显示作废单据'"
         ' If 系统设置 has no 显示作废单据 row, shown is Nothing and voided cheques are hidden. Only the
         ' exact value "是" shows them.
-        shown = sqlzp.ExecuteScalar
+        shown = cmd.ExecuteScalar
         ' Clears the ComboBox1 selection each time this filter is applied.
         e.Form.Controls("ComboBox1").value = Nothing
         If shown = "是" Then
