@@ -241,15 +241,15 @@ Partial Public Module UserCode
         If Tables("贷记凭证").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then
             MessageBox.Show("请保存后再打印!")
         Else
-            Dim mr As Foxtable.Row
+            Dim slipRow As Foxtable.Row
             Dim t As Foxtable.Table
             Dim i As Integer
-            mr = Tables("贷记凭证").Current
-            Dim mr_nm As String = mr.Item("内码")
+            slipRow = Tables("贷记凭证").Current
+            Dim slipCode As String = slipRow.Item("内码")
             t = Tables("贷记_pconf")
             ' The search starts on the row after the current position and wraps, so every 贷记_pconf
             ' row is checked for a 内码 equal to the current slip's.
-            i = t.FindRow("[内码]='" & mr_nm & "'", t.position + 1, True)
+            i = t.FindRow("[内码]='" & slipCode & "'", t.position + 1, True)
             If i >= 0 Then
                 t.Position = i
                 Forms("贷记格式修改").Open(Integer.MaxValue, Integer.MaxValue)
@@ -352,7 +352,7 @@ Partial Public Module UserCode
             Exit Sub
         End If
         ' The row is stamped with 内码 "88" as the default format; the restore handler looks up the
-        ' same key in 电汇_pconf.
+        ' same key in 贷记_pconf.
         Tables("贷记_pconf").Current.Item("内码") = "88"
         Tables("贷记_pconf").Current.Item("格式名称") = "贷记单默认格式"
         DataTables("贷记_pconf").Save()
@@ -371,16 +371,16 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Enter_5b7cfc40(ByVal e As Foxtable.ControlEventArgs)
-        Dim s As String = ""
-        For Each str As String In InstalledPrinters
-            s = s & str & "|"
+        Dim printerList As String = ""
+        For Each printerName As String In InstalledPrinters
+            printerList = printerList & printerName & "|"
         Next
         ' This removes the trailing "|" separator and any null characters a printer name may end
         ' with.
-        s = s.TrimEnd("|"c, ChrW(0))
+        printerList = printerList.TrimEnd("|"c, ChrW(0))
         Dim combox1 As Foxtable.WinForm.ComboBox
         combox1 = Forms("系统设置").Controls("ComboBox1")
-        combox1.ComboList = s
+        combox1.ComboList = printerList
     End Sub
 
     Public Sub DataFormat_5b9c26a6(ByVal e As Foxtable.BindingEventArgs)
