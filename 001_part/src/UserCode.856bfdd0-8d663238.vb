@@ -188,36 +188,36 @@ Partial Public Module UserCode
         Dim rdo2 As Foxtable.WinForm.RadioButton = CType(e.Form.Controls("RadioButton2"), Foxtable.WinForm.RadioButton)
         Dim rdo3 As Foxtable.WinForm.RadioButton = CType(e.Form.Controls("RadioButton3"), Foxtable.WinForm.RadioButton)
 
-        Dim sh As String
+        Dim showVoided As String
         Dim datNow As Date = Date.Today
         ' This is a fixed 30 days, not a calendar month.
         Dim datom As Date = datNow.AddDays(-30)     '1个月前的日期  
         Dim dat180 As Date = datNow.AddDays(-180)      '6个月前的日期
 
-        Dim mst As Foxtable.Table = Tables("支票修改列表_Table1")
+        Dim chequeList As Foxtable.Table = Tables("支票修改列表_Table1")
         Dim Cb1 As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("ComboBox1"), Foxtable.WinForm.ComboBox)
 
         Dim cmd As Foxtable.SQLCommand = New Foxtable.SQLCommand()
         cmd.ConnectionName = "data"
         cmd.CommandText = "select 列值 from [系统设置] where 列名='显示作废单据'"
-        sh = cmd.ExecuteScalar     '是与否
+        showVoided = cmd.ExecuteScalar     '是与否
 
         ' Option Compare Text applies here too. Any value other than 是 hides voided rows.
-        If sh = "是" Then
+        If showVoided = "是" Then
             If rdo1.Checked = True Then
-                mst.Filter = "[付款行]='" & Cb1.Value & "' and [开票日期]>='" & dat180 & "'"
+                chequeList.Filter = "[付款行]='" & Cb1.Value & "' and [开票日期]>='" & dat180 & "'"
             ElseIf rdo2.Checked = True Then
-                mst.Filter = "[付款行]='" & Cb1.Value & "' and [开票日期]>='" & datom & "'"
+                chequeList.Filter = "[付款行]='" & Cb1.Value & "' and [开票日期]>='" & datom & "'"
             ElseIf rdo3.Checked = True Then
-                mst.Filter = "[付款行]='" & Cb1.Value & "'"
+                chequeList.Filter = "[付款行]='" & Cb1.Value & "'"
             End If
         Else
             If rdo1.Checked = True Then
-                mst.Filter = "[付款行]='" & Cb1.Value & "' and [开票日期]>='" & dat180 & "' and [作废]=false "
+                chequeList.Filter = "[付款行]='" & Cb1.Value & "' and [开票日期]>='" & dat180 & "' and [作废]=false "
             ElseIf rdo2.Checked = True Then
-                mst.Filter = "[付款行]='" & Cb1.Value & "' and [开票日期]>='" & datom & "'  and [作废]=false "
+                chequeList.Filter = "[付款行]='" & Cb1.Value & "' and [开票日期]>='" & datom & "'  and [作废]=false "
             ElseIf rdo3.Checked = True Then
-                mst.Filter = "[付款行]='" & Cb1.Value & "'  and [作废]=false "
+                chequeList.Filter = "[付款行]='" & Cb1.Value & "'  and [作废]=false "
             End If
         End If
 

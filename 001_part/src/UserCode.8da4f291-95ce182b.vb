@@ -136,7 +136,6 @@ Partial Module UserCode
             Else
                 Return
             End If
-            R = Nothing
         End If
     End Sub
 
@@ -172,7 +171,6 @@ Partial Module UserCode
             GlobalProperties.Tables("支票_pconf").AddNew()
             GlobalProperties.Forms("添加打印参数").Open()
         End If
-        table1 = Nothing
 
     End Sub
 
@@ -310,7 +308,6 @@ Partial Module UserCode
         Else
             e.Cancel = True
         End If
-        R = Nothing
     End Sub
 
     Sub AfterLoad_93663591(ByVal e As Foxtable.FormEventArgs)

@@ -54,22 +54,22 @@ Partial Public Module UserCode
     End Sub
 
     Sub Click_9abfe126(ByVal e As Foxtable.ControlEventArgs)
-        Dim Controls(3) As String
-        Dim Controls2(3) As String
+        Dim ctlNames(3) As String
+        Dim fieldLabels(3) As String
         Dim res As Integer
 
-        Controls(0) = "ComboBox1"
-        Controls2(0) = "所属行"
-        Controls(1) = "ComboBox2"
-        Controls2(1) = "支票类型"
-        Controls(2) = "TextBox1"
-        Controls2(2) = "起始编号"
-        Controls(3) = "TextBox2"
-        Controls2(3) = "终止编号"
-        For n As Integer = 0 To controls.Length - 1
-            If e.Form.Controls(Controls(n)).value Is Nothing Then
-                MessageBox.Show(controls2(n) & "不能为空,请检查")
-                e.Form.Controls(Controls(n)).Select
+        ctlNames(0) = "ComboBox1"
+        fieldLabels(0) = "所属行"
+        ctlNames(1) = "ComboBox2"
+        fieldLabels(1) = "支票类型"
+        ctlNames(2) = "TextBox1"
+        fieldLabels(2) = "起始编号"
+        ctlNames(3) = "TextBox2"
+        fieldLabels(3) = "终止编号"
+        For n As Integer = 0 To ctlNames.Length - 1
+            If e.Form.Controls(ctlNames(n)).value Is Nothing Then
+                MessageBox.Show(fieldLabels(n) & "不能为空,请检查")
+                e.Form.Controls(ctlNames(n)).Select
               return
             End If
         Next
@@ -389,13 +389,13 @@ Sub Click_a509c4b9(ByVal e As Foxtable.ControlEventArgs)
             Dim sq As new SQLCommand()
             sq.ConnectionName = "data"
             sq.CommandText = "select 列值 from {系统设置} where 列名='显示作废单据'"
-            dim ty as String=sq.ExecuteScalar()
+            dim showVoided as String=sq.ExecuteScalar()
 
             ' If the setting is neither "是" nor "否", the filter is left unchanged.
-            if ty="是" then
+            if showVoided="是" then
                 Tables("支票修改列表_table1").Filter = "[开票日期]>=#" & lastdate & "#"
 
-            elseif ty="否" then
+            elseif showVoided="否" then
                 Tables("支票修改列表_table1").Filter = "[开票日期]>=#" & lastdate & "# and [作废]=false"
 
             end if

@@ -30,12 +30,12 @@ Partial Public Module UserCode
         ' position field has to be added here too.
         Dim buff As String = "汇入行名_X,附加信息_X,附加信息_Y,亿位_Y,千万_Y,百万_Y,类型_PT_X,类型_PT_Y,十万_Y,万位_Y,千位_Y,百位_Y,十位_Y,个位_Y,角位_Y,分位_Y,亿位_X,千万_X,百万_X,十万_X,万位_X,千位_X,百位_X,十位_X,个位_X,角位_X,分位_X,密码_Y,金额大写_Y,汇入行名_Y,汇入市_Y,汇入省_Y,收款账号_Y,收款人_Y,汇出行名_Y,汇款市_Y,汇款省_Y,汇款账号_Y,汇款人_Y,日_Y,月_Y,密码_X,金额大写_X,汇入市_X,汇入省_X,收款账号_X,收款人_X,汇出行名_X,汇款市_X,汇款省_X,汇款账号_X,汇款人_X,日_X,月_X,年_Y,年_X,类型_JJ_X,类型_JJ_Y,宽度,长度"
 
-        Dim tempStr() As String = buff.Split(",")
+        Dim fieldNames() As String = buff.Split(",")
 
-        For i As Integer = 0 To tempStr.Length - 1
-            If e.Form.Controls(tempStr(i)).value Is Nothing Then
-                MessageBox.Show(tempStr(i) & "不能为空,请检查")
-                e.Form.Controls(tempStr(i)).Select()
+        For i As Integer = 0 To fieldNames.Length - 1
+            If e.Form.Controls(fieldNames(i)).value Is Nothing Then
+                MessageBox.Show(fieldNames(i) & "不能为空,请检查")
+                e.Form.Controls(fieldNames(i)).Select()
                 Exit Sub
             End If
         Next
@@ -408,14 +408,14 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_b7f03a14(ByVal e As Foxtable.ControlEventArgs)
-        Dim tx As String = Tables("进账单").Current("内码")
+        Dim slipCode As String = Tables("进账单").Current("内码")
 
         Dim rowIndex As Integer
 
         Dim tbl As Foxtable.Table = Tables("进账_pconf")
 
         ' Search starts just after the current layout row and matches on the slip's 内码.
-        rowIndex = tbl.FindRow("[内码]='" & tx & "'", tbl.Position + 1, True)
+        rowIndex = tbl.FindRow("[内码]='" & slipCode & "'", tbl.Position + 1, True)
 
         If rowIndex >= 0 Then
             Tables("进账_pconf").Position = rowIndex
@@ -428,7 +428,6 @@ Partial Public Module UserCode
             Forms("进账格式添加").Open(Integer.MaxValue, Integer.MaxValue)
         End If
 
-        tbl = Nothing
     End Sub
 
 End Module
