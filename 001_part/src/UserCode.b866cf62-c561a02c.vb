@@ -330,17 +330,17 @@ Partial Public Module UserCode
                 Exit Sub
             End If
         Next
-        Dim sql2 As SQLCommand
-        sql2 = New SQLCommand
-        sql2.ConnectionName = "data"
+        Dim cmd As SQLCommand
+        cmd = New SQLCommand
+        cmd.ConnectionName = "data"
         ' Two lookups: the payer's branch gives its bank, and that bank's 序号 is stored as the
         ' slip's 内码.
-        sql2.CommandText = "select 所属行 from {开户行} where 开户行名='" & Replace(CStr(e.Form.Controls("付款人行名").Value), "'", "''") & "'"
+        cmd.CommandText = "select 所属行 from {开户行} where 开户行名='" & Replace(CStr(e.Form.Controls("付款人行名").Value), "'", "''") & "'"
         Dim bankName As String
-        bankName = sql2.ExecuteScalar
-        sql2.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(bankName, "'", "''") & "'"
+        bankName = cmd.ExecuteScalar
+        cmd.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(bankName, "'", "''") & "'"
         Dim bankSerial As String
-        bankSerial = sql2.ExecuteScalar
+        bankSerial = cmd.ExecuteScalar
         If Not bankSerial Is Nothing Then
             Tables("贷记凭证").Current("内码") = bankSerial
             DataTables("贷记凭证").Save()
@@ -468,10 +468,10 @@ Partial Public Module UserCode
 
     '常用数据录入界面_收款人全称_校验
     Public Sub Validating_c5240862(ByVal e As Foxtable.ControlEventArgs)
-        Dim str1 As String = e.Form.Controls("收款人全称").value
-        If str1 <> "" Then '判断输入值不为空
-            Dim r1 As Foxtable.DataRow = DataTables("客户资料").Find("单位名称 = '" + Replace(str1, "'", "''") + "'")  '查找相应的数据行
-            If r1 Is Nothing Then  '判断数据行是否存在
+        Dim payeeName As String = e.Form.Controls("收款人全称").value
+        If payeeName <> "" Then '判断输入值不为空
+            Dim customerRow As Foxtable.DataRow = DataTables("客户资料").Find("单位名称 = '" + Replace(payeeName, "'", "''") + "'")  '查找相应的数据行
+            If customerRow Is Nothing Then  '判断数据行是否存在
                 MessageBox.Show("您输入的客户名称在系统中不存在,请点击右边的<...>按钮添加单位后再选择此单位!", "提示信息:输入的单位不存在", MessageBoxButtons.OK, MessageBoxIcon.Information) '弹出对话框
                 e.Form.Controls("收款人全称").Select()   '选中文本
             End If

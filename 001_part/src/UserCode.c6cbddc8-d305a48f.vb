@@ -40,9 +40,9 @@ End Sub
 End Sub
 
     Public Sub CheckedChanged_cb86f0a2(ByVal e As Foxtable.ControlEventArgs)
-        Dim sText As String = "角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
+        Dim colList As String = "角位_Y,个位_Y,十位_Y,百位_Y,千位_Y,万位_Y,十万_Y,百万_Y,千万_Y,亿位_Y"
         Dim oRow As Row = Tables("进账_pconf").Current
-        Dim colNames() As String = sText.Split(",")
+        Dim colNames() As String = colList.Split(",")
         For i As Integer = 0 To colNames.Length - 1
             ' Every digit's vertical position is set to the 分位 value, so the whole amount prints
             ' on one baseline.

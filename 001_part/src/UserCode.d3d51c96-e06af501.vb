@@ -40,12 +40,12 @@ Partial Public Module UserCode
         Dim cmd As New SQLCommand
         cmd.ConnectionName = "data"
         cmd.CommandText = "select 所属行 from {开户行} where 开户行名='" & Replace(CStr(e.Form.Controls("汇款人行名").value), "'", "''") & "'"
-        Dim name As String = CType(cmd.ExecuteScalar(), String)
-        cmd.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(name, "'", "''") & "'"
-        Dim number As String = CStr(cmd.ExecuteScalar())
+        Dim bankName As String = CType(cmd.ExecuteScalar(), String)
+        cmd.CommandText = "select 序号 from {银行列表} where 行名='" & Replace(bankName, "'", "''") & "'"
+        Dim bankSerial As String = CStr(cmd.ExecuteScalar())
         '把内码插入到电汇单保存
-        If number IsNot Nothing Then
-            Tables("电汇单").Current("内码") = number
+        If bankSerial IsNot Nothing Then
+            Tables("电汇单").Current("内码") = bankSerial
             DataTables("电汇单").Save()
         Else
             MessageBox.Show("取内码出错,请检查单位开户行信息是否正确!", "提示信息", MessageBoxButtons.OK, MessageBoxIcon.Question)
@@ -365,12 +365,12 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Validating_de4175b9(ByVal e As Foxtable.ControlEventArgs)
-        Dim str As String
-        str = e.Form.Controls("收款人全称").value
-        If str = "" Then
+        Dim payeeName As String
+        payeeName = e.Form.Controls("收款人全称").value
+        If payeeName = "" Then
             Exit Sub
         End If
-        If DataTables("客户资料").Find("单位名称 = '" & Replace(str, "'", "''") & "'") Is Nothing Then
+        If DataTables("客户资料").Find("单位名称 = '" & Replace(payeeName, "'", "''") & "'") Is Nothing Then
             MessageBox.Show("您输入的客户名称在系统中不存在,请点击右边的<...>按钮添加单位后再选择此单位!", "提示信息:输入的单位不存在", MessageBoxButtons.OK, MessageBoxIcon.Information)
             e.Form.Controls("收款人全称").Select()
             Exit Sub
